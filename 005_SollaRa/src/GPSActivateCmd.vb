@@ -1,0 +1,79 @@
+Option Strict On
+Option Explicit On 
+
+
+Imports ESRI.ArcGIS.ADF.BaseClasses
+Imports ESRI.ArcGIS.ADF.CATIDs
+Imports System.Drawing
+Imports System.Runtime.InteropServices
+
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.esriSystem
+
+''' <summary>
+''' The Guid and ComClass IDs must stay equal, because the COM registration is keyed by this CLSID.
+''' </summary>
+<Guid("7721d22d-1e67-4864-b009-8114022e31cb"), _
+ ProgId("SollaRa.GPSActivateCmd"), _
+ ComClass("7721d22d-1e67-4864-b009-8114022e31cb"), _
+ ClassInterface(ClassInterfaceType.None)> _
+Public Class GPSActivateCmd
+    Inherits BaseCommand
+
+    Private m_pApplication As IApplication
+
+
+    '*********************************************************************
+    '* This section automatically registers the item with arcgis at startup
+    '*********************************************************************
+    <ComRegisterFunction()> Public Shared Sub Reg(ByVal regKey As String)
+        ' regKey is this class's registry key, which MxCommands files under ArcMap's command
+        ' category.
+        MxCommands.Register(regKey)
+    End Sub
+
+    <ComUnregisterFunction()> Public Shared Sub Unreg(ByVal regKey As String)
+        MxCommands.Unregister(regKey)
+    End Sub
+    Public Sub New()
+        MyBase.New()
+        'this are default properties that you can set
+        m_enabled = True 'Will set the command to be enabled
+        m_name = "Activate the GPS Receiver" 'This will set default value for teh Name of the Tool in the UI List --- Important must be unique
+        m_toolTip = "Activates the GPS Receiver and displays it on the screen"
+        m_message = "This command activates the GPS receiver and displays the location on the screen."
+        ' Manifest resource names carry the root namespace prefix. A wrong name gives a Nothing
+        ' stream, and construction then throws.
+        m_bitmap = New Bitmap(GetType(GPSActivateCmd).Assembly.GetManifestResourceStream("SollaRa.Activate.bmp"))
+    End Sub
+
+    Public Overrides Sub OnClick()
+        Dim pCmdItem As ICommandItem
+        Dim pUID As IUID
+
+        'Use the Hook Feature of Arcmap to execute the builtin GPS Connection Tool.
+        pUID = New UID
+        ' ProgID of ArcMap's built-in command that opens the GPS connection. This button only
+        ' forwards to it.
+        pUID.Value = "esriArcMapUI.GpsOpenConnectionCommand"
+
+        ' With both flags False, nested bars are searched and the item is created if no toolbar
+        ' holds it.
+        pCmdItem = m_pApplication.Document.CommandBars.Find(pUID, False, False)
+
+        'Execute the Command
+        pCmdItem.Execute()
+    End Sub
+
+    Public Overrides Sub OnCreate(ByVal hook As Object)
+        'Hook specifies your app. It is the program that your AVEs will be linking to.
+        ' You can create an application object on the AVE assuming you have defined your application
+        ' This is generated from your Custom Visual Element that you create
+        'Can simply use this code but you will need the arcmapui DLL as a reference.
+        'I suppose you could use Runtime type checking.
+        m_pApplication = GlobalFunctions.ReturnApplicationVar(hook)
+
+    End Sub
+    
+End Class
