@@ -1002,9 +1002,7 @@ namespace EditToolbar
 
 			#region Hide/Show Toolbars
 
-			Type pType;
-			pType = Type.GetTypeFromProgID("esriFramework.ToolbarContextMenuItems");
-			ESRI.ArcGIS.SystemUI.IMultiItem mi = (ESRI.ArcGIS.SystemUI.IMultiItem)Activator.CreateInstance(pType);
+			ESRI.ArcGIS.SystemUI.IMultiItem mi = (ESRI.ArcGIS.SystemUI.IMultiItem)Microsoft.VisualBasic.Interaction.CreateObject("esriFramework.ToolbarContextMenuItems");
 
 			// OnPopup fills the item list and returns its count; captions are then matched against
 			// the tracker keys, so tracker names must equal the toolbar captions exactly.

@@ -12,7 +12,7 @@ namespace EditToolbar
     /// </summary>
     [Guid("8c56af91-e9be-437b-bbfb-46d96c2e6b19")]
     [ClassInterface(ClassInterfaceType.None)]
-    [ProgId("NordatoEditor.TEEditManagerToolbar")]
+    [ProgId("EditToolbar.TEEditManagerToolbar")]
     public class TEEditManagerToolbar : IToolBarDef
     {
         #region class members
@@ -55,7 +55,7 @@ namespace EditToolbar
                 DigitalEditingExtension de = tc.DEext;
 
 				// The loadout key matches the caption string below; both must change together.
-				currentTools = de.GetCurrentLoadout("CALTAVO - Edit Manager");
+				currentTools = de.GetCurrentLoadout("SRITB - Edit Manager");
             }
 
             // pos indexes the cached list, so it must lie between 0 and ItemCount minus 1; each
@@ -70,7 +70,7 @@ namespace EditToolbar
         /// </summary>
         public string Caption
         {
-            get { return "CALTAVO - Edit Manager"; }
+            get { return "SRITB - Edit Manager"; }
         }
         /// <summary>
         /// Unique toolbar name.
@@ -94,7 +94,7 @@ namespace EditToolbar
                     ToolbarConfigurator tc = ToolbarConfigurator.GetToolbarConfigurator();
                     DigitalEditingExtension de = tc.DEext;
 
-					currentTools = de.GetCurrentLoadout("CALTAVO - Edit Manager");
+					currentTools = de.GetCurrentLoadout("SRITB - Edit Manager");
                 }
                 
                 // An empty loadout gives a count of zero, so the toolbar shows no items.

@@ -44,7 +44,7 @@ namespace EditToolbar
 				// The extension is looked up by name on every click. Any failure, including a null
 				// m_app or a failed cast, is shown in a message box and not passed to the host.
 				DigitalEditingExtension ext = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
-				ext.SwitchToToolbar("CALTAVO - Edit Toolbar");
+				ext.SwitchToToolbar("SRITB - Edit Toolbar");
 			}
 			catch (Exception e)
 			{

@@ -45,7 +45,7 @@ namespace EditToolbar
 				// The extension is looked up by name on every click. Any failure here, including a
 				// null m_app or a failed cast, goes to the message box instead of to the host.
 				DigitalEditingExtension ext = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
-				ext.SwitchToToolbar("CALTAVO - GPS Toolbar");
+				ext.SwitchToToolbar("SRITB - GPS Toolbar");
 			}
 			catch (Exception e)
 			{

@@ -62,7 +62,7 @@ namespace EditToolbar {
 				DigitalEditingExtension de = tc.DEext;
 				// This name must match the loadout key exactly, and it is the same string as
 				// Caption.
-				currentTools = de.GetCurrentLoadout("CALTAVO - GPS Toolbar");
+				currentTools = de.GetCurrentLoadout("SRITB - GPS Toolbar");
 			} //	if
 
 			// Throws if pos is outside the loadout or the entry is not an ItemDef; pos must stay
@@ -76,7 +76,7 @@ namespace EditToolbar {
 		/// Name of the toolbar as it appears on the toolbar menu
 		/// </summary>
 		public string Caption {
-			get {return "CALTAVO - GPS Toolbar";}
+			get {return "SRITB - GPS Toolbar";}
 		}
 		/// <summary>
 		/// Unique identifier of the toolbar. Spaces are not allowed in this name.
@@ -93,7 +93,7 @@ namespace EditToolbar {
 				if(currentTools==null){
 					ToolbarConfigurator tc = ToolbarConfigurator.GetToolbarConfigurator();
 					DigitalEditingExtension de = tc.DEext;
-					currentTools = de.GetCurrentLoadout("CALTAVO - GPS Toolbar");			
+					currentTools = de.GetCurrentLoadout("SRITB - GPS Toolbar");			
 				} //	if
 				
 				return currentTools.Count;
@@ -150,7 +150,7 @@ namespace EditToolbar {
 				DigitalEditingExtension de = tc.DEext;
 				// This name must match the loadout key exactly, and it is the same string as
 				// Caption.
-				currentTools = de.GetCurrentLoadout("CALTAVO - Edit Toolbar");
+				currentTools = de.GetCurrentLoadout("SRITB - Edit Toolbar");
 			} //	if
 
 			// Throws if pos is outside the loadout or the entry is not an ItemDef.
@@ -164,7 +164,7 @@ namespace EditToolbar {
 		/// Name of the toolbar as it appears on the toolbar menu
 		/// </summary>
 		public string Caption {
-			get {return "CALTAVO - Edit Toolbar";}
+			get {return "SRITB - Edit Toolbar";}
 		}
 		/// <summary>
 		/// Unique identifier of the toolbar. Spaces are not allowed in this name.
@@ -180,7 +180,7 @@ namespace EditToolbar {
 				if(currentTools==null){
 					ToolbarConfigurator tc = ToolbarConfigurator.GetToolbarConfigurator();
 					DigitalEditingExtension de = tc.DEext;
-					currentTools = de.GetCurrentLoadout("CALTAVO - Edit Toolbar");			
+					currentTools = de.GetCurrentLoadout("SRITB - Edit Toolbar");			
 				} //	if
 				
 				return currentTools.Count;
@@ -194,7 +194,7 @@ namespace EditToolbar {
 	/// <summary>
 	/// Runs the Find Minimum Size Polygons quality control task.
 	/// </summary>
-	[ComVisible(false)] //If you are building a managed assembly that will be loaded
+	[ComVisible(true)] //If you are building a managed assembly that will be loaded
 
 	//into VBA or other non .NET environments, add the ComVisible(true) option
 

@@ -20,7 +20,7 @@ namespace EditToolbar
 	/// <summary>
 	/// Summary description for TEQCCommand.
 	/// </summary>
-	[ComVisible(false)]
+	[ComVisible(true)]
 	[Guid("fc8232ad-e9bd-49ad-9d4a-ae1d679c75a6")]
 	[ClassInterface(ClassInterfaceType.None)]
 	[ProgId("EditToolbar.TEQCCommand")]
@@ -61,7 +61,7 @@ namespace EditToolbar
 				// leaves deExt null so the next call throws into the catch.
 				DigitalEditingExtension deExt = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
 				// The toolbar name must match a loadout caption exactly.
-				deExt.SwitchToToolbar("CALTAVO - QC Toolbar");
+				deExt.SwitchToToolbar("SRITB - QC Toolbar");
 			}
 			catch (Exception ex)
 			{

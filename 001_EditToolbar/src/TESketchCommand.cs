@@ -59,7 +59,7 @@ namespace EditToolbar
                 DigitalEditingExtension DE_ext = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
                 // The toolbar is also found by name, so renaming it breaks this switch without a
                 // compile error.
-                DE_ext.SwitchToToolbar("CALTAVO - Sketch Toolbar");
+                DE_ext.SwitchToToolbar("SRITB - Sketch Toolbar");
             }
             catch (Exception ex)
             {

@@ -39,7 +39,7 @@ namespace EditToolbar
 			{
 				ToolbarConfigurator confer = ToolbarConfigurator.GetToolbarConfigurator();
 				DigitalEditingExtension ext = confer.DEext;
-				currentTools = ext.GetCurrentLoadout("CALTAVO - Sketch Toolbar");
+				currentTools = ext.GetCurrentLoadout("SRITB - Sketch Toolbar");
 			}
 			// pos must be below ItemCount, or the ArrayList throws ArgumentOutOfRangeException.
 			ItemDef def = (ItemDef)currentTools[pos];
@@ -50,7 +50,7 @@ namespace EditToolbar
 
 		public string Caption
 		{
-			get {return "CALTAVO - Sketch Toolbar";}
+			get {return "SRITB - Sketch Toolbar";}
 		}
 		public string Name
 		{
@@ -65,7 +65,7 @@ namespace EditToolbar
 				{
 					ToolbarConfigurator confer = ToolbarConfigurator.GetToolbarConfigurator();
 					DigitalEditingExtension ext = confer.DEext;
-					currentTools = ext.GetCurrentLoadout("CALTAVO - Sketch Toolbar");
+					currentTools = ext.GetCurrentLoadout("SRITB - Sketch Toolbar");
 				}
 				return currentTools.Count;
 			}

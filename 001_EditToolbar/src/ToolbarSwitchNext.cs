@@ -69,7 +69,7 @@ namespace EditToolbar
                 UID myUID = new UIDClass();
                 Point loc;
                 loc = new Point();
-                GetCursorPos(ref loc);
+                loc = System.Windows.Forms.Cursor.Position;
                 myUID.Value = "esriArcMapUI.GpsToolsMenu";
                 ICommandBar CB = (ICommandBar)m_app.Document.CommandBars.Find(myUID,false,false);
 

@@ -36,7 +36,7 @@ namespace EditToolbar
 		{
 			m_category = "DigitalEditing"; //localizable text
 			// The caption can be replaced later through SetCaption.
-			m_caption = "Next";  //localizable text
+			m_caption = "Previous";  //localizable text
 			m_message = "Switches to the previous toolbar";  //localizable text
 			m_toolTip = "Switches to the previous toolbar";  //localizable text
 			m_name = "DigitalEditing_Switch Previous Toolbar";   //unique id, non-localizable (e.g. "MyCategory_ArcMapCommand")

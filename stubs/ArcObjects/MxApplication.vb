@@ -1,0 +1,362 @@
+' Stand-in for the ArcObjects libraries and the ArcMap/ArcScene hosts, written from this project's calls.
+' The ArcMap application and its document, started as ArcMap starts its add-ins.
+Imports System.IO
+Imports System.Reflection
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.SystemUI
+
+Namespace ArcMapStandIn
+
+    Public Class MxApplication
+        Implements IApplication, IMxApplication, IDockableWindowManager
+
+        Public Shared Current As MxApplication
+        Public Shared ReadOnly PartAssemblies As String() = {"EditToolbar", "CALVATIA", "Launch3dView", "PedonAutoPopulation", "SollaRa"}
+
+        Public ReadOnly Extensions As New List(Of Object)
+        Public ReadOnly Bars As New List(Of CommandItem)
+        Public ReadOnly Toolbars As New List(Of CommandItem)
+        Public ReadOnly Doc As MxDocument
+        Public ReadOnly Status As New StatusBar()
+        Public ReadOnly TemplateList As New Templates()
+        Private ReadOnly m_commandBars As New CommandBars()
+        Private ReadOnly m_commands As New Dictionary(Of String, ICommand)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly m_standalone As New Dictionary(Of String, CommandItem)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly m_windows As New Dictionary(Of String, DockableWindow)(StringComparer.OrdinalIgnoreCase)
+        Private m_currentTool As ICommandItem
+
+        Private Sub New()
+            Current = Me
+            Doc = New MxDocument(Me)
+        End Sub
+
+        ' Starts the application as ArcMap does: loads the parts found beside this assembly (or in folder), starts
+        ' every extension, builds every toolbar, opens a document with one layer a file, raises the open event.
+        Public Shared Function Start(files As IEnumerable(Of String), Optional folder As String = Nothing) As MxApplication
+            Dim app As New MxApplication()
+            AppROTClass.Running.Add(app)
+            If folder Is Nothing Then folder = AppDomain.CurrentDomain.BaseDirectory
+            Dim loaded As New List(Of Assembly)
+            For Each partName In PartAssemblies
+                Dim partFile = Path.Combine(folder, partName & ".dll")
+                If IO.File.Exists(partFile) Then loaded.Add(Assembly.LoadFrom(partFile))
+            Next
+            AddInClasses.Load(loaded)
+            For Each f In files
+                app.Doc.AddFile(f)
+            Next
+            app.Doc.TemplatePath = Path.Combine(Path.GetTempPath(), "Untitled.mxd")
+            app.TemplateList.Paths.Add(app.Doc.TemplatePath)
+            For Each t In AddInClasses.OfKind(Of IExtension)()
+                Dim ext = Activator.CreateInstance(t)
+                app.Extensions.Add(ext)
+                CType(ext, IExtension).Startup(CObj(app))
+            Next
+            For Each t In AddInClasses.OfKind(Of IToolBarDef)()
+                Dim def = CType(Activator.CreateInstance(t), IToolBarDef)
+                Dim bar As New CommandItem(ProgIdOf(t), 0) With {.IsBar = True, .BarCaption = def.Caption}
+                For i = 0 To def.ItemCount - 1
+                    Dim item As New ItemDefinition()
+                    def.GetItemInfo(i, item)
+                    Dim c = app.NewItem(item.ID, item.SubType)
+                    c.Parent = bar
+                    bar.Items.Add(c)
+                Next
+                app.Bars.Add(bar)
+                app.Toolbars.Add(bar)
+            Next
+            app.Doc.RaiseOpen()
+            Return app
+        End Function
+
+        Public Shared Function ProgIdOf(t As Type) As String
+            Dim p = CType(Attribute.GetCustomAttribute(t, GetType(ProgIdAttribute)), ProgIdAttribute)
+            Return If(p Is Nothing, t.FullName, p.Value)
+        End Function
+
+        Friend Shared Function KeyOf(identifier As Object) As Tuple(Of String, Integer)
+            Dim u = TryCast(identifier, IUID)
+            If u IsNot Nothing Then Return Tuple.Create(CStr(u.Value), u.SubType)
+            Return Tuple.Create(CStr(identifier), 0)
+        End Function
+
+        ' One command object an ID (and subtype) for the whole application, made when first asked for.
+        Public Function GetCommand(id As String, subType As Integer) As ICommand
+            Dim key = id & "|" & subType
+            Dim cmd As ICommand = Nothing
+            If m_commands.TryGetValue(key, cmd) Then Return cmd
+            Dim t = AddInClasses.Find(id)
+            If t IsNot Nothing Then
+                cmd = TryCast(Activator.CreateInstance(t), ICommand)
+                If cmd IsNot Nothing Then cmd.OnCreate(Me)
+            ElseIf IsHostId(id) Then
+                cmd = New BuiltInCommand(id)
+            End If
+            m_commands(key) = cmd
+            Return cmd
+        End Function
+
+        ' Host items are named "esri…" ProgIDs or GUIDs; any other ID names an add-in class of a part that is not loaded.
+        Private Shared Function IsHostId(id As String) As Boolean
+            Return id.StartsWith("esri", StringComparison.OrdinalIgnoreCase) OrElse id.StartsWith("{")
+        End Function
+
+        Friend Function NewItem(id As String, subType As Integer) As CommandItem
+            Dim item As New CommandItem(id, subType)
+            Dim t = AddInClasses.Find(id)
+            If t IsNot Nothing AndAlso GetType(IMenuDef).IsAssignableFrom(t) Then
+                Dim def = CType(Activator.CreateInstance(t), IMenuDef)
+                item.IsBar = True
+                item.BarCaption = def.Caption
+                For i = 0 To def.ItemCount - 1
+                    Dim d As New ItemDefinition()
+                    def.GetItemInfo(i, d)
+                    Dim c = NewItem(d.ID, d.SubType)
+                    c.Parent = item
+                    item.Items.Add(c)
+                Next
+            End If
+            Return item
+        End Function
+
+        Friend Function FindItem(id As String, subType As Integer, noCreate As Boolean) As CommandItem
+            For Each b In Bars
+                If String.Equals(b.ItemId, id, StringComparison.OrdinalIgnoreCase) Then Return b
+            Next
+            For Each b In Bars
+                Dim i = b.FindItem(id, subType, True)
+                If i IsNot Nothing Then Return i
+            Next
+            Dim key = id & "|" & subType
+            Dim item As CommandItem = Nothing
+            If m_standalone.TryGetValue(key, item) Then Return item
+            If noCreate Then Return Nothing
+            If AddInClasses.Find(id) Is Nothing AndAlso Not IsHostId(id) Then Return Nothing
+            item = NewItem(id, subType)
+            m_standalone(key) = item
+            Return item
+        End Function
+
+        ' Runs an item as a click: a tool becomes the current tool, a command runs.
+        Public Sub RunItem(item As CommandItem)
+            Dim cmd = item.Command
+            If cmd Is Nothing Then Return
+            If TypeOf cmd Is ITool Then
+                CurrentTool = item
+            End If
+            cmd.OnClick()
+        End Sub
+
+        ' A host built-in ran: it is logged, and the few with a plain effect on the map or the edit session do it.
+        Public Overridable Sub RunBuiltIn(id As String)
+            HostLog.Add("ran " & id)
+            Select Case id.ToLowerInvariant()
+                Case "esriarcmapui.clearselectioncommand"
+                    Doc.FocusMap.ClearSelection()
+            End Select
+        End Sub
+
+        Public ReadOnly Property Document As IDocument Implements IApplication.Document
+            Get
+                Return Doc
+            End Get
+        End Property
+        Public ReadOnly Property StatusBar As IStatusBar Implements IApplication.StatusBar
+            Get
+                Return Status
+            End Get
+        End Property
+        Public ReadOnly Property Templates As ITemplates Implements IApplication.Templates
+            Get
+                Return TemplateList
+            End Get
+        End Property
+        Public ReadOnly Property Name As String Implements IApplication.Name
+            Get
+                Return "ArcMap"
+            End Get
+        End Property
+        Public Property CurrentTool As ICommandItem Implements IApplication.CurrentTool
+            Get
+                Return m_currentTool
+            End Get
+            Set(value As ICommandItem)
+                If m_currentTool IsNot Nothing AndAlso m_currentTool IsNot value Then
+                    Dim old = TryCast(m_currentTool.Command, ITool)
+                    If old IsNot Nothing Then old.Deactivate()
+                End If
+                m_currentTool = value
+            End Set
+        End Property
+        Public Property Visible As Boolean = True Implements IApplication.Visible
+
+        Public Function FindExtensionByName(extensionName As String) As Object Implements IApplication.FindExtensionByName
+            For Each e In Extensions
+                If TypeOf e Is IExtension AndAlso CType(e, IExtension).Name = extensionName Then Return e
+            Next
+            Return Nothing
+        End Function
+
+        Public Function FindExtensionByCLSID(extensionCLSID As UID) As Object Implements IApplication.FindExtensionByCLSID
+            Dim t = AddInClasses.Find(CStr(extensionCLSID.Value))
+            For Each e In Extensions
+                If e.GetType() Is t Then Return e
+            Next
+            Return Nothing
+        End Function
+
+        Public Sub NewDocument(selectTemplate As Boolean, Optional templatePath As String = "") Implements IApplication.NewDocument
+            HostLog.Add("new document " & templatePath)
+            Doc.RaiseNew()
+        End Sub
+        Public Sub OpenDocument(Optional path As String = "") Implements IApplication.OpenDocument
+            HostLog.Add("open document " & path)
+            Doc.RaiseOpen()
+        End Sub
+        Public Sub SaveDocument(Optional saveAsPath As String = "") Implements IApplication.SaveDocument
+            HostLog.Add("save document " & saveAsPath)
+        End Sub
+
+        Public Sub Shutdown() Implements IApplication.Shutdown
+            For Each e In Extensions
+                If TypeOf e Is IExtension Then CType(e, IExtension).Shutdown()
+            Next
+            AppROTClass.Running.Remove(Me)
+        End Sub
+
+        Public Function GetDockableWindow(guid As UID) As IDockableWindow Implements IDockableWindowManager.GetDockableWindow
+            Dim id = CStr(guid.Value)
+            Dim w As DockableWindow = Nothing
+            If m_windows.TryGetValue(id, w) Then Return w
+            Dim t = AddInClasses.Find(id)
+            If t IsNot Nothing AndAlso GetType(IDockableWindowDef).IsAssignableFrom(t) Then
+                Dim def = CType(Activator.CreateInstance(t), IDockableWindowDef)
+                def.OnCreate(Me)
+                w = New DockableWindow(def)
+            ElseIf IsHostId(id) Then
+                w = New DockableWindow(New BuiltInWindow(id))
+            Else
+                Return Nothing
+            End If
+            m_windows(id) = w
+            Return w
+        End Function
+    End Class
+
+    Public Class ItemDefinition
+        Implements IItemDef
+        Public Property ID As String Implements IItemDef.ID
+        Public Property Group As Boolean Implements IItemDef.Group
+        Public Property SubType As Integer Implements IItemDef.SubType
+    End Class
+
+    ' A host dockable window (the table of contents, …): a plain empty form.
+    Public Class BuiltInWindow
+        Implements IDockableWindowDef
+        Private ReadOnly m_id As String
+        Private ReadOnly m_form As New System.Windows.Forms.Form()
+        Public Sub New(id As String)
+            m_id = id
+            m_form.Text = id
+        End Sub
+        Public ReadOnly Property Caption As String Implements IDockableWindowDef.Caption
+            Get
+                Return m_id
+            End Get
+        End Property
+        Public ReadOnly Property ChildHWND As Integer Implements IDockableWindowDef.ChildHWND
+            Get
+                Return m_form.Handle.ToInt32()
+            End Get
+        End Property
+        Public ReadOnly Property Name As String Implements IDockableWindowDef.Name
+            Get
+                Return m_id
+            End Get
+        End Property
+        Public ReadOnly Property UserData As Object Implements IDockableWindowDef.UserData
+            Get
+                Return Nothing
+            End Get
+        End Property
+        Public Sub OnCreate(hook As Object) Implements IDockableWindowDef.OnCreate
+        End Sub
+        Public Sub OnDestroy() Implements IDockableWindowDef.OnDestroy
+        End Sub
+    End Class
+
+    Public Class MxDocument
+        Implements IDocument, IMxDocument, IDocumentEvents_Event
+        Private ReadOnly m_app As MxApplication
+        Public ReadOnly Map As New MapClass()
+        Public Selected As Object
+        Public TemplatePath As String
+        Public Property Title As String = "Untitled" Implements IDocument.Title
+
+        Public Event OpenDocument As IDocumentEvents_OpenDocumentEventHandler Implements IDocumentEvents_Event.OpenDocument
+        Public Event NewDocument As IDocumentEvents_NewDocumentEventHandler Implements IDocumentEvents_Event.NewDocument
+        Public Event MapsChanged As IDocumentEvents_MapsChangedEventHandler Implements IDocumentEvents_Event.MapsChanged
+        Public Event CloseDocument As IDocumentEvents_CloseDocumentEventHandler Implements IDocumentEvents_Event.CloseDocument
+
+        Public Sub New(app As MxApplication)
+            m_app = app
+        End Sub
+
+        Public Sub RaiseOpen()
+            RaiseEvent OpenDocument()
+        End Sub
+        Public Sub RaiseNew()
+            RaiseEvent NewDocument()
+        End Sub
+
+        ' A shapefile becomes a feature layer named after the file.
+        Public Sub AddFile(file As String)
+            Dim full = Path.GetFullPath(file)
+            Dim name = Path.GetFileNameWithoutExtension(full)
+            If full.EndsWith(".shp", StringComparison.OrdinalIgnoreCase) Then
+                Dim ws = CType(New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(Path.GetDirectoryName(full), 0), ESRI.ArcGIS.Geodatabase.IFeatureWorkspace)
+                Dim layer As New FeatureLayerClass()
+                layer.FeatureClass = ws.OpenFeatureClass(name)
+                layer.Name = name
+                Map.AddLayer(layer)
+            Else
+                Throw New ArgumentException("Not a layer file: " & file)
+            End If
+        End Sub
+
+        Public ReadOnly Property CommandBars As ICommandBars Implements IDocument.CommandBars
+            Get
+                Return New CommandBars()
+            End Get
+        End Property
+        Public ReadOnly Property Parent As IApplication Implements IDocument.Parent
+            Get
+                Return m_app
+            End Get
+        End Property
+        Public ReadOnly Property FocusMap As IMap Implements IMxDocument.FocusMap
+            Get
+                Return Map
+            End Get
+        End Property
+        Public ReadOnly Property ActiveView As IActiveView Implements IMxDocument.ActiveView
+            Get
+                Return Map
+            End Get
+        End Property
+        Public ReadOnly Property SelectedLayer As ILayer Implements IMxDocument.SelectedLayer
+            Get
+                Return TryCast(Selected, ILayer)
+            End Get
+        End Property
+        Public ReadOnly Property SelectedItem As Object Implements IMxDocument.SelectedItem
+            Get
+                Return Selected
+            End Get
+        End Property
+    End Class
+
+End Namespace
