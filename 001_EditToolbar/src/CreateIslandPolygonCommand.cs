@@ -86,6 +86,40 @@ namespace EditToolbar
         }
 
         /// <summary>
+        /// Ends the other commands' listeners, reads the preferences, snaps to the sketch's own
+        /// vertices, hooks the Editor's events on the first click, and waits for a selection.
+        /// </summary>
+        public override void OnClick()
+        {
+            try
+            {
+                DigitalEditingExtension de = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
+                de.KillAllCommandListeners();
+                AttributeAfterCut = de.GetPreferencesObject().AttributeAfterCut;
+                ContinueCutting = de.GetPreferencesObject().CreateIslandPolyContinueCutting;
+                ESRI.ArcGIS.Editor.IEditor editor = (ESRI.ArcGIS.Editor.IEditor)m_app.FindExtensionByName("ESRI Object Editor");
+                if (!addedSketchSnap)
+                {
+                    ((ISnapEnvironment)editor).AddSnapAgent(new SketchSnapAgentClass());
+                    addedSketchSnap = true;
+                }
+                if (firstRun)
+                {
+                    editSelectionChangedHandler = new IEditEvents_OnSelectionChangedEventHandler(EditSelectionChanged);
+                    ((IEditEvents_Event)editor).OnSelectionChanged += editSelectionChangedHandler;
+                    stopOperationHandler = new IEditEvents2_OnStopOperationEventHandler(OperationStopped);
+                    ((IEditEvents2_Event)editor).OnStopOperation += stopOperationHandler;
+                    firstRun = false;
+                }
+                SelListening = true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(ex.Message + "\n" + ex.StackTrace);
+            }
+        }
+
+        /// <summary>
         /// Runs the follow-up steps after a cut, but only while OpListening is set. It explodes any
         /// selected polygon with more than one exterior ring, optionally opens attribution, and,
         /// unless cutting continues, undoes the added sketch snapping and clears the selection.

@@ -68,6 +68,34 @@ namespace EditToolbar
 		}
 
 		/// <summary>
+		/// Ends the other commands' listeners, reads the preference, hooks the Editor's events on
+		/// the first click, and waits for a selection to cut.
+		/// </summary>
+		public override void OnClick()
+		{
+			try
+			{
+				DigitalEditingExtension de = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
+				de.KillAllCommandListeners();
+				AttributeAfterCut = de.GetPreferencesObject().AttributeAfterCut;
+				if (firstRun)
+				{
+					IEditor editor = (IEditor)m_app.FindExtensionByName("ESRI Object Editor");
+					editSelectionChangedHandler = new IEditEvents_OnSelectionChangedEventHandler(EditSelectionChanged);
+					((IEditEvents_Event)editor).OnSelectionChanged += editSelectionChangedHandler;
+					stopOperationHandler = new IEditEvents2_OnStopOperationEventHandler(OperationStopped);
+					((IEditEvents2_Event)editor).OnStopOperation += stopOperationHandler;
+					firstRun = false;
+				}
+				SelListening = true;
+			}
+			catch (Exception ex)
+			{
+				MessageBox.Show(ex.Message + "\n" + ex.StackTrace);
+			}
+		}
+
+		/// <summary>
 		/// The flag is cleared first, so this runs once per cut. Any operation started below cannot
 		/// re-enter it.
 		/// </summary>

@@ -50,7 +50,7 @@ namespace EditToolbar {
         }
 
         /// <summary>
-        /// Gives the extension, so a changed dock side can be applied to the toolbar at once.
+        /// Gives the extension whose preferences these are.
         /// </summary>
         public void SetExtensionReference(DigitalEditingExtension ext) {
             this.extension = ext;
@@ -181,16 +181,10 @@ namespace EditToolbar {
                 if(comboBoxLoadout.SelectedIndex != -1){
                     prefs.currentToolbarLoadout = comboBoxLoadout.SelectedIndex;
                 }
-                esriDockFlags newSide = dockSides[comboBoxDock.SelectedIndex];
-                bool dockChanged = newSide != prefs.dockSide;
-                prefs.dockSide = newSide;
+                prefs.dockSide = dockSides[comboBoxDock.SelectedIndex];
                 prefs.AttributeAfterCut = checkBoxAttributeAfterCut.Checked;
                 prefs.CreateIslandPolyContinueCutting = checkBoxContinueCutting.Checked;
                 prefs.PedonPCPath = textBoxPedonPC.Text.Trim();
-                // Moves the shown toolbar to the new side now rather than at the next switch.
-                if(dockChanged && extension != null){
-                    extension.SyncToolbarDisplay();
-                }
             }
             this.DialogResult = DialogResult.OK;
         }

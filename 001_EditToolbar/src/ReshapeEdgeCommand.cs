@@ -81,6 +81,32 @@ namespace EditToolbar
 		}
 
 		/// <summary>
+		/// Ends the other commands' listeners, hooks the topology selection event on the first
+		/// click, and waits for an edge to be selected.
+		/// </summary>
+		public override void OnClick()
+		{
+			try
+			{
+				DigitalEditingExtension de = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
+				de.KillAllCommandListeners();
+				if (firstRun)
+				{
+					UID uid = new UIDClass();
+					uid.Value = "esriEditorExt.TopologyExtension";
+					topoSelectionChangedHandler = new ITopologyExtensionEvents_OnTopologySelectionChangedEventHandler(TopoSelectionChanged);
+					((ITopologyExtensionEvents_Event)m_app.FindExtensionByCLSID(uid)).OnTopologySelectionChanged += topoSelectionChangedHandler;
+					firstRun = false;
+				}
+				listening = true;
+			}
+			catch (Exception ex)
+			{
+				System.Windows.Forms.MessageBox.Show(ex.Message + "\n" + ex.StackTrace);
+			}
+		}
+
+		/// <summary>
 		/// Acts only while listening is true; it is reset here once an edge is selected, so one
 		/// selection change switches the task and sketch tool once.
 		/// </summary>

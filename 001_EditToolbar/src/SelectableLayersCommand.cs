@@ -81,7 +81,7 @@ namespace EditToolbar
             try
             {
                 Point curPoint = new Point();
-                GetCursorPos(ref curPoint);
+                curPoint = System.Windows.Forms.Cursor.Position;
 
                 IMxDocument doc = (IMxDocument)(m_app.Document);
                 UID uid = new UIDClass();

@@ -70,7 +70,7 @@ namespace EditToolbar
             try
             {
                 Point loc = new Point();
-                GetCursorPos(ref loc);
+                loc = System.Windows.Forms.Cursor.Position;
 
                 DigitalEditingExtension extension = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
                 preferences = extension.GetPreferencesObject();

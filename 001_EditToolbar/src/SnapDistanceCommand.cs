@@ -84,9 +84,9 @@ namespace EditToolbar
             {
                 
                 Point curPoint = new Point();
-                // GetCursorPos gives screen coordinates, which SetDialogLocation compares with the
+                // The cursor position is in screen coordinates, which SetDialogLocation compares with the
                 // primary screen bounds.
-                GetCursorPos(ref curPoint);
+                curPoint = System.Windows.Forms.Cursor.Position;
 
                 //try and find our editor
                 ESRI.ArcGIS.Editor.IEditor editor = (ESRI.ArcGIS.Editor.IEditor)m_app.FindExtensionByName("ESRI Object Editor");

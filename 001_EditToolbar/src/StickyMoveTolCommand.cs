@@ -79,7 +79,7 @@ namespace EditToolbar
 				System.Drawing.Point MouseLoc = new Point();
 				// The cursor position is read before the dialog is placed so that it opens under
 				// the pointer.
-				GetCursorPos(ref MouseLoc);
+				MouseLoc = System.Windows.Forms.Cursor.Position;
 				// The editor extension is found by its registered name and cast to
 				// IEditProperties2 so the dialog can read and write the tolerance.
 				IEditor pEd = (IEditor)m_app.FindExtensionByName("ESRI Object Editor");

@@ -77,11 +77,18 @@ namespace EditToolbar
 		/// </summary>
 		~StreamingToggle()
 		{
-			// A zero handle means no bitmap was created, and nothing is freed then.
-			if (offBitmap.ToInt32() != 0)
-				DeleteObject (offBitmap);
-			if (onBitmap.ToInt32() != 0)
-				DeleteObject (onBitmap);
+			// A zero handle means no bitmap was created, and nothing is freed then. Where gdi32 has
+			// no DeleteObject (Mono), the handles are freed with the process.
+			try
+			{
+				if (offBitmap != IntPtr.Zero)
+					DeleteObject (offBitmap);
+				if (onBitmap != IntPtr.Zero)
+					DeleteObject (onBitmap);
+			}
+			catch (EntryPointNotFoundException)
+			{
+			}
 		}
 		#region Overridden Class Methods
 
@@ -103,6 +110,17 @@ namespace EditToolbar
 		/// <summary>
 		/// Indicates if this command is enabled
 		/// </summary>
+		/// <summary>
+		/// Turns streaming of the Editor's sketch tool on or off; the bitmap follows it.
+		/// </summary>
+		public override void OnClick()
+		{
+			UID sketchID = new UIDClass();
+			sketchID.Value = "{B479F48A-199D-11D1-9646-0000F8037368}";
+			sketchTool = (ISketchTool)m_app.Document.CommandBars.Find(sketchID, false, false).Command;
+			sketchTool.IsStreaming = !sketchTool.IsStreaming;
+		}
+
 		public override bool Enabled
 		{
 			get
@@ -112,17 +130,16 @@ namespace EditToolbar
 		public override int Bitmap
 		{get
 		 {
-			 // sketchTool is never assigned in this class, so unless it is set elsewhere the off
-			 // image is returned.
+			 // sketchTool is set by the first click; until then the off image is returned.
 			 if (sketchTool != null)
 			 {
 				 if (sketchTool.IsStreaming == true)
-					 return onBitmap.ToInt32();
+					 return unchecked((int)onBitmap.ToInt64());
 				 else
-					return offBitmap.ToInt32();
+					return unchecked((int)offBitmap.ToInt64());
 			 }
 
-             return offBitmap.ToInt32(); 
+             return unchecked((int)offBitmap.ToInt64()); 
 		 }
 		}
 		#endregion

@@ -27,10 +27,20 @@ Namespace ArcMapStandIn
         Private ReadOnly m_standalone As New Dictionary(Of String, CommandItem)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly m_windows As New Dictionary(Of String, DockableWindow)(StringComparer.OrdinalIgnoreCase)
         Private m_currentTool As ICommandItem
+        Public ReadOnly Editor As ESRI.ArcGIS.Editor.EditorClass
+        Public ReadOnly Topology As ESRI.ArcGIS.EditorExt.TopologyExtensionClass
+        ' The host's own extensions, by ProgID.
+        Private ReadOnly m_hostExtensions As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        Public Const SketchToolId As String = "{B479F48A-199D-11D1-9646-0000F8037368}"
 
         Private Sub New()
             Current = Me
             Doc = New MxDocument(Me)
+            Editor = New ESRI.ArcGIS.Editor.EditorClass(Me)
+            Topology = New ESRI.ArcGIS.EditorExt.TopologyExtensionClass(Me)
+            m_hostExtensions("esriEditor.Editor") = Editor
+            m_hostExtensions("esriEditorExt.TopologyExtension") = Topology
+            m_hostExtensions("esriEditorExt.TabletExt") = New ESRI.ArcGIS.EditorExt.TabletExtClass()
         End Sub
 
         ' Starts the application as ArcMap does: loads the parts found beside this assembly (or in folder), starts
@@ -55,22 +65,31 @@ Namespace ArcMapStandIn
                 app.Extensions.Add(ext)
                 CType(ext, IExtension).Startup(CObj(app))
             Next
+            app.BuildToolbars()
+            app.Doc.RaiseOpen()
+            Return app
+        End Function
+
+        ' Each IToolBarDef class becomes a command bar, hidden until shown; a document that is opened builds them anew.
+        Private Sub BuildToolbars()
+            For Each old In Toolbars
+                Bars.Remove(old)
+            Next
+            Toolbars.Clear()
             For Each t In AddInClasses.OfKind(Of IToolBarDef)()
                 Dim def = CType(Activator.CreateInstance(t), IToolBarDef)
                 Dim bar As New CommandItem(ProgIdOf(t), 0) With {.IsBar = True, .BarCaption = def.Caption}
                 For i = 0 To def.ItemCount - 1
                     Dim item As New ItemDefinition()
                     def.GetItemInfo(i, item)
-                    Dim c = app.NewItem(item.ID, item.SubType)
+                    Dim c = NewItem(item.ID, item.SubType)
                     c.Parent = bar
                     bar.Items.Add(c)
                 Next
-                app.Bars.Add(bar)
-                app.Toolbars.Add(bar)
+                Bars.Add(bar)
+                Toolbars.Add(bar)
             Next
-            app.Doc.RaiseOpen()
-            Return app
-        End Function
+        End Sub
 
         Public Shared Function ProgIdOf(t As Type) As String
             Dim p = CType(Attribute.GetCustomAttribute(t, GetType(ProgIdAttribute)), ProgIdAttribute)
@@ -92,6 +111,8 @@ Namespace ArcMapStandIn
             If t IsNot Nothing Then
                 cmd = TryCast(Activator.CreateInstance(t), ICommand)
                 If cmd IsNot Nothing Then cmd.OnCreate(Me)
+            ElseIf String.Equals(id, SketchToolId, StringComparison.OrdinalIgnoreCase) Then
+                cmd = New ESRI.ArcGIS.Editor.SketchToolClass(id)
             ElseIf IsHostId(id) Then
                 cmd = New BuiltInCommand(id)
             End If
@@ -156,6 +177,17 @@ Namespace ArcMapStandIn
             Select Case id.ToLowerInvariant()
                 Case "esriarcmapui.clearselectioncommand"
                     Doc.FocusMap.ClearSelection()
+                Case "esrieditor.starteditingcommand"
+                    Dim first = Doc.Map.FeatureLayers.FirstOrDefault()
+                    If first IsNot Nothing Then Editor.StartEditing(CType(first.FeatureClass, ESRI.ArcGIS.Geodatabase.IDataset).Workspace)
+                Case "esrieditor.stopeditingcommand"
+                    If Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then Editor.StopEditing(True)
+                Case "esrieditor.saveeditscommand"
+                    If Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+                        Dim ws = Editor.EditWorkspace
+                        Editor.StopEditing(True)
+                        Editor.StartEditing(ws)
+                    End If
             End Select
         End Sub
 
@@ -189,11 +221,13 @@ Namespace ArcMapStandIn
                     If old IsNot Nothing Then old.Deactivate()
                 End If
                 m_currentTool = value
+                HostLog.Add("current tool " & If(value Is Nothing, "(none)", CType(value, CommandItem).ItemId))
             End Set
         End Property
         Public Property Visible As Boolean = True Implements IApplication.Visible
 
         Public Function FindExtensionByName(extensionName As String) As Object Implements IApplication.FindExtensionByName
+            If extensionName = Editor.Name Then Return Editor
             For Each e In Extensions
                 If TypeOf e Is IExtension AndAlso CType(e, IExtension).Name = extensionName Then Return e
             Next
@@ -201,6 +235,8 @@ Namespace ArcMapStandIn
         End Function
 
         Public Function FindExtensionByCLSID(extensionCLSID As UID) As Object Implements IApplication.FindExtensionByCLSID
+            Dim hostExtension As Object = Nothing
+            If m_hostExtensions.TryGetValue(CStr(extensionCLSID.Value), hostExtension) Then Return hostExtension
             Dim t = AddInClasses.Find(CStr(extensionCLSID.Value))
             For Each e In Extensions
                 If e.GetType() Is t Then Return e
@@ -214,6 +250,7 @@ Namespace ArcMapStandIn
         End Sub
         Public Sub OpenDocument(Optional path As String = "") Implements IApplication.OpenDocument
             HostLog.Add("open document " & path)
+            BuildToolbars()
             Doc.RaiseOpen()
         End Sub
         Public Sub SaveDocument(Optional saveAsPath As String = "") Implements IApplication.SaveDocument

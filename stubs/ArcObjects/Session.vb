@@ -18,6 +18,10 @@ Namespace ArcMapStandIn
         Public Shared ReadOnly Messages As New List(Of String)
         Public Shared Answer As DialogResult = DialogResult.None
         Public Shared Echo As Boolean
+        ' Other modal forms are closed with their accept button, as a user pressing OK would.
+        Public Shared AcceptForms As Boolean
+        ' What the user enters in a modal form before pressing OK (set by a test); the form is then accepted.
+        Public Shared FillForm As Action(Of Form)
         <ThreadStatic> Private Shared m_timer As Timer
 
         Public Shared Sub Start()
@@ -29,6 +33,12 @@ Namespace ArcMapStandIn
 
         Private Shared Sub Tick(sender As Object, e As EventArgs)
             For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                If (AcceptForms OrElse FillForm IsNot Nothing) AndAlso f.Modal AndAlso f.Visible AndAlso f.AcceptButton IsNot Nothing AndAlso Not f.GetType().Name.EndsWith("MessageBoxForm") Then
+                    If Echo Then Console.WriteLine("dialog: " & f.Text & " [OK]")
+                    If FillForm IsNot Nothing Then FillForm(f)
+                    f.AcceptButton.PerformClick()
+                    Continue For
+                End If
                 If Not f.GetType().Name.EndsWith("MessageBoxForm") OrElse Not f.Visible Then Continue For
                 Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance
                 Dim text = CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f))
@@ -73,6 +83,15 @@ Namespace ArcMapStandIn
 
         Private Shared Function Num(s As String) As Double
             Return Double.Parse(s, Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ' The line through the coordinates X Y X Y … that follow the command word.
+        Private Function LineOf(w As String()) As IGeometry
+            Dim pts As New List(Of NetTopologySuite.Geometries.Coordinate)
+            For i = 1 To w.Length - 2 Step 2
+                pts.Add(New NetTopologySuite.Geometries.Coordinate(Num(w(i)), Num(w(i + 1))))
+            Next
+            Return GeometryBridge.FromNts(New NetTopologySuite.Geometries.LineString(pts.ToArray()), Map.SpatialReference)
         End Function
 
         ' Runs one prompt line and returns what the host shows for it.
@@ -154,13 +173,18 @@ Namespace ArcMapStandIn
                         Case "up" : tool.OnMouseUp(1, 0, s.Item1, s.Item2)
                     End Select
                 Case "track"
-                    Dim coords = w.Skip(1).Select(Function(v) Num(v)).ToList()
-                    Dim pts As New List(Of NetTopologySuite.Geometries.Coordinate)
-                    For i = 0 To coords.Count - 2 Step 2
-                        pts.Add(New NetTopologySuite.Geometries.Coordinate(coords(i), coords(i + 1)))
-                    Next
-                    RubberLineClass.NextTrack = GeometryBridge.FromNts(New NetTopologySuite.Geometries.LineString(pts.ToArray()), Map.SpatialReference)
-                    out.AppendLine("next track has " & pts.Count & " points")
+                    RubberLineClass.NextTrack = LineOf(w)
+                    out.AppendLine("next track has " & (w.Length - 1) \ 2 & " points")
+                Case "edit"
+                    Dim ids As New Dictionary(Of String, String) From {{"start", "esriEditor.StartEditingCommand"}, {"stop", "esriEditor.StopEditingCommand"}, {"save", "esriEditor.SaveEditsCommand"}}
+                    App.RunBuiltIn(ids(w(1).ToLowerInvariant()))
+                    out.AppendLine("edit state " & App.Editor.EditState.ToString())
+                Case "topology"
+                    App.Topology.TurnOn()
+                    out.AppendLine("topology on")
+                Case "sketch"
+                    App.Editor.FinishSketch(LineOf(w))
+                    out.AppendLine("sketch finished")
                 Case "log"
                     For Each l In HostLog.Take()
                         out.AppendLine(l)
