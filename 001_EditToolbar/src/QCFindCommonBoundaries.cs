@@ -183,9 +183,7 @@ namespace EditToolbar
 				if(NothingSelected == true)
 					pDoc.FocusMap.ClearSelection();
 
-				// This counts every row in the items table, including rows from other QC tasks,
-				// not only this task's.
-				int numErrors =  qcitems.itemsTable.Rows.Count;
+				int numErrors =  qcitems.itemsTable.Select("[Task Name] = 'Common Soil Boundaries'").Length;
 				if (numErrors > 0 )
 					System.Windows.Forms.MessageBox.Show("Finished finding Common Soil Boundaries!\nFound " + numErrors.ToString() + " error(s).\nOpen the Error Inspector to find them!");
 				else
@@ -220,6 +218,7 @@ namespace EditToolbar
 			{
 				IQueryFilter qfilter = new QueryFilterClass();
 				qfilter.AddField(attrFieldName);
+				qfilter.AddField(((IFeatureClass)currentFeature.Class).ShapeFieldName);
 				
 				if(currentFeature.Fields.get_Field(currentFeature.Fields.FindField(attrFieldName)).Type == esriFieldType.esriFieldTypeString)
 					qfilter.WhereClause = attrFieldName + " = '"+ valueString.Replace("'", "''") + "'";
@@ -256,8 +255,9 @@ namespace EditToolbar
 					}
 
 					// The cursor is released at once because a geodatabase cursor holds resources
-					// until its COM object is freed.
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(currentCursor);
+					// until its COM object is freed; a managed cursor is left to the collector.
+					if (System.Runtime.InteropServices.Marshal.IsComObject(currentCursor))
+						System.Runtime.InteropServices.Marshal.ReleaseComObject(currentCursor);
 				}
 				catch(Exception ex)
 				{

@@ -250,7 +250,8 @@ namespace EditToolbar {
                     dataGrid1.UnSelect(row);
                 }
                 dataGrid1.Select(hti.Row);
-                currentRow = hti.Row;
+                // The grid shows the filtered and sorted view; the items are indexed by table row.
+                currentRow = itemsList.itemsTable.Rows.IndexOf(theView[hti.Row].Row);
             }
         }
 
@@ -715,6 +716,8 @@ namespace EditToolbar {
         }
 
         private void UpdateTaskList() {
+            // The chosen task is chosen again after the list is rebuilt, so its filter stays.
+            object chosen = comboBox1.SelectedItem;
             comboBox1.Items.Clear();
             // The filter handler relies on index 0 being this entry, which clears the filter. Each
             // task name appears once after it, in the order the tasks first occur.
@@ -727,6 +730,9 @@ namespace EditToolbar {
                     comboBox1.Items.Add(s);
                 }
 
+            }
+            if(chosen != null && comboBox1.Items.Contains(chosen)){
+                comboBox1.SelectedItem = chosen;
             }
         }
 

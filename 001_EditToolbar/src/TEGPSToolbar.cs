@@ -275,8 +275,11 @@ namespace EditToolbar {
 				{
 					mxdoc.FocusMap.ClearSelection();
 					IFeatureSelection FeatSel = (IFeatureSelection)mxdoc.SelectedLayer;
-					// A null filter selects every feature of the layer.
-					FeatSel.SelectFeatures(null,esriSelectionResultEnum.esriSelectionResultNew,false);
+					// The area of interest is the extent of the features selected for it.
+					ISpatialFilter aoiFilter = new SpatialFilterClass();
+					aoiFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects;
+					aoiFilter.Geometry = QCErrorList.AOIExtent;
+					FeatSel.SelectFeatures(aoiFilter,esriSelectionResultEnum.esriSelectionResultNew,false);
 				}
 				else if (QCErrorList.AOIMode == QCAOIModes.VisibleExtent)
 				{
@@ -359,9 +362,7 @@ namespace EditToolbar {
 				if (EmptySelection == true)
 					mxdoc.FocusMap.ClearSelection();
 
-				// This counts every row in the error list, including items from other tasks, not
-				// only the ones just added.
-				int NumErrors = QCErrorList.itemsTable.Rows.Count;
+				int NumErrors = QCErrorList.itemsTable.Select("[Task Name] = 'Minimum Size Polygons'").Length;
 				if (NumErrors > 0)
 				{
 					MessageBox.Show("Finished finding Minimum Size Polygons!\nFound " + NumErrors.ToString() + " error(s).\nOpen the Error Inspector to find them!");

@@ -467,7 +467,10 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Property
 
         Public Function Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Search
-            Return New FeatureCursor(Matching(filter).Select(Function(r) CType(New MemoryFeature(Me, r), IFeature)))
+            ' Only the fields the filter asks for are fetched: without the shape field the features come without shape.
+            Dim fields = If(filter Is Nothing, "*", filter.SubFields)
+            Dim withShape = String.IsNullOrWhiteSpace(fields) OrElse fields.Split(","c).Any(Function(f) f.Trim() = "*" OrElse String.Equals(f.Trim(), ShapeFieldName, StringComparison.OrdinalIgnoreCase))
+            Return New FeatureCursor(Matching(filter).Select(Function(r) CType(New MemoryFeature(Me, r, withShape), IFeature)))
         End Function
 
         Public Function [Select](ByVal filter As IQueryFilter, ByVal selType As esriSelectionType, ByVal selOption As esriSelectionOption, ByVal selectionContainer As IWorkspace) As ISelectionSet Implements IFeatureClass.Select
@@ -570,9 +573,10 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private geom As IGeometry
         Private geomRead As Boolean
 
-        Friend Sub New(ByVal fc As MemoryFeatureClass, ByVal row As DataRow)
+        Friend Sub New(ByVal fc As MemoryFeatureClass, ByVal row As DataRow, Optional ByVal withShape As Boolean = True)
             Me.fc = fc
             values = row.ItemArray
+            If Not withShape Then values(1) = DBNull.Value
         End Sub
 
         Public ReadOnly Property OID As Integer Implements IRow.OID

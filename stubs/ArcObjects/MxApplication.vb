@@ -89,6 +89,16 @@ Namespace ArcMapStandIn
                 Bars.Add(bar)
                 Toolbars.Add(bar)
             Next
+            ' The commands of a loaded toolbar are made (and given the application) when it loads.
+            For Each bar In Toolbars
+                CreateCommands(bar)
+            Next
+        End Sub
+
+        Private Shared Sub CreateCommands(bar As CommandItem)
+            For Each item In bar.Items
+                If item.IsBar Then CreateCommands(item) Else item.Command?.GetType()
+            Next
         End Sub
 
         Public Shared Function ProgIdOf(t As Type) As String

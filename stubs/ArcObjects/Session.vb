@@ -36,7 +36,7 @@ Namespace ArcMapStandIn
                 If (AcceptForms OrElse FillForm IsNot Nothing) AndAlso f.Modal AndAlso f.Visible AndAlso f.AcceptButton IsNot Nothing AndAlso Not f.GetType().Name.EndsWith("MessageBoxForm") Then
                     If Echo Then Console.WriteLine("dialog: " & f.Text & " [OK]")
                     If FillForm IsNot Nothing Then FillForm(f)
-                    f.AcceptButton.PerformClick()
+                    If f.DialogResult = DialogResult.None Then f.AcceptButton.PerformClick()
                     Continue For
                 End If
                 If Not f.GetType().Name.EndsWith("MessageBoxForm") OrElse Not f.Visible Then Continue For

@@ -166,7 +166,7 @@ namespace EditToolbar.Tests
 			List<string> log = Log();
 			Assert.Contains("ran esriEditor.ExplodeCommand", log);
 			Assert.Contains("ran esriEditor.AttributionCommand", log);
-			Assert.Equal(5, ((IFeatureLayer)s.FindLayer("soils")).FeatureClass.FeatureCount(null));
+			Assert.Equal(6, ((IFeatureLayer)s.FindLayer("soils")).FeatureClass.FeatureCount(null));
 			// The listener fires once: a second sketch cuts but does not attribute again.
 			s.Run("sketch 480170 4979990 480170 4980110");
 			Assert.DoesNotContain("ran esriEditor.AttributionCommand", Log());
