@@ -40,10 +40,14 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IGeoFeatureLayer
         Inherits IFeatureLayer
         ReadOnly Property DisplayFeatureClass As IFeatureClass
+        Property Renderer As IFeatureRenderer
     End Interface
 
     Public Interface IRasterLayer
         Inherits ILayer
+        ReadOnly Property FilePath As String
+        ReadOnly Property Raster As IRaster
+        Sub CreateFromFilePath(path As String)
     End Interface
 
     Public Interface IIdentify
@@ -68,6 +72,7 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Interface IMap
+        Inherits IBasicMap
         Property Name As String
         ReadOnly Property Layer(index As Integer) As ILayer
         ReadOnly Property LayerCount As Integer
@@ -115,7 +120,7 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Class FeatureLayerClass
-        Implements FeatureLayer, IFeatureSelection
+        Implements FeatureLayer, IFeatureSelection, ILayerExtensions, IFeatureLayerDefinition, ITable
         Private m_class As IFeatureClass
         Private m_selection As New SelectionSet(Nothing)
 
@@ -221,6 +226,33 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub SelectionChanged() Implements IFeatureSelection.SelectionChanged
             MapClass.RaiseSelectionChanged()
         End Sub
+
+        Public Property Renderer As IFeatureRenderer = New SimpleRendererClass() Implements IGeoFeatureLayer.Renderer
+        Public Property DefinitionExpression As String = "" Implements IFeatureLayerDefinition.DefinitionExpression
+        Private ReadOnly m_extensions As New List(Of Object)
+        Public ReadOnly Property ExtensionCount As Integer Implements ILayerExtensions.ExtensionCount
+            Get
+                Return m_extensions.Count
+            End Get
+        End Property
+        Public ReadOnly Property Extension(index As Integer) As Object Implements ILayerExtensions.Extension
+            Get
+                Return m_extensions(index)
+            End Get
+        End Property
+        Public Sub AddExtension(extension As Object) Implements ILayerExtensions.AddExtension
+            m_extensions.Add(extension)
+        End Sub
+
+        ' The layer as a table: its feature class's fields.
+        Public ReadOnly Property Fields As IFields Implements IClass.Fields
+            Get
+                Return m_class.Fields
+            End Get
+        End Property
+        Public Function FindField(name As String) As Integer Implements IClass.FindField
+            Return m_class.FindField(name)
+        End Function
     End Class
 
     ' The map and its view: layers, selection, and a visible extent on an 800 by 600 pixel display.

@@ -20,6 +20,7 @@ Namespace ESRI.ArcGIS.DataSourcesFile
 
         ''' <summary>The workspace over the folder; the same object each time for the same folder.</summary>
         Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
+            fileName = fileName.Replace("\"c, "/"c)
             If Not Directory.Exists(fileName) Then Throw New COMException("The folder " & fileName & " does not exist.")
             Dim key = MemoryWorkspace.PathKey(fileName)
             Dim ws As ShapefileWorkspace = Nothing

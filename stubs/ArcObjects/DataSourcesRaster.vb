@@ -17,12 +17,13 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         Implements RasterWorkspaceFactory
 
         Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
+            fileName = fileName.Replace("\"c, "/"c)
             If Not Directory.Exists(fileName) Then Throw New COMException("The folder " & fileName & " does not exist.")
             Return New RasterWorkspace(fileName)
         End Function
 
         Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Return Directory.Exists(fileName)
+            Return Directory.Exists(fileName.Replace("\"c, "/"c))
         End Function
     End Class
 

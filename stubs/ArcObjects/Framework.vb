@@ -34,6 +34,7 @@ Namespace ESRI.ArcGIS.Framework
         Sub OpenDocument(Optional path As String = "")
         Sub SaveDocument(Optional saveAsPath As String = "")
         Sub Shutdown()
+        Sub RefreshWindow()
     End Interface
 
     Public Interface IDocument

@@ -45,6 +45,7 @@ Namespace ArcMapStandIn
                 If IO.File.Exists(partFile) Then loaded.Add(Assembly.LoadFrom(partFile))
             Next
             AddInClasses.Load(loaded)
+            app.Extensions.Add(New ESRI.ArcGIS.EditorExt.ArcPadExtension())
             For Each f In files
                 app.Doc.AddFile(f)
             Next
@@ -201,9 +202,10 @@ Namespace ArcMapStandIn
         End Function
 
         Public Function FindExtensionByCLSID(extensionCLSID As UID) As Object Implements IApplication.FindExtensionByCLSID
-            Dim t = AddInClasses.Find(CStr(extensionCLSID.Value))
+            Dim id = CStr(extensionCLSID.Value)
+            Dim t = AddInClasses.Find(id)
             For Each e In Extensions
-                If e.GetType() Is t Then Return e
+                If e.GetType() Is t OrElse String.Equals(ProgIdOf(e.GetType()), id, StringComparison.OrdinalIgnoreCase) Then Return e
             Next
             Return Nothing
         End Function
@@ -244,6 +246,9 @@ Namespace ArcMapStandIn
             m_windows(id) = w
             Return w
         End Function
+
+        Public Sub RefreshWindow() Implements IApplication.RefreshWindow
+        End Sub
     End Class
 
     Public Class ItemDefinition
@@ -289,7 +294,7 @@ Namespace ArcMapStandIn
     End Class
 
     Public Class MxDocument
-        Implements IDocument, IMxDocument, IDocumentEvents_Event
+        Implements IDocument, IMxDocument, IDocumentEvents_Event, IContentsView
         Private ReadOnly m_app As MxApplication
         Public ReadOnly Map As New MapClass()
         Public Selected As Object
@@ -312,7 +317,8 @@ Namespace ArcMapStandIn
             RaiseEvent NewDocument()
         End Sub
 
-        ' A shapefile becomes a feature layer named after the file.
+        ' A shapefile becomes a feature layer named after the file; a raster file (.asc, .tif, .img, .sid) or a
+        ' GRID folder becomes a raster layer named after the file.
         Public Sub AddFile(file As String)
             Dim full = Path.GetFullPath(file)
             Dim name = Path.GetFileNameWithoutExtension(full)
@@ -322,6 +328,10 @@ Namespace ArcMapStandIn
                 layer.FeatureClass = ws.OpenFeatureClass(name)
                 layer.Name = name
                 Map.AddLayer(layer)
+            ElseIf Directory.Exists(full) OrElse {".asc", ".tif", ".img", ".sid"}.Contains(Path.GetExtension(full).ToLowerInvariant()) Then
+                Dim raster As New RasterLayerClass()
+                raster.CreateFromFilePath(full)
+                Map.AddLayer(raster)
             Else
                 Throw New ArgumentException("Not a layer file: " & file)
             End If
@@ -352,9 +362,16 @@ Namespace ArcMapStandIn
                 Return TryCast(Selected, ILayer)
             End Get
         End Property
-        Public ReadOnly Property SelectedItem As Object Implements IMxDocument.SelectedItem
+        Public ReadOnly Property SelectedItem As Object Implements IMxDocument.SelectedItem, IContentsView.SelectedItem
             Get
                 Return Selected
+            End Get
+        End Property
+
+        ' The table of contents is the document's only contents view.
+        Public ReadOnly Property ContentsView(index As Integer) As IContentsView Implements IMxDocument.ContentsView
+            Get
+                Return Me
             End Get
         End Property
     End Class

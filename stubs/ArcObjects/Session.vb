@@ -167,6 +167,10 @@ Namespace ArcMapStandIn
                     Next
                 Case "quit"
                     App.Shutdown()
+                Case "scene"
+                    out.Append(SceneCommands.Run(w))
+                Case "form"
+                    out.Append(FormCommands.Run(w))
                 Case Else
                     out.AppendLine("unknown command " & w(0))
             End Select
