@@ -19,9 +19,7 @@ Imports ESRI.ArcGIS.Display
 
 
 
-<Guid("898F48FA-43E7-47E3-A71D-982D1E2041C9")> _
 <ComClass(btnSxSet3DProps.ClassId, btnSxSet3DProps.InterfaceId, btnSxSet3DProps.EventsId)> _
-<ClassInterface(ClassInterfaceType.None)> _
 Public Class btnSxSet3DProps
     Inherits BaseCommand
 

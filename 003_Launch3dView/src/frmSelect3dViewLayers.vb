@@ -110,10 +110,9 @@ Public Class frmSelect3dViewLayers
                 End If
             Next J
         Loop
-        ' pMxDoc is set only on the first call and is taken from pApplication, which is the
-        ' last application enumerated above.
+        ' pMxDoc is set only on the first call and is taken from the ArcMap found above.
         If pMxDoc Is Nothing Then
-            pMxDoc = CType(pApplication.Document, IMxDocument)
+            pMxDoc = CType(gl_pMxApp.Document, IMxDocument)
         End If
 
     End Sub
@@ -189,9 +188,8 @@ Public Class frmSelect3dViewLayers
             MsgBox("Please select a layer before clicking the remove button", MsgBoxStyle.Critical, "3D Analysis Remove Function")
         End If
 
-        ' View 3D Data is left enabled after a remove only while at most one layer remains
-        ' selected.
-        If lsbSelected.Items.Count > 1 Then
+        ' View 3D Data is left enabled after a remove while any layer remains selected.
+        If lsbSelected.Items.Count = 0 Then
             btnStart3D.Enabled = False
         End If
 
@@ -280,6 +278,14 @@ Public Class frmSelect3dViewLayers
         Return pStr
     End Function
 
+    ''' <summary>
+    ''' Keeps the scene document's events; when that document closes, the temp folder is removed.
+    ''' </summary>
+    Private Sub SetUpDocumentEvent(ByVal pDoc As IDocument)
+        m_docEvents = CType(pDoc, ISxDocumentEvents_Event)
+        AddHandler m_docEvents.CloseDocument, AddressOf DeleteTemp3DFiles
+    End Sub
+
     Public Sub DeleteTemp3DFiles()
         Dim launch3dZDirectory As String = "C:\temp\Launch3DView"
         Try
@@ -298,20 +304,17 @@ Public Class frmSelect3dViewLayers
             Dim newTempDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(launch3DDirectory)
             Dim newLaunch3DDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(launch3DZDirectory)
 
-            ' When C:/temp is missing only that folder is created here; Launch3DView is
-            ' created only when C:/temp already exists.
             If Not newTempDirectory.Exists Then
                 newTempDirectory.Create()
+            End If
+            If Not newLaunch3DDirectory.Exists Then
+                newLaunch3DDirectory.Create()
             Else
-                If Not newLaunch3DDirectory.Exists Then
-                    newLaunch3DDirectory.Create()
-                Else
-                    ' An existing Launch3DView folder is emptied by deleting and recreating
-                    ' it, so each run starts clean. A locked file makes the delete fail and
-                    ' shows the message below.
-                    newLaunch3DDirectory.Delete(True)
-                    newLaunch3DDirectory.Create()
-                End If
+                ' An existing Launch3DView folder is emptied by deleting and recreating
+                ' it, so each run starts clean. A locked file makes the delete fail and
+                ' shows the message below.
+                newLaunch3DDirectory.Delete(True)
+                newLaunch3DDirectory.Create()
             End If
         Catch ex As Exception
             MsgBox("Unable to clear the 'C:\temp\Launch3DView\' directory. There is a lock on one or more files in this directory. Please clear this directory before using the 3D Tool.", , )
@@ -581,7 +584,7 @@ Public Class frmSelect3dViewLayers
             pArcPadUID.Value = "editorExt.ArcPadExtension"
             'pArcPad is reassigned as an IArcPadExtension 
             Dim pArcPad As IArcPadExtension
-            pArcPad = CType(pApplication.FindExtensionByCLSID(pArcPadUID), IArcPadExtension)
+            pArcPad = CType(gl_pMxApp.FindExtensionByCLSID(pArcPadUID), IArcPadExtension)
 
             Dim strDefaultMessage As String = ""
             'IArcPadDataTransfer interface is an attribute of pArcPad extension
