@@ -1,0 +1,121 @@
+Imports ArcMapStandIn
+Imports ESRI.ArcGIS.Analyst3D
+Imports ESRI.ArcGIS.ArcScene
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Geodatabase
+Imports NetTopologySuite.IO.Esri
+
+Public Class Launch3dViewTests
+
+    <Fact>
+    Public Sub View3DDataStartsArcSceneWithTheChosenLayersCutToTheView()
+        Dim s = Start(MakeData())
+        s.Run("zoom 0 0 30 30")
+        CType(s.FindLayer("wells"), IFeatureLayerDefinition).DefinitionExpression = "DEPTH > 1"
+        Launch(s, "wells", "dem.tif")
+
+        Dim sc = Scene()
+        Assert.Equal("Layers", sc.Name)
+        Assert.Equal({"wells", "dem.tif"}, Names(sc))
+        Assert.NotSame(CType(s.FindLayer("wells"), IGeoFeatureLayer).Renderer, CType(sc.Layer(0), IGeoFeatureLayer).Renderer)
+        Assert.IsType(Of SimpleRendererClass)(CType(sc.Layer(0), IGeoFeatureLayer).Renderer)
+        ' Only the wells in the view that pass the layer's definition query are exported (S3: C:/temp was missing).
+        Assert.Equal({"W2", "W3"}, Shapefile.ReadAllFeatures(TempFolder & "/wells.shp").Select(Function(f) CStr(f.Attributes("NAME"))))
+        Assert.Equal(TempFolder & "/dem.tif", CType(sc.Layer(1), IRasterLayer).FilePath)
+        Assert.True(File.Exists(TempFolder & "/dem.tif"))
+        Assert.Empty(DialogWatcher.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub ASecondLaunchReadsTheArcMapDocumentAndClosingTheSceneRemovesTheTempFolder()
+        Dim s = Start(MakeData())
+        Launch(s, "wells")
+        Dim first = SceneCommands.Current()
+        Launch(s, "soils")
+        Assert.NotSame(first, SceneCommands.Current())
+        Assert.Equal({"soils"}, Names(Scene()))
+        Assert.True(File.Exists(TempFolder & "/soils.shp"))
+        s.Run("scene close")
+        Assert.False(Directory.Exists(TempFolder))
+        Assert.Same(first, SceneCommands.Current())
+        Assert.Empty(DialogWatcher.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub AddRemoveAndCancelKeepView3DDataEnabledOnlyWhileLayersAreChosen()
+        Dim s = Start(MakeData())
+        s.Run("click Launch3dView.btnLaunch3dDataView")
+        s.Run("form btnAdd")
+        Assert.Equal({"Please select a layer before clicking the add button"}, DialogWatcher.Messages)
+        s.Run("form lsbTOCLayers wells")
+        s.Run("form lsbTOCLayers soils")
+        s.Run("form lsbTOCLayers dem.tif")
+        s.Run("form btnAdd")
+        s.Run("form lsbSelected wells")
+        s.Run("form btnRemove")
+        Assert.True(Control("btnStart3D").Enabled)
+        s.Run("form lsbSelected soils")
+        s.Run("form btnRemove")
+        s.Run("form lsbSelected dem.tif")
+        s.Run("form btnRemove")
+        Assert.False(Control("btnStart3D").Enabled)
+        Assert.False(Control("btnRemove").Enabled)
+        s.Run("form btnCancel")
+        Assert.Equal("no control btnCancel" & vbLf, s.Run("form btnCancel"))
+        Assert.Null(SceneCommands.Current())
+    End Sub
+
+    <Fact>
+    Public Sub RastersGoToTheBottomWithGridHiddenAndOtherFormatsRefused()
+        Dim files = MakeData()
+        Directory.CreateDirectory("elev")
+        File.WriteAllText("elev/hdr.adf", "grid")
+        File.WriteAllText("ortho.sid", "msid")
+        File.WriteAllText("dem.asc", "ncols 1 nrows 1 xllcorner 0 yllcorner 0 cellsize 10 7")
+        Dim s = Start(files(1), Path.GetFullPath("elev"), Path.GetFullPath("ortho.sid"), Path.GetFullPath("dem.asc"))
+        Launch(s, "dem.asc", "ortho.sid", "elev", "wells")
+
+        Assert.Equal({"wells", "elev", "ortho.sid.sid"}, Names(Scene()))
+        Assert.False(Scene().Layer(1).Visible)
+        Assert.True(Scene().Layer(2).Visible)
+        Assert.True(File.Exists(TempFolder & "/elev/hdr.adf"))
+        Assert.Equal({"Please use ESRI GRID, TIFF, IMAGINE or MrSID raster formats"}, DialogWatcher.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub Set3DPropertiesDrapesTheSceneOnTheSelectedRasterAndZoomsToTheSelection()
+        Dim s = Start(MakeData())
+        s.Run("zoom 0 0 30 30")
+        Launch(s, "wells", "soils", "dem.tif")
+        s.Run("scene toc wells dem.tif")
+        s.Run("scene click Launch3dView.btnSxSet3DProps")
+
+        Dim sc = Scene()
+        Assert.Equal({"soils", "wells", "dem.tif"}, Names(sc))
+        For Each l In sc.LayerList
+            Dim p = CType(CType(l, ILayerExtensions).Extension(0), I3DProperties)
+            Assert.Equal(esriBaseOption.esriBaseSurface, p.BaseOption)
+            Assert.Equal(TempFolder & "/dem.tif", CType(CType(p.BaseSurface, IRasterSurface).RasterBand, FileRasterBand).Raster.FilePath)
+            Assert.Equal(If(TypeOf l Is IRasterLayer, 10, 0), CInt(p.DepthPriorityValue))
+        Next
+        Assert.Equal({5.0, 5.0, 25.0, 25.0}, {sc.CameraBox.XMin, sc.CameraBox.YMin, sc.CameraBox.XMax, sc.CameraBox.YMax})
+        Assert.Empty(DialogWatcher.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub SetVerticalExaggerationSetsTheFactorEnteredAndRefusesOtherText()
+        Dim s = Start(MakeData())
+        Launch(s, "wells")
+        s.Run("scene click Launch3dView.btnSetXF")
+        Assert.Equal("1", Control("txtFactor").Text)
+        s.Run("form txtFactor abc")
+        s.Run("form btnOK")
+        Assert.Equal(1.0, Scene().ExaggerationFactor)
+        Assert.Equal({"Please enter a number greater than 0 for the vertical exaggeration"}, DialogWatcher.Messages)
+        s.Run("form txtFactor 3")
+        s.Run("form btnOK")
+        Assert.Equal(3.0, Scene().ExaggerationFactor)
+        Assert.Equal("no control btnOK" & vbLf, s.Run("form btnOK"))
+    End Sub
+
+End Class
