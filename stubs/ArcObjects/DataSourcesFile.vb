@@ -18,7 +18,8 @@ Namespace ESRI.ArcGIS.DataSourcesFile
 
         Private Shared ReadOnly opened As New Dictionary(Of String, ShapefileWorkspace)(StringComparer.OrdinalIgnoreCase)
 
-        ''' <summary>The workspace over the folder; the same object each time for the same folder.</summary>
+        ''' <summary>The workspace over the folder; the same object each time for the same folder. A Windows path
+        ''' ("C:\temp\x") is read with forward slashes.</summary>
         Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
             fileName = fileName.Replace("\"c, "/"c)
             If Not Directory.Exists(fileName) Then Throw New COMException("The folder " & fileName & " does not exist.")

@@ -1,6 +1,6 @@
 ' Stand-in for the ArcObjects libraries and the ArcMap/ArcScene hosts, written from this project's calls.
 ' Raster workspaces are folders of raster files (see FileRaster); the geometry processor's clip keeps the
-' extent on the raster.
+' extent on the raster. A Windows path ("C:\temp\x") is read with forward slashes.
 Imports System.IO
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry

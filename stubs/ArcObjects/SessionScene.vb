@@ -80,6 +80,7 @@ Namespace ArcMapStandIn
                     out.AppendLine("form """ & f.Text & """")
                     Describe(f, out)
                 Next
+                If out.Length = 0 Then out.AppendLine("no form is open")
                 Return out.ToString()
             End If
             Dim c = OpenForms().AsEnumerable().Reverse().Select(Function(f) f.Controls.Find(w(1), True).FirstOrDefault()).FirstOrDefault(Function(x) x IsNot Nothing)
