@@ -1,6 +1,6 @@
 ' Stand-in for the ArcObjects libraries and the ArcMap/ArcScene hosts, written from this project's calls.
 ' Raster workspaces are folders of raster files (see FileRaster); the geometry processor's clip keeps the
-' extent on the raster.
+' extent on the raster. A Windows path ("C:\temp\x") is read with forward slashes.
 Imports System.IO
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
@@ -17,12 +17,13 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         Implements RasterWorkspaceFactory
 
         Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
+            fileName = fileName.Replace("\"c, "/"c)
             If Not Directory.Exists(fileName) Then Throw New COMException("The folder " & fileName & " does not exist.")
             Return New RasterWorkspace(fileName)
         End Function
 
         Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Return Directory.Exists(fileName)
+            Return Directory.Exists(fileName.Replace("\"c, "/"c))
         End Function
     End Class
 

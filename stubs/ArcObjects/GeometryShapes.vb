@@ -546,10 +546,13 @@ Namespace ESRI.ArcGIS.Geometry
         Inherits MultipartGeometry
         Implements ICurve
 
-        ''' <summary>Through NetTopologySuite: the 2-D length, for a polygon its perimeter.</summary>
+        ''' <summary>Through NetTopologySuite: the 2-D length, for a polygon its perimeter; a Z-aware polyline
+        ''' measures along its heights too.</summary>
         Public ReadOnly Property Length As Double Implements ICurve.Length
             Get
-                Return ToNtsGeometry().Length
+                If Not (ZAware AndAlso TypeOf Me Is IPolyline) Then Return ToNtsGeometry().Length
+                Return Parts.Sum(Function(p) Enumerable.Range(1, Math.Max(0, p.Count - 1)).Sum(
+                    Function(i) Math.Sqrt((p(i).X - p(i - 1).X) ^ 2 + (p(i).Y - p(i - 1).Y) ^ 2 + (p(i).Z - p(i - 1).Z) ^ 2)))
             End Get
         End Property
 

@@ -206,13 +206,20 @@ namespace EditToolbar.Tests
 		}
 
 		[Fact]
-		public void SlopeToolNeedsARasterLayerSelected()
+		public void SlopeToolGivesTheFlatAndTheSurfaceLengthOfTheLineOverTheSelectedRaster()
 		{
-			Session s = StartWithSoils();
+			Host.NewHome();
+			string dem = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Host.Soils()), "dem.asc");
+			System.IO.File.WriteAllText(dem, "ncols 3\nnrows 3\nxllcorner 480000\nyllcorner 4980000\ncellsize 100\nNODATA_value -9999\n30 40 50\n20 30 40\n10 20 30\n");
+			Session s = Host.Start(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(dem), "soils.shp"), dem);
 			s.Run("tool EditToolbar.SlopeTool");
 			s.Run("toc soils");
 			s.Run("down 480050 4980050");
 			Assert.Contains(DialogWatcher.Messages, m => m.Contains("Raster Layer (DEM) selected"));
+			s.Run("toc dem.asc");
+			s.Run("track 480050 4980050 480250 4980050");
+			s.Run("down 480050 4980050");
+			Assert.Equal("200 2d - 3d " + Math.Sqrt(200 * 200 + 20 * 20), DialogWatcher.Messages.Last());
 		}
 	}
 }
