@@ -87,10 +87,10 @@ Public Class CommonL
         items = dw.UserData
 
         ' Set the symbol search area of interest
-        If items.AOIMode = EditToolbar.QCAOIModes.qcaoiFULLEXTENT Then
-            pExtentPolygon = CreateAPolygonFromExtent(pMxDocument.ActiveView.FullExtent)
-        ElseIf items.AOIMode = EditToolbar.QCAOIModes.qcaoiCURRENTEXTENT Then
-            pExtentPolygon = CreateAPolygonFromExtent(pMxDocument.ActiveView.Extent)
+        If items.AOIMode = EditToolbar.QCAOIModes.FullExtent Then
+            pExtentPolygon = Illegal.CreateAPolygonFromExtent(pMxDocument.ActiveView.FullExtent)
+        ElseIf items.AOIMode = EditToolbar.QCAOIModes.VisibleExtent Then
+            pExtentPolygon = Illegal.CreateAPolygonFromExtent(pMxDocument.ActiveView.Extent)
         End If
 
     End Sub
@@ -327,7 +327,7 @@ Public Class CommonL
 
         ' In select mode the search area is the combined extent of the selected features in both
         ' layers. Both layers need a selection, or the search stops before either grid changes.
-        If items.AOIMode = EditToolbar.QCAOIModes.qcaoiSELECT Then
+        If items.AOIMode = EditToolbar.QCAOIModes.SelectedFeatures Then
             ' Get the renge from the selected set
             pSelLayer1 = pFLayer1
             pSelLayer2 = pFLayer2
@@ -361,7 +361,7 @@ Public Class CommonL
                 End If
                 pFeature = pFeatureCursorS2.NextFeature
             End While
-            pPolyIn = CreateAPolygonFromExtent(pExtent)
+            pPolyIn = Illegal.CreateAPolygonFromExtent(pExtent)
 
         Else
             pPolyIn = pExtentPolygon
@@ -369,13 +369,13 @@ Public Class CommonL
 
         pTO = pPolyIn
 
-        pLongClip = CreateAPolygonFromExtent(pFLayer1.AreaOfInterest)
+        pLongClip = Illegal.CreateAPolygonFromExtent(pFLayer1.AreaOfInterest)
         ' pTO still refers to the original search polygon, so both layer areas are cut from that
         ' polygon and not from each other. pPolyIn2 becomes the layer-1 search area and pPolyIn
         ' the layer-2 search area.
         pPolyIn2 = pTO.Intersect(pLongClip, esriGeometryDimension.esriGeometry2Dimension)
 
-        pLongClip = CreateAPolygonFromExtent(pFLayer2.AreaOfInterest)
+        pLongClip = Illegal.CreateAPolygonFromExtent(pFLayer2.AreaOfInterest)
         pPolyIn = pTO.Intersect(pLongClip, esriGeometryDimension.esriGeometry2Dimension)
 
         ' This will create a list of features and their symbols in layer 2 that are within the search area

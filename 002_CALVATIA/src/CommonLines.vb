@@ -15,8 +15,6 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geometry
 
 <ComClass(CommonLines.ClassId, CommonLines.InterfaceId, CommonLines.EventsId)> _
-<Guid("5C25B211-653A-4313-9BC2-49E6330A3931")> _
-<ClassInterface(ClassInterfaceType.None)> _
 Public Class CommonLines
     Inherits BaseCommand
 

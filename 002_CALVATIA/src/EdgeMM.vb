@@ -56,12 +56,12 @@ Public Class EdgeMM
         ' there.
         items = dockwin.UserData
 
-        ' Extent mode searches the full map extent, and Screen mode only the visible extent.
-        ' Intersecting mode builds its area from the layer selections at search time.
-        If items.AOIMode = EditToolbar.QCAOIModes.Extent Then
-            pExtentPolygon = CreateAPolygonFromExtent(pMxDocument.ActiveView.FullExtent)
-        ElseIf items.AOIMode = EditToolbar.QCAOIModes.Screen Then
-            pExtentPolygon = CreateAPolygonFromExtent(pMxDocument.ActiveView.Extent)
+        ' Full-extent mode searches the full map extent, and visible-extent mode only the visible
+        ' extent. Selected-features mode builds its area from the layer selections at search time.
+        If items.AOIMode = EditToolbar.QCAOIModes.FullExtent Then
+            pExtentPolygon = Illegal.CreateAPolygonFromExtent(pMxDocument.ActiveView.FullExtent)
+        ElseIf items.AOIMode = EditToolbar.QCAOIModes.VisibleExtent Then
+            pExtentPolygon = Illegal.CreateAPolygonFromExtent(pMxDocument.ActiveView.Extent)
         End If
 
     End Sub
@@ -192,7 +192,7 @@ Public Class EdgeMM
         Dim sMapunit2 As String
         sMapunit2 = ""
 
-        If items.AOIMode = EditToolbar.QCAOIModes.Intersecting Then  'intersecting mode
+        If items.AOIMode = EditToolbar.QCAOIModes.SelectedFeatures Then  'intersecting mode
             Dim pSelect1 As IFeatureSelection
             Dim pSelect2 As IFeatureSelection
             Dim pSelectSet1 As ISelectionSet
@@ -233,7 +233,7 @@ Public Class EdgeMM
                 pFeat = pFCursor2.NextFeature
             Loop
 
-            pGeom = CreateAPolygonFromExtent(pEnv)
+            pGeom = Illegal.CreateAPolygonFromExtent(pEnv)
         Else
             pGeom = pExtentPolygon
         End If
@@ -243,10 +243,10 @@ Public Class EdgeMM
         'Intersect that polygon with the area of interest of the current layer.
         'This effectively calculates the portion of the polygon we need to select from layer 2.
         'Note:  It is much more efficient to do this before doing the select as opposed to counting on the internal spatial index.
-        pGeom = CreateAPolygonFromExtent(pFLayer1.AreaOfInterest)
+        pGeom = Illegal.CreateAPolygonFromExtent(pFLayer1.AreaOfInterest)
         pPoly = pTO.Intersect(pGeom, esriGeometryDimension.esriGeometry2Dimension)
 
-        pGeom2 = CreateAPolygonFromExtent(pFLayer2.AreaOfInterest)
+        pGeom2 = Illegal.CreateAPolygonFromExtent(pFLayer2.AreaOfInterest)
         pPoly2 = pTO.Intersect(pGeom2, esriGeometryDimension.esriGeometry2Dimension)
 
         'Build a list of features from layer 2.

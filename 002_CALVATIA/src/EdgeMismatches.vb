@@ -15,8 +15,6 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geometry
 
 <ComClass(EdgeMismatches.ClassId, EdgeMismatches.InterfaceId, EdgeMismatches.EventsId)> _
-<Guid("63F4A0F5-A978-4278-9A83-D054E0D75419")> _
-<ClassInterface(ClassInterfaceType.None)> _
 Public Class EdgeMismatches
    Inherits BaseCommand
 

@@ -40,9 +40,9 @@ Public Class Illegal
 
         ' In any other AOI mode the filter geometry keeps whatever it had before. Selection mode
         ' reads from the layer selection, but AccumlateSymbols still searches with this filter.
-        If items.AOIMode = QCAOIModes.AOI_FullExtent Then
+        If items.AOIMode = QCAOIModes.FullExtent Then
             pExtentFilter.Geometry = pMxDocument.ActiveView.FullExtent
-        ElseIf items.AOIMode = QCAOIModes.AOI_CurrentExtent Then
+        ElseIf items.AOIMode = QCAOIModes.VisibleExtent Then
             pExtentFilter.Geometry = pMxDocument.ActiveView.Extent
         End If
         pExtentFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
@@ -64,7 +64,7 @@ Public Class Illegal
         Dim sName As String
 
         'Get an array of all layers in map
-        Call BuildFeatureLayerList(pM, aLayers, iNumLayers)
+        Call CommonL.BuildFeatureLayerList(pM, aLayers, iNumLayers)
 
         'Loop thru each layer
         For i = 0 To iNumLayers - 1
@@ -181,7 +181,7 @@ cont:
                     'Layer must contain MUSYM/OBJECTID/FID
                 Else
                     'Get the features based upon the specifed area of interest
-                    If items.AOIMode = QCAOIModes.AOI_Selected Then
+                    If items.AOIMode = QCAOIModes.SelectedFeatures Then
                         Dim pFeatureSelection As IFeatureSelection = pFCLayer
                         Dim pSelectionSet As ISelectionSet = pFeatureSelection.SelectionSet
                         pSelectionSet.Search(Nothing, False, pLayerFeatureCursor)
@@ -248,7 +248,7 @@ cont:
                     GoTo NextFeatureLayer    'Exclude this map unit domain itself from resulting polygons    
                     'Layer must contain MUSYM/OBJECTID/FID
                 Else
-                    If items.AOIMode = QCAOIModes.AOI_Selected Then
+                    If items.AOIMode = QCAOIModes.SelectedFeatures Then
                         Dim pFeatureSelection As IFeatureSelection = pFCLayer
                         Dim pSelectionSet As ISelectionSet = pFeatureSelection.SelectionSet
                         pSelectionSet.Search(Nothing, False, pLayerFeatureCursor)

@@ -15,7 +15,7 @@ Imports ESRI.ArcGIS.SystemUI
 ''' <summary>
 ''' The COM attributes and the GUIDs below register this toolbar with ArcMap.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None), ComClass(QaQc.ClassId, QaQc.InterfaceId, QaQc.EventsId)> _
+<ComClass(QaQc.ClassId, QaQc.InterfaceId, QaQc.EventsId)> _
 Public Class QaQc
 
 

@@ -10,7 +10,7 @@ Imports System.Drawing
 Imports ESRI.ArcGIS.ArcMapUI
 
 
-<ClassInterface(ClassInterfaceType.None), ComClass(SetExtent.ClassId, SetExtent.InterfaceId, SetExtent.EventsId)> _
+<ComClass(SetExtent.ClassId, SetExtent.InterfaceId, SetExtent.EventsId)> _
 Public Class SetExtent
     Inherits BaseCommand
 

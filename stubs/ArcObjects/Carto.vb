@@ -81,6 +81,7 @@ Namespace ESRI.ArcGIS.Carto
         Sub SelectFeature(layer As ILayer, feature As IFeature)
         Property MapScale As Double
         Property SpatialReference As ISpatialReference
+        ReadOnly Property MapUnits As esriUnits
     End Interface
 
     Public Interface IActiveView
@@ -408,6 +409,19 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope) Implements IActiveView.PartialRefresh
         End Sub
+
+        ' Degrees for a geographic coordinate system; metres or feet as the projected one's linear unit says.
+        Public ReadOnly Property MapUnits As esriUnits Implements IMap.MapUnits
+            Get
+                If TypeOf SpatialReference Is IGeographicCoordinateSystem Then Return esriUnits.esriDecimalDegrees
+                Dim p = TryCast(SpatialReference, ProjectedCoordinateSystemClass)
+                If p Is Nothing OrElse p.Cs Is Nothing Then Return esriUnits.esriUnknownUnits
+                Dim m = CType(p.Cs, ProjNet.CoordinateSystems.ProjectedCoordinateSystem).LinearUnit.MetersPerUnit
+                If Math.Abs(m - 1) < 0.000001 Then Return esriUnits.esriMeters
+                If Math.Abs(m - 0.3048) < 0.00001 Then Return esriUnits.esriFeet
+                Return esriUnits.esriUnknownUnits
+            End Get
+        End Property
     End Class
 
 End Namespace
