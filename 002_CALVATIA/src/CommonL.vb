@@ -67,7 +67,9 @@ Public Class CommonL
 
     Private Sub CommonL_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Set the form to stay on top of arcmap
-        Windows.Forms.Form.ActiveForm.TopMost = True
+        If Windows.Forms.Form.ActiveForm IsNot Nothing Then
+            Windows.Forms.Form.ActiveForm.TopMost = True
+        End If
 
         pMap = pMxDocument.FocusMap
         BuildDomainList(pMap)
@@ -278,7 +280,8 @@ Public Class CommonL
             iTableSize = pDataTable.Rows.Count
 
             dgPolygons.DataSource = pDataSet
-            dgPolygons.Expand(-1)
+            ' The data set holds one table, so its one parent row is all there is to expand (Expand(-1) throws on Mono).
+            dgPolygons.Expand(0)
             dgPolygons.NavigateTo(0, pDataTable.TableName)
             dgPolygons.ParentRowsVisible = False
         Else
@@ -423,7 +426,7 @@ Public Class CommonL
             sSym2 = ""
             While Not pFeature1 Is Nothing
 
-                sSym1 = pFeature1.Value(iL1_SearchKeyFld)
+                sSym1 = Convert.ToString(pFeature1.Value(iL1_SearchKeyFld))
                 iFidA = pFeature1.Value(iL1_OIDfld)
 
                 ' Only the first layer-2 feature that passes is reported, so each layer-1 feature
@@ -515,7 +518,8 @@ Public Class CommonL
                 pDataSetF.Tables.Add(pSymbolTable)
 
                 dgSymbolMap.DataSource = pDataSetF
-                dgSymbolMap.Expand(-1)
+                ' The data set holds one table, so its one parent row is all there is to expand (Expand(-1) throws on Mono).
+                dgSymbolMap.Expand(0)
                 dgSymbolMap.NavigateTo(0, pSymbolTable.TableName)
                 dgSymbolMap.ParentRowsVisible = False
             Else
@@ -572,7 +576,7 @@ Public Class CommonL
 
                 If Not VeryLongShape(pFeature.Shape) Then
                     pFeatureList(iFeatureListCnt) = pFeature.Shape
-                    sFeatureSym(iFeatureListCnt) = pFeature.Value(iSearchKeyFld)
+                    sFeatureSym(iFeatureListCnt) = Convert.ToString(pFeature.Value(iSearchKeyFld))
                     iFeatureFid(iFeatureListCnt) = pFeature.Value(iOBJECTID)
                     iFeatureListCnt = iFeatureListCnt + 1
                 End If
@@ -708,18 +712,6 @@ Public Class CommonL
                     ' We are in the right place already
                     pSymbolTable.Rows(idx).Item(2) = pSymbolTable.Rows(idx).Item(2) + 1
                     Exit Sub
-                ElseIf sSym1 = pSymbolTable.Rows(idx).Item(1) Then
-                    ' We have this one going the other way already
-                    Exit Sub
-                ElseIf sSym1 = sSym2 Then
-                    ' We have to insert it because it is not here
-                    r = pSymbolTable.NewRow
-                    r.Item(0) = sSym1
-                    r.Item(1) = sSym2
-                    r.Item(2) = 1
-                    pSymbolTable.Rows.InsertAt(r, idx)
-                    pSymbolTable.Rows.RemoveAt(idx + 1)
-                    Exit Sub
                 ElseIf sSym2 < pSymbolTable.Rows(idx).Item(1) Then
                     r = pSymbolTable.NewRow
                     r.Item(0) = sSym1
@@ -737,12 +729,6 @@ Public Class CommonL
                     r.Item(2) = 1
                     pSymbolTable.Rows.InsertAt(r, idx)
                     Exit Sub
-
-                ElseIf sSym2 = pSymbolTable.Rows(idx).Item(1) Then
-                    If sSym2 = pSymbolTable.Rows(idx).Item(0) Then
-                        ' We have this one going the other way already
-                        Exit Sub
-                    End If
                 End If
             End If
 
@@ -1126,27 +1112,26 @@ Public Class CommonL
     End Sub
 
     ''' <summary>
-    ''' Each bound passes through Integer, so it is rounded to a whole map unit (100.6 becomes 101).
-    ''' Values outside the Integer range raise OverflowException.
+    ''' The smallest envelope holding both extents, with the bounds kept exactly.
     ''' </summary>
     Public Shared Function CombinedExtent(ByVal pExtent1 As IEnvelope, ByVal pExtent2 As IEnvelope) As IEnvelope
         ' There are other ways to combine extents but this is the one that preserves the common edge
         Dim pEnv As IEnvelope
 
         pEnv = New Envelope()
-        Dim iXMax As Integer = pExtent1.XMax
+        Dim iXMax As Double = pExtent1.XMax
         If pExtent2.XMax > iXMax Then
             iXMax = pExtent2.XMax
         End If
-        Dim iXMin As Integer = pExtent1.XMin
+        Dim iXMin As Double = pExtent1.XMin
         If pExtent2.XMin < iXMin Then
             iXMin = pExtent2.XMin
         End If
-        Dim iYMax As Integer = pExtent1.YMax
+        Dim iYMax As Double = pExtent1.YMax
         If pExtent2.YMax > iYMax Then
             iYMax = pExtent2.YMax
         End If
-        Dim iYMin As Integer = pExtent1.YMin
+        Dim iYMin As Double = pExtent1.YMin
         If pExtent2.YMin < iYMin Then
             iYMin = pExtent2.YMin
         End If

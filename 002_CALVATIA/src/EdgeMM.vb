@@ -38,7 +38,9 @@ Public Class EdgeMM
     End Sub
 
     Private Sub EdgeMM_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        System.Windows.Forms.Form.ActiveForm.TopMost = True
+        If System.Windows.Forms.Form.ActiveForm IsNot Nothing Then
+            System.Windows.Forms.Form.ActiveForm.TopMost = True
+        End If
         pMap = pMxDocument.FocusMap
         BuildDomainList(pMap)
         cbSearchKey.SelectedIndex = 0
@@ -154,7 +156,8 @@ Public Class EdgeMM
             dgPolygons.DataSource = pData
             ' Expanding and navigating shows the table rows directly instead of a link to the
             ' DataSet.
-            dgPolygons.Expand(-1)
+            ' The data set holds one table, so its one parent row is all there is to expand (Expand(-1) throws on Mono).
+            dgPolygons.Expand(0)
             dgPolygons.NavigateTo(0, pTable.TableName)
             dgPolygons.ParentRowsVisible = False
         Else

@@ -36,6 +36,18 @@ Partial Public Class Extent
             sExtentFilter = "Full Extent"
         End If
 
+        ' The searches read the QC inspector's area of interest, so the choice is set there too.
+        Dim pUID As New ESRI.ArcGIS.esriSystem.UID
+        pUID.Value = "EditToolbar.QCErrorInspectorWindow"
+        Dim items As EditToolbar.QCItemList = CType(pApplication, ESRI.ArcGIS.Framework.IDockableWindowManager).GetDockableWindow(pUID).UserData
+        Select Case sExtentFilter
+            Case "Visible Extent"
+                items.AOIMode = EditToolbar.QCAOIModes.VisibleExtent
+            Case "User-defined Extent"
+                items.AOIMode = EditToolbar.QCAOIModes.UserDrawnExtent
+            Case Else
+                items.AOIMode = EditToolbar.QCAOIModes.FullExtent
+        End Select
     End Sub
 
     Private Sub btnDone_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDone.Click

@@ -194,7 +194,7 @@ cont:
                         pFeature = pLayerFeatureCursor.NextFeature
                         While Not pFeature Is Nothing
                             ' Values into variables
-                            sMUSYM = pFeature.Value(iMUSYMField)
+                            sMUSYM = Convert.ToString(pFeature.Value(iMUSYMField))
                             iOID = pFeature.Value(iOMField)
                             ' Only an empty string or a single space counts as null. Two spaces or
                             ' a tab are not flagged here.
@@ -271,7 +271,7 @@ cont:
                             pApplication.StatusBar.StepProgressBar()
 
                             ' Values into variables
-                            sMUSYM = pFeature.Value(iMUSYMField)
+                            sMUSYM = Convert.ToString(pFeature.Value(iMUSYMField))
                             iOID = pFeature.Value(iOMField)
                             ' Hashtable keys on strings match exactly and case-sensitively, so
                             ' "Ab" is outside a domain that only holds "AB". A blank symbol is

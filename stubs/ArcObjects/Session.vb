@@ -167,6 +167,23 @@ Namespace ArcMapStandIn
                     Next
                 Case "quit"
                     App.Shutdown()
+                Case "form"
+                    out.Append(FormPrompt.Show(w(1)))
+                Case "set"
+                    FormPrompt.SetValue(FormPrompt.Find(w(1), w(2)), String.Join(" ", w.Skip(3)))
+                    out.AppendLine(w(2) & " = " & FormPrompt.Find(w(1), w(2)).Text)
+                Case "press"
+                    CType(FormPrompt.Find(w(1), w(2)), Button).PerformClick()
+                    out.AppendLine("pressed " & w(2))
+                Case "row"
+                    FormPrompt.RowAction(CType(FormPrompt.Find(w(1), w(2)), DataGrid), Integer.Parse(w(3)), If(w.Length > 4, w(4).ToLowerInvariant(), "click"))
+                    out.AppendLine(If(w.Length > 4, w(4), "click") & " row " & w(3))
+                Case "menu"
+                    FormPrompt.MenuClick(FormPrompt.Find(w(1), w(2)), String.Join(" ", w.Skip(3)))
+                    out.AppendLine("chose " & String.Join(" ", w.Skip(3)))
+                Case "extent"
+                    Dim e = Map.Extent
+                    out.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "extent {0} {1} {2} {3}", e.XMin, e.YMin, e.XMax, e.YMax))
                 Case Else
                     out.AppendLine("unknown command " & w(0))
             End Select

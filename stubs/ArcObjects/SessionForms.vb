@@ -1,0 +1,112 @@
+' Stand-in for the ArcObjects libraries and the ArcMap/ArcScene hosts, written from this project's calls.
+' The host's prompt commands on the add-ins' own open forms: show their controls, set them, press buttons, and
+' click, double-click or right-click grid rows, as a user would.
+Imports System.Text
+Imports System.Windows.Forms
+
+Namespace ArcMapStandIn
+
+    Public NotInheritable Class FormPrompt
+        Private Sub New()
+        End Sub
+
+        ' The open form of that name (Form.Name); the last opened when there are several.
+        Public Shared Function OpenForm(name As String) As Form
+            Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) String.Equals(x.Name, name, StringComparison.OrdinalIgnoreCase))
+            If f Is Nothing Then Throw New ArgumentException("No open form " & name)
+            Return f
+        End Function
+
+        Public Shared Function Find(formName As String, name As String) As Control
+            Dim found = OpenForm(formName).Controls.Find(name, True)
+            If found.Length = 0 Then Throw New ArgumentException("No control " & name & " on " & formName)
+            Return found(0)
+        End Function
+
+        ' The rows a grid shows: its table's view (the first table of a data set).
+        Public Shared Function Rows(g As DataGrid) As DataView
+            Dim src = g.DataSource
+            If TypeOf src Is DataSet Then src = CType(src, DataSet).Tables(0)
+            If TypeOf src Is DataTable Then src = CType(src, DataTable).DefaultView
+            Return TryCast(src, DataView)
+        End Function
+
+        ' The form's controls from top to bottom with their values; a grid with its rows.
+        Public Shared Function Show(formName As String) As String
+            Dim f = OpenForm(formName)
+            Dim out As New StringBuilder()
+            out.AppendLine(f.Name & ": " & f.Text)
+            Describe(f, out, "  ")
+            Return out.ToString()
+        End Function
+
+        Private Shared Sub Describe(parent As Control, out As StringBuilder, indent As String)
+            For Each c In parent.Controls.Cast(Of Control)().OrderBy(Function(x) x.Top).ThenBy(Function(x) x.Left)
+                Dim line = indent & c.Name & If(c.Visible, "", " (hidden)") & ": "
+                Dim g = TryCast(c, DataGrid)
+                If TypeOf c Is ComboBox Then
+                    line &= c.Text & " [" & String.Join(" | ", CType(c, ComboBox).Items.Cast(Of Object)()) & "]"
+                ElseIf TypeOf c Is CheckBox Then
+                    line &= c.Text & " " & CType(c, CheckBox).Checked.ToString()
+                ElseIf g IsNot Nothing Then
+                    Dim v = Rows(g)
+                    line &= If(v Is Nothing, 0, v.Count) & " rows"
+                    If v IsNot Nothing AndAlso v.Count > 0 Then
+                        Dim cols = v.Table.Columns.Cast(Of DataColumn)().Where(Function(col) col.ColumnMapping <> MappingType.Hidden).ToList()
+                        line &= vbLf & indent & "  " & String.Join(" | ", cols.Select(Function(col) col.ColumnName))
+                        For i = 0 To v.Count - 1
+                            Dim r = v(i)
+                            line &= vbLf & indent & "  " & i & ": " & String.Join(" | ", cols.Select(Function(col) Convert.ToString(r(col.ColumnName), Globalization.CultureInfo.InvariantCulture)))
+                        Next
+                    End If
+                Else
+                    line &= c.Text
+                End If
+                out.AppendLine(line)
+                If TypeOf c Is GroupBox OrElse TypeOf c Is Panel Then Describe(c, out, indent & "  ")
+            Next
+        End Sub
+
+        ' Chooses a combo box item (or types the text), ticks a check box (true/false), or types into the control.
+        Public Shared Sub SetValue(c As Control, value As String)
+            Dim cb = TryCast(c, ComboBox)
+            If cb IsNot Nothing Then
+                Dim i = cb.FindStringExact(value)
+                If i >= 0 Then cb.SelectedIndex = i Else cb.Text = value
+            ElseIf TypeOf c Is CheckBox Then
+                CType(c, CheckBox).Checked = Boolean.Parse(value)
+            Else
+                c.Text = value
+            End If
+        End Sub
+
+        ' Selects only row n, then clicks, double-clicks or right-clicks it (the right button goes down on its first cell).
+        Public Shared Sub RowAction(g As DataGrid, n As Integer, action As String)
+            For i = 0 To Rows(g).Count - 1
+                g.UnSelect(i)
+            Next
+            g.Select(n)
+            Select Case action
+                Case "double"
+                    Raise(g, "OnDoubleClick", EventArgs.Empty)
+                Case "right"
+                    Dim r = g.GetCellBounds(n, 0)
+                    Raise(g, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, r.X + r.Width \ 2, r.Y + r.Height \ 2, 0))
+                Case Else
+                    Raise(g, "OnClick", EventArgs.Empty)
+            End Select
+        End Sub
+
+        ' Pops up the control's context menu and clicks the item with that text.
+        Public Shared Sub MenuClick(c As Control, text As String)
+            Dim m = c.ContextMenu
+            GetType(ContextMenu).GetMethod("OnPopup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m, {EventArgs.Empty})
+            m.MenuItems.Cast(Of MenuItem)().First(Function(i) i.Text.Replace("&", "") = text).PerformClick()
+        End Sub
+
+        Private Shared Sub Raise(c As Control, method As String, e As EventArgs)
+            GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
+        End Sub
+    End Class
+
+End Namespace
