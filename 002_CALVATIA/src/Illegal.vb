@@ -370,7 +370,7 @@ NextFeatureLayer:
                         pSymHashTable.Clear()
                     End If
                     Do While Not pFeature Is Nothing
-                        sSymbol = pFeature.Value(iMUSYMField)
+                        sSymbol = Convert.ToString(pFeature.Value(iMUSYMField))
                         If Not pSymHashTable.ContainsKey(sSymbol) Then
                             ' Each symbol is kept once, with the OID of the first feature that had
                             ' it. The checks read only the keys.
