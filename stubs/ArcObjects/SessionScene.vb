@@ -1,5 +1,5 @@
 ' Stand-in for the ArcObjects libraries and the ArcMap/ArcScene hosts, written from this project's calls.
-' The host's prompt commands for ArcScene (`scene ...`) and for the open forms (`form ...`).
+' The host's prompt commands for ArcScene (`scene ...`).
 Imports System.Text
 Imports System.Windows.Forms
 Imports ESRI.ArcGIS.Analyst3D
@@ -64,54 +64,6 @@ Namespace ArcMapStandIn
             Next
             Return "no 3-D properties"
         End Function
-    End Class
-
-    Public NotInheritable Class FormCommands
-
-        Private Shared Function OpenForms() As List(Of Form)
-            Return Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso Not f.GetType().Name.EndsWith("MessageBoxForm")).ToList()
-        End Function
-
-        ' form: what the open forms show | form CONTROL: press it | form CONTROL VALUE: choose the list item or type the text
-        Public Shared Function Run(w As String()) As String
-            Dim out As New StringBuilder()
-            If w.Length = 1 Then
-                For Each f In OpenForms()
-                    out.AppendLine("form """ & f.Text & """")
-                    Describe(f, out)
-                Next
-                If out.Length = 0 Then out.AppendLine("no form is open")
-                Return out.ToString()
-            End If
-            Dim c = OpenForms().AsEnumerable().Reverse().Select(Function(f) f.Controls.Find(w(1), True).FirstOrDefault()).FirstOrDefault(Function(x) x IsNot Nothing)
-            If c Is Nothing Then Return "no control " & w(1) & vbLf
-            If Not c.Enabled Then Return w(1) & " is disabled" & vbLf
-            Dim value = String.Join(" ", w.Skip(2))
-            If TypeOf c Is ListBox Then
-                Dim lb = CType(c, ListBox)
-                Dim i = lb.FindStringExact(value)
-                If i < 0 Then Return "no item " & value & " in " & w(1) & vbLf
-                lb.SetSelected(i, True)
-                Return w(1) & ": chose " & value & vbLf
-            ElseIf TypeOf c Is IButtonControl Then
-                CType(c, IButtonControl).PerformClick()
-                Return w(1) & ": pressed" & vbLf
-            End If
-            c.Text = value
-            Return w(1) & ": " & value & vbLf
-        End Function
-
-        Private Shared Sub Describe(parent As Control, out As StringBuilder)
-            For Each c As Control In parent.Controls
-                Dim text As String = """" & c.Text & """"
-                If TypeOf c Is ListBox Then
-                    Dim lb = CType(c, ListBox)
-                    text = String.Join(", ", Enumerable.Range(0, lb.Items.Count).Select(Function(i) If(lb.GetSelected(i), "*", "") & lb.GetItemText(lb.Items(i))))
-                End If
-                out.AppendLine("  " & c.Name & ": " & text & If(c.Enabled, "", " (disabled)"))
-                Describe(c, out)
-            Next
-        End Sub
     End Class
 
 End Namespace

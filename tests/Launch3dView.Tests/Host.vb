@@ -62,10 +62,10 @@ Module Host
     Public Sub Launch(s As Session, ParamArray layers() As String)
         s.Run("click Launch3dView.btnLaunch3dDataView")
         For Each l In layers
-            s.Run("form lsbTOCLayers " & l)
+            s.Run("set frmSelect3dViewLayers lsbTOCLayers " & l)
         Next
-        s.Run("form btnAdd")
-        s.Run("form btnStart3D")
+        s.Run("press frmSelect3dViewLayers btnAdd")
+        s.Run("press frmSelect3dViewLayers btnStart3D")
     End Sub
 
     ' The scene of the ArcScene started last.
