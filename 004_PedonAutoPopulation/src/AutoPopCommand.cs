@@ -125,7 +125,7 @@ namespace PedonAutoPopulation
                 bool cont = true;
                 
                 //create connection string
-                IExtension ipedonPCExt = m_app.FindExtensionByName("NRCS Digital Edting Toolkit");
+                IExtension ipedonPCExt = m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
                 DigitalEditingExtension dePCExt = (DigitalEditingExtension)ipedonPCExt;
                 EditToolbar.DEPrefs dps = dePCExt.GetPreferencesObject();
 

@@ -76,7 +76,7 @@ namespace PedonAutoPopulation
             {
                 bool cont = true;
                 
-                IExtension ipedonPCExt = m_app.FindExtensionByName("NRCS Digital Edting Toolkit");
+                IExtension ipedonPCExt = m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
                 DigitalEditingExtension dePCExt = (DigitalEditingExtension)ipedonPCExt;                
                 EditToolbar.DEPrefs dps = dePCExt.GetPreferencesObject();
                 conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source= " + dps.PedonPCPath;

@@ -65,7 +65,7 @@ namespace PedonAutoPopulation
 
                 // The preferences from this extension supply the database path. If the extension
                 // is not loaded, the cast or the call fails and the outer catch reports it.
-                EditToolbar.DigitalEditingExtension xDigEdExt = (EditToolbar.DigitalEditingExtension)m_app.FindExtensionByName("NRCS Digital Edting Toolkit");
+                EditToolbar.DigitalEditingExtension xDigEdExt = (EditToolbar.DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
                 EditToolbar.DEPrefs Prefs = xDigEdExt.GetPreferencesObject();
 
                 // The ACE provider opens the Access file named in the preferences.

@@ -28,7 +28,7 @@ Namespace ESRI.ArcGIS.Framework
         ReadOnly Property Name As String
         Property CurrentTool As ICommandItem
         Property Visible As Boolean
-        Function FindExtensionByName(extensionName As String) As Object
+        Function FindExtensionByName(extensionName As String) As IExtension
         Function FindExtensionByCLSID(extensionCLSID As ESRI.ArcGIS.esriSystem.UID) As Object
         Sub NewDocument(selectTemplate As Boolean, Optional templatePath As String = "")
         Sub OpenDocument(Optional path As String = "")

@@ -45,6 +45,8 @@ Namespace ArcMapStandIn
                 If IO.File.Exists(partFile) Then loaded.Add(Assembly.LoadFrom(partFile))
             Next
             AddInClasses.Load(loaded)
+            ' The host's own GPS extension starts with the add-ins' extensions, found by name or ProgID.
+            If Not AddInClasses.Types.Contains(GetType(ESRI.ArcGIS.ArcMapUI.GpsExtension)) Then AddInClasses.Types.Add(GetType(ESRI.ArcGIS.ArcMapUI.GpsExtension))
             For Each f In files
                 app.Doc.AddFile(f)
             Next
@@ -193,7 +195,7 @@ Namespace ArcMapStandIn
         End Property
         Public Property Visible As Boolean = True Implements IApplication.Visible
 
-        Public Function FindExtensionByName(extensionName As String) As Object Implements IApplication.FindExtensionByName
+        Public Function FindExtensionByName(extensionName As String) As IExtension Implements IApplication.FindExtensionByName
             For Each e In Extensions
                 If TypeOf e Is IExtension AndAlso CType(e, IExtension).Name = extensionName Then Return e
             Next

@@ -167,6 +167,9 @@ Namespace ArcMapStandIn
                     Next
                 Case "quit"
                     App.Shutdown()
+                Case "gps"
+                    GpsFeed.SetFix(Num(w(1)), Num(w(2)), If(w.Length > 3, Num(w(3)), CType(Nothing, Double?)))
+                    out.AppendLine("gps fix " & String.Join(" ", w.Skip(1)))
                 Case Else
                     out.AppendLine("unknown command " & w(0))
             End Select
