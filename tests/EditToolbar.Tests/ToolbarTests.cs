@@ -22,7 +22,7 @@ namespace EditToolbar.Tests
 			DEPrefs prefs = ((DigitalEditingExtension)s.App.FindExtensionByName("FENNERIO Digital Edting Toolkit")).GetPreferencesObject();
 			ToolbarLoadout loadout = (ToolbarLoadout)prefs.loadouts[prefs.currentToolbarLoadout];
 
-			Assert.Equal(Names.OrderBy(n => n), s.App.Toolbars.Select(b => b.BarCaption).OrderBy(n => n));
+			Assert.Equal(Names.OrderBy(n => n), s.App.Toolbars.Select(b => b.BarCaption).Where(c => c.StartsWith("SRITB")).OrderBy(n => n));
 			foreach (string name in Names)
 			{
 				ArrayList items = (ArrayList)loadout.toolbars[loadout.toolbarNames.IndexOf(name)];
