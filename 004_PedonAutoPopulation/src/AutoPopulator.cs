@@ -231,8 +231,10 @@ namespace PedonAutoPopulation
                         {
                             if (CntyLayer.Name.ToLower().IndexOf("cnty") != -1)
                             {
+                                // STFIPS holds the state and county FIPS ("35001"); the county code is
+                                // the state abbreviation and the county's three digits ("NM001").
                                 countyfip = (feat.get_Value(feat.Fields.FindField("STFIPS"))).ToString();
-                                countycode = countyfip;
+                                countycode = statecode + countyfip.Substring(countyfip.Length - 3);
                             }
                             // Builds state abbreviation + 3-digit county FIPS. Example: "NM" with
                             // COUNTY_FIP "1" gives "NM001".
