@@ -267,9 +267,8 @@ namespace PedonAutoPopulation
                             if(quadcode == "" && QuadLayer.Name.ToLower().IndexOf("quads24k") != -1)
                             {
                                 quadid = (feat.get_Value(feat.Fields.FindField("QUADID"))).ToString();
-                                // The result of Trim is discarded, so the substrings come from the
-                                // untrimmed QUADID.
-                                quadid.Trim();
+                                // Blanks around the QUADID would shift the substrings below.
+                                quadid = quadid.Trim();
                                 // Takes the 5 characters from index 1 and the 2 from index 6,
                                 // joined as "XXXXX-YY". A QUADID shorter than 8 characters throws
                                 // here and ends up in the catch below.
@@ -455,6 +454,9 @@ namespace PedonAutoPopulation
             // Grab reference to active record editor preferences object so we can know where the pedon_pc exists on the system
             DigitalEditingExtension dee = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
             DEPrefs p = dee.GetPreferencesObject();
+            // A run that returned early left the connection open.
+            if (conn.State != ConnectionState.Closed)
+                conn.Close();
             conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source= " + p.PedonPCPath;
             try
             {
@@ -593,7 +595,7 @@ namespace PedonAutoPopulation
 
                         // Rows go in parent before child: site, then siteobs, then pedon. A later
                         // failure returns early and leaves the earlier rows in place, with the
-                        // connection still open.
+                        // connection open until the next run.
                         if (!sql.Insert(ref site, "site"))
                         {
                             MessageBox.Show("Failed to insert the site row.");
@@ -789,7 +791,8 @@ namespace PedonAutoPopulation
                 }
             }
 
-            // Runs on the connect-failure path; the early returns inside the loop skip it.
+            // Runs on the connect-failure path; the early returns inside the loop skip it, and the
+            // next run closes the connection first.
             if (conn.State != ConnectionState.Closed)
                 conn.Close();
 

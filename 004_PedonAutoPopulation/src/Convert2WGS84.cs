@@ -86,10 +86,6 @@ namespace PedonAutoPopulation
                 string writeExceptionLog = "";
                 if (good == true)
                 {
-                    //delete existing data from the summary table
-                    OleDbCommand command = new OleDbCommand("DELETE * FROM SiteNad83", conn);
-                    command.ExecuteNonQuery();
-
                     //first get the number of records
                     OleDbCommand countCommand = new OleDbCommand("SELECT Count(*) AS CNT FROM site LEFT JOIN siteobs ON site.siteiid = siteobs.siteiidref", conn);
                     // ExecuteScalar returns the single count value. It is turned into text and
