@@ -131,6 +131,16 @@ namespace PedonAutoPopulation.Tests
 			});
 		}
 
+		/// <summary>Puts a NOTEPAD.EXE on the PATH that notes the file it is asked to open; returns where it notes it.</summary>
+		public static string Notepad()
+		{
+			string log = Path.Combine(Dir, "notepad.txt"), exe = Path.Combine(Dir, "NOTEPAD.EXE");
+			File.WriteAllText(exe, "#!/bin/sh\necho \"$1\" > " + log + "\n");
+			System.Diagnostics.Process.Start("chmod", "+x " + exe).WaitForExit();
+			Environment.SetEnvironmentVariable("PATH", Dir + ":" + Environment.GetEnvironmentVariable("PATH"));
+			return log;
+		}
+
 		public static void Exec(string sql) => Query(sql);
 
 		public static List<object[]> Query(string sql)
