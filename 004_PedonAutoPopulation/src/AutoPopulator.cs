@@ -233,7 +233,7 @@ namespace PedonAutoPopulation
                             {
                                 // STFIPS holds the state and county FIPS ("35001"); the county code is
                                 // the state abbreviation and the county's three digits ("NM001").
-                                countyfip = (feat.get_Value(feat.Fields.FindField("STFIPS"))).ToString();
+                                countyfip = (feat.get_Value(feat.Fields.FindField("STFIPS"))).ToString().PadLeft(3, '0');
                                 countycode = statecode + countyfip.Substring(countyfip.Length - 3);
                             }
                             // Builds state abbreviation + 3-digit county FIPS. Example: "NM" with
