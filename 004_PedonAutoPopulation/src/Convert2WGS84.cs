@@ -65,7 +65,7 @@ namespace PedonAutoPopulation
 
                 // The preferences from this extension supply the database path. If the extension
                 // is not loaded, the cast or the call fails and the outer catch reports it.
-                EditToolbar.DigitalEditingExtension xDigEdExt = (EditToolbar.DigitalEditingExtension)m_app.FindExtensionByName("NRCS Digital Edting Toolkit");
+                EditToolbar.DigitalEditingExtension xDigEdExt = (EditToolbar.DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
                 EditToolbar.DEPrefs Prefs = xDigEdExt.GetPreferencesObject();
 
                 // The ACE provider opens the Access file named in the preferences.
@@ -86,10 +86,6 @@ namespace PedonAutoPopulation
                 string writeExceptionLog = "";
                 if (good == true)
                 {
-                    //delete existing data from the summary table
-                    OleDbCommand command = new OleDbCommand("DELETE * FROM SiteNad83", conn);
-                    command.ExecuteNonQuery();
-
                     //first get the number of records
                     OleDbCommand countCommand = new OleDbCommand("SELECT Count(*) AS CNT FROM site LEFT JOIN siteobs ON site.siteiid = siteobs.siteiidref", conn);
                     // ExecuteScalar returns the single count value. It is turned into text and

@@ -147,7 +147,7 @@ Namespace ESRI.ArcGIS.ArcScene
         End Property
         Public Property CurrentTool As ICommandItem Implements IApplication.CurrentTool
         Public Property Visible As Boolean Implements IApplication.Visible
-        Public Function FindExtensionByName(extensionName As String) As Object Implements IApplication.FindExtensionByName
+        Public Function FindExtensionByName(extensionName As String) As IExtension Implements IApplication.FindExtensionByName
             Return Nothing
         End Function
         Public Function FindExtensionByCLSID(extensionCLSID As UID) As Object Implements IApplication.FindExtensionByCLSID

@@ -56,6 +56,8 @@ Namespace ArcMapStandIn
             Next
             AddInClasses.Load(loaded)
             app.Extensions.Add(New ESRI.ArcGIS.EditorExt.ArcPadExtension())
+            ' The host's own GPS extension starts with the add-ins' extensions, found by name or ProgID.
+            If Not AddInClasses.Types.Contains(GetType(ESRI.ArcGIS.ArcMapUI.GpsExtension)) Then AddInClasses.Types.Add(GetType(ESRI.ArcGIS.ArcMapUI.GpsExtension))
             For Each f In files
                 app.Doc.AddFile(f)
             Next
@@ -237,7 +239,7 @@ Namespace ArcMapStandIn
         End Property
         Public Property Visible As Boolean = True Implements IApplication.Visible
 
-        Public Function FindExtensionByName(extensionName As String) As Object Implements IApplication.FindExtensionByName
+        Public Function FindExtensionByName(extensionName As String) As IExtension Implements IApplication.FindExtensionByName
             If extensionName = Editor.Name Then Return Editor
             For Each e In Extensions
                 If TypeOf e Is IExtension AndAlso CType(e, IExtension).Name = extensionName Then Return e

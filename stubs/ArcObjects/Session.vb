@@ -210,6 +210,9 @@ Namespace ArcMapStandIn
                 Case "extent"
                     Dim e = Map.Extent
                     out.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "extent {0} {1} {2} {3}", e.XMin, e.YMin, e.XMax, e.YMax))
+                Case "gps"
+                    GpsFeed.SetFix(Num(w(1)), Num(w(2)), If(w.Length > 3, Num(w(3)), CType(Nothing, Double?)))
+                    out.AppendLine("gps fix " & String.Join(" ", w.Skip(1)))
                 Case Else
                     out.AppendLine("unknown command " & w(0))
             End Select
