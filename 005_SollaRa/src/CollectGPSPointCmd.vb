@@ -7,8 +7,6 @@ Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.ArcMapUI
 
 <ComClass("09AD8618-98C0-42d6-A292-3755481EF4BE"), _
- Guid("09AD8618-98C0-42d6-A292-3755481EF4BE"), _
- ClassInterface(ClassInterfaceType.None), _
  ProgId("SollaRa.CollectGPSPointCmd")> _
 Public Class CollectGPSPointCmd
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand

@@ -12,12 +12,10 @@ Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.esriSystem
 
 ''' <summary>
-''' The Guid and ComClass IDs must stay equal, because the COM registration is keyed by this CLSID.
+''' ComClass carries the CLSID (the compiler emits it as the class's Guid); the COM registration is keyed by it.
 ''' </summary>
-<Guid("7721d22d-1e67-4864-b009-8114022e31cb"), _
- ProgId("SollaRa.GPSActivateCmd"), _
- ComClass("7721d22d-1e67-4864-b009-8114022e31cb"), _
- ClassInterface(ClassInterfaceType.None)> _
+<ProgId("SollaRa.GPSActivateCmd"), _
+ ComClass("7721d22d-1e67-4864-b009-8114022e31cb")> _
 Public Class GPSActivateCmd
     Inherits BaseCommand
 

@@ -8,11 +8,9 @@ Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.esriSystem
 
 ''' <summary>
-''' The Guid and ComClass IDs must stay equal, because the COM registration is keyed by this CLSID.
+''' ComClass carries the CLSID (the compiler emits it as the class's Guid); the COM registration is keyed by it.
 ''' </summary>
-<Guid("42faee24-8dba-45f6-9648-d52fb3e6aa6e"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass("42faee24-8dba-45f6-9648-d52fb3e6aa6e"), _
+<ComClass("42faee24-8dba-45f6-9648-d52fb3e6aa6e"), _
  ProgId("SollaRa.GPSAutoConnectCmd")> _
 Public Class GPSAutoConnectCmd
     Inherits BaseCommand

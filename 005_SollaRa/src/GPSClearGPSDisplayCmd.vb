@@ -9,14 +9,12 @@ Imports ESRI.ArcGIS.ADF.CATIDs
 Imports ESRI.ArcGIS.ADF.BaseClasses
 Imports System.Drawing
 
-<Guid("adef7c38-eaa3-4884-b0cb-7c8e4c9d1537"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(GPSClearGPSDisplayCmd.ClassId, GPSClearGPSDisplayCmd.InterfaceId, GPSClearGPSDisplayCmd.EventsId), _
+<ComClass(GPSClearGPSDisplayCmd.ClassId, GPSClearGPSDisplayCmd.InterfaceId, GPSClearGPSDisplayCmd.EventsId), _
 ProgId("SollaRa.GPSClearGPSDisplayCmd")> _
 Public Class GPSClearGPSDisplayCmd
     Inherits BaseCommand
     ''' <summary>
-    ''' ClassId must match the Guid attribute. InterfaceId and EventsId give the generated COM
+    ''' ClassId is the class's CLSID (emitted as its Guid). InterfaceId and EventsId give the generated COM
     ''' interfaces fixed IDs.
     ''' </summary>
     Public Const ClassId As String = "adef7c38-eaa3-4884-b0cb-7c8e4c9d1537"

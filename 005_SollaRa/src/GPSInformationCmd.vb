@@ -8,11 +8,9 @@ Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.esriSystem
 
 ''' <summary>
-''' The Guid and ComClass IDs must stay equal, because the COM registration is keyed by this CLSID.
+''' ComClass carries the CLSID (the compiler emits it as the class's Guid); the COM registration is keyed by it.
 ''' </summary>
-<Guid("c8320b29-64e1-4d72-9927-97b287873c38"), _
- ClassInterface(ClassInterfaceType.None), _
- ProgId("SollaRa.GPSInformationCmd"), _
+<ProgId("SollaRa.GPSInformationCmd"), _
  ComClass("c8320b29-64e1-4d72-9927-97b287873c38")> _
 Public Class GPSInformationCmd
     Inherits BaseCommand

@@ -8,9 +8,7 @@ Imports System.Windows.Forms
 Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.esriSystem
 
-<Guid("bb225cbd-bf6f-43a3-ac32-14450cdd555c"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass("bb225cbd-bf6f-43a3-ac32-14450cdd555c"), _
+<ComClass("bb225cbd-bf6f-43a3-ac32-14450cdd555c"), _
  ProgId("SollaRa.GPSNavigationCmd")> _
 Public Class GPSNavigationCmd
     Inherits BaseCommand

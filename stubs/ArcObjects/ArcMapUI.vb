@@ -12,6 +12,7 @@ Namespace ESRI.ArcGIS.ArcMapUI
         ReadOnly Property ActiveView As IActiveView
         ReadOnly Property SelectedLayer As ILayer
         ReadOnly Property SelectedItem As Object
+        ReadOnly Property PageLayout As IPageLayout
     End Interface
 
     Public Delegate Sub IDocumentEvents_OpenDocumentEventHandler()

@@ -81,6 +81,8 @@ Namespace ESRI.ArcGIS.Carto
         Sub SelectFeature(layer As ILayer, feature As IFeature)
         Property MapScale As Double
         Property SpatialReference As ISpatialReference
+        ReadOnly Property MapUnits As esriUnits
+        ReadOnly Property BasicGraphicsLayer As IGraphicsLayer
     End Interface
 
     Public Interface IActiveView
@@ -90,6 +92,7 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property FocusMap As IMap
         Sub Refresh()
         Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope)
+        ReadOnly Property GraphicsContainer As IGraphicsContainer
     End Interface
 
     Friend Class LayerEnum
@@ -404,9 +407,11 @@ Namespace ESRI.ArcGIS.Carto
         End Property
 
         Public Sub Refresh() Implements IActiveView.Refresh
+            Refreshes += 1
         End Sub
 
         Public Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope) Implements IActiveView.PartialRefresh
+            Refreshes += 1
         End Sub
     End Class
 

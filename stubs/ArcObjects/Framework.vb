@@ -107,12 +107,6 @@ Namespace ESRI.ArcGIS.Framework
         Function GetDockableWindow(guid As ESRI.ArcGIS.esriSystem.UID) As IDockableWindow
     End Interface
 
-    Public Interface IExtension
-        ReadOnly Property Name As String
-        Sub Startup(ByRef initializationData As Object)
-        Sub Shutdown()
-    End Interface
-
     Public Interface IExtensionConfig
         ReadOnly Property ProductName As String
         ReadOnly Property Description As String

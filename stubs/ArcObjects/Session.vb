@@ -75,6 +75,13 @@ Namespace ArcMapStandIn
             Return Double.Parse(s, Globalization.CultureInfo.InvariantCulture)
         End Function
 
+        ' Runs the action after this prompt line when a message loop runs (the host), so that the prompt goes on
+        ' while a dialog it opens is up; at once otherwise.
+        Private Shared Sub Later(action As Action)
+            Dim ctx = Threading.SynchronizationContext.Current
+            If Application.MessageLoop AndAlso ctx IsNot Nothing Then ctx.Post(Sub(o) action(), Nothing) Else action()
+        End Sub
+
         ' Runs one prompt line and returns what the host shows for it.
         Public Function Run(line As String) As String
             Dim w = line.Trim().Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
@@ -167,6 +174,50 @@ Namespace ArcMapStandIn
                     Next
                 Case "quit"
                     App.Shutdown()
+                Case "gps"
+                    ESRI.ArcGIS.ArcMapUI.GpsExtensionClass.Fix = New esriGpsPositionInfo With {.latitude = Num(w(1)), .longitude = Num(w(2)), .altitude = If(w.Length > 3, Num(w(3)), 0)}
+                    out.AppendLine("gps fix " & String.Join(" ", w.Skip(1)))
+                Case "dialog"
+                    Dim item = App.FindItem(w(1), 0, False)
+                    If item Is Nothing OrElse item.Command Is Nothing Then Return "no command " & w(1) & vbLf
+                    Later(Sub() App.RunItem(item))
+                    out.AppendLine("ran " & w(1))
+                Case "form", "type", "press", "file", "map"
+                    Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso Not x.GetType().Name.EndsWith("MessageBoxForm"))
+                    If f Is Nothing Then Return "no form" & vbLf
+                    Dim all As New List(Of Control)
+                    Dim add As Action(Of Control) = Sub(c)
+                                                        all.Add(c)
+                                                        For Each k As Control In c.Controls
+                                                            add(k)
+                                                        Next
+                                                    End Sub
+                    add(f)
+                    Dim rest = line.Trim().Substring(w(0).Length).Trim()
+                    Dim named = all.FirstOrDefault(Function(c) w.Length > 1 AndAlso c.Name = w(1))
+                    Select Case w(0).ToLowerInvariant()
+                        Case "form"
+                            out.AppendLine(f.Text)
+                            For Each c In all.Where(Function(x) x.Visible)
+                                Dim mc = TryCast(c, ESRI.ArcGIS.MapControl.AxMapControl)
+                                If TypeOf c Is TextBox OrElse TypeOf c Is ComboBox Then out.AppendLine(c.Name & ": " & c.Text)
+                                If mc IsNot Nothing Then out.AppendLine(c.Name & ": " & CType(mc.Map.BasicGraphicsLayer, GraphicsLayerClass).Elements.Count & " graphics")
+                            Next
+                        Case "type"
+                            If named Is Nothing Then Return "no field " & w(1) & vbLf
+                            named.Text = rest.Substring(w(1).Length).Trim()
+                        Case "press"
+                            Dim b = all.OfType(Of Button)().FirstOrDefault(Function(x) x.Text.Replace("&", "") = rest)
+                            If b Is Nothing Then Return "no button " & rest & vbLf
+                            Later(Sub() b.PerformClick())
+                        Case "file"
+                            all.OfType(Of ComboBox)().First(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown).Text = rest
+                            Dim b = all.OfType(Of Button)().First(Function(x) x.Text.Replace("&", "") = "Open")
+                            Later(Sub() b.PerformClick())
+                        Case "map"
+                            Dim mc = CType(named, ESRI.ArcGIS.MapControl.AxMapControl)
+                            If w(2).ToLowerInvariant() = "down" Then mc.MouseDownAt(Num(w(3)), Num(w(4))) Else mc.MouseMoveAt(Num(w(3)), Num(w(4)))
+                    End Select
                 Case Else
                     out.AppendLine("unknown command " & w(0))
             End Select

@@ -33,6 +33,12 @@ Namespace ESRI.ArcGIS.esriSystem
         End Property
     End Class
 
+    Public Interface IExtension
+        ReadOnly Property Name As String
+        Sub Startup(ByRef initializationData As Object)
+        Sub Shutdown()
+    End Interface
+
     Public Interface IArray
         ReadOnly Property Count As Integer
         ReadOnly Property Element(index As Integer) As Object
