@@ -32,8 +32,8 @@ Public Class CollectPointWin
     Private dFocusMapChangedE As ESRI.ArcGIS.Carto.IActiveViewEvents_FocusMapChangedEventHandler
 
     ' Public variables
-    Public Shared dProjectionOffset As Double = 0.0
-    Public Shared dProjectionBearing As Double = 0.0
+    Public dProjectionOffset As Double = 0.0
+    Public dProjectionBearing As Double = 0.0
     ''' <summary>
     ''' -1 means no feature stored yet. It is shared, so it survives across instances of the window.
     ''' </summary>
@@ -192,7 +192,8 @@ Public Class CollectPointWin
             Exit Sub
         End If
 
-        pDocPointFeatClass = OpenFeatureClass(sCALTAVOFeatDB, sCALTAVOFeatDS)
+        ' The layer's own class, whatever its workspace (personal geodatabase, shapefile, ...).
+        pDocPointFeatClass = pFLayer.FeatureClass
         pSurveyAreaFeatureLayer = AddLayerIfNotThere(pDocPointFeatClass, pMap)
         pActiveView.Refresh()
         grpOffset.Visible = False
@@ -250,13 +251,14 @@ Public Class CollectPointWin
         pCodedValueDomain = pDomain
         cbObsKind.Items.Clear()
         ' sObsKind runs parallel to the combo items: item i shows name i and stores code i. The
-        ' array holds 128 entries.
-        For i = 0 To pCodedValueDomain.CodeCount - 1
-            cbObsKind.Items.Add(pCodedValueDomain.Name(i))
-            sObsKind(i) = pCodedValueDomain.Value(i)
-        Next
-        ' The domain needs at least one code, because setting index 0 on an empty list throws.
-        cbObsKind.SelectedIndex = 0
+        ' array holds 128 entries. Without the domain the list stays empty.
+        If Not pCodedValueDomain Is Nothing Then
+            For i = 0 To pCodedValueDomain.CodeCount - 1
+                cbObsKind.Items.Add(pCodedValueDomain.Name(i))
+                sObsKind(i) = pCodedValueDomain.Value(i)
+            Next
+        End If
+        If cbObsKind.Items.Count > 0 Then cbObsKind.SelectedIndex = 0
 
         CreateDocPoint(pPoint)
     End Sub
@@ -271,8 +273,7 @@ Public Class CollectPointWin
                     pFLayer = pMap.Layer(j)
                     pFeatClass = pFLayer.FeatureClass
                     sFeatDS = pFeatClass.AliasName
-                    ' The class must sit inside a feature dataset for this path lookup.
-                    sFeatDB = pFeatClass.FeatureDataset.Workspace.PathName
+                    sFeatDB = CType(pFeatClass, IDataset).Workspace.PathName
                     Return True
                 End If
             End If
@@ -478,7 +479,7 @@ Public Class CollectPointWin
         End If
         fLen = pFeat.Fields.FindField("obs_kind")
         Try
-            If fLen > -1 Then
+            If fLen > -1 And cbObsKind.Items.Count > 0 Then
                 ' A SelectedIndex of -1 from typed text that is not in the list also ends in this
                 ' Catch.
                 pFeat.Value(fLen) = sObsKind(cbObsKind.SelectedIndex)
@@ -556,9 +557,10 @@ Public Class CollectPointWin
             dx = -dOffset * Math.Cos((dBearing - 270) * 0.01745329)
             dy = dOffset * Math.Sin((dBearing - 270) * 0.01745329)
         End If
-        ' Only X and Y are copied; the new point gets no spatial reference.
+        ' Only X and Y are copied, and the spatial reference.
         pProjectedPoint.X = pPnt.X + dx
         pProjectedPoint.Y = pPnt.Y + dy
+        pProjectedPoint.SpatialReference = pPnt.SpatialReference
 
         Return pProjectedPoint
 

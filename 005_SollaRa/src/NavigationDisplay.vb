@@ -265,7 +265,7 @@ Public Class NavigationDisplay
                 MapUnitsToFeetCoversionFactor = 3 'yards to feet conversion
 
             Case Else
-                MapUnitsToFeetCoversionFactor = 1 / 3.281 'for any other unit of map return a fixed factor
+                MapUnitsToFeetCoversionFactor = 3.281 'for any other unit of map return the same as meters, in feet
         End Select
 
     End Function
@@ -970,8 +970,8 @@ Public Class NavigationDisplay
             End If
         Next
 
-        ' Refresh the main map control
-        AxMapControl1.ActiveView.Refresh()
+        ' Refresh the rosette map control
+        AxMapControl2.ActiveView.Refresh()
     End Sub
 
     ''' <summary>
@@ -1100,7 +1100,7 @@ Public Class NavigationDisplay
             pMapControlGraphicContainer.DeleteElement(pCurrentGPSElement)
             pCurrentGPSElement = Nothing
         End If
-        pCurrentGPSElement = AddToGraphicContainer(pMapControlGraphicContainer, pCurrentGPSPoint, AxMapControl1.ActiveView, esriSimpleMarkerStyle.esriSMSDiamond, 10)
+        If Not pCurrentGPSPoint Is Nothing Then pCurrentGPSElement = AddToGraphicContainer(pMapControlGraphicContainer, pCurrentGPSPoint, AxMapControl1.ActiveView, esriSimpleMarkerStyle.esriSMSDiamond, 10)
         'refresh the graphic container's area
         AxMapControl1.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
 

@@ -75,11 +75,11 @@ Namespace ArcMapStandIn
             Return Double.Parse(s, Globalization.CultureInfo.InvariantCulture)
         End Function
 
-        ' Runs the action after this prompt line when a message loop runs (the host), so that the prompt goes on
-        ' while a dialog it opens is up; at once otherwise.
+        ' In the host program (which echoes what it shows), runs the action after this prompt line, so that the
+        ' prompt goes on while a dialog it opens is up; at once otherwise (tests).
         Private Shared Sub Later(action As Action)
             Dim ctx = Threading.SynchronizationContext.Current
-            If Application.MessageLoop AndAlso ctx IsNot Nothing Then ctx.Post(Sub(o) action(), Nothing) Else action()
+            If DialogWatcher.Echo AndAlso ctx IsNot Nothing Then ctx.Post(Sub(o) action(), Nothing) Else action()
         End Sub
 
         ' Runs one prompt line and returns what the host shows for it.
