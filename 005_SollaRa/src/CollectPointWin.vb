@@ -188,7 +188,7 @@ Public Class CollectPointWin
         pActiveView = pMxDoc.ActiveView
         If GetFeatureDBAndDS(sCALTAVOFeatDB, sCALTAVOFeatDS) = False Then
             MsgBox("There is no survey dataset in this map.  Load one and try again.")
-            Dispose()
+            Close()
             Exit Sub
         End If
 
@@ -233,7 +233,7 @@ Public Class CollectPointWin
         pPointLocation = GetGpsLocationInMapUnits()
         If pPointLocation Is Nothing Then
             MsgBox("Unable to communicate with GPS.  Check connection status.")
-            Dispose()
+            Close()
             Exit Sub
         End If
         ' Set point location, offset by bearing and distance, if necessary

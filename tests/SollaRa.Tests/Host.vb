@@ -74,7 +74,9 @@ Module Host
                                    If f IsNot Nothing Then f.Close()
                                ElseIf f IsNot Nothing AndAlso f IsNot seen AndAlso queue.Count > 0 Then
                                    seen = f
-                                   queue.Dequeue()(f)
+                                   ' Run from the message loop, not this tick, so that the timer also ticks in a dialog the step opens.
+                                   Dim [step] = queue.Dequeue()
+                                   f.BeginInvoke(Sub() [step](f))
                                End If
                            End Sub
         t.Start()
