@@ -13,6 +13,7 @@ Namespace ESRI.ArcGIS.ArcMapUI
         ReadOnly Property SelectedLayer As ILayer
         ReadOnly Property SelectedItem As Object
         ReadOnly Property ContentsView(index As Integer) As IContentsView
+        ReadOnly Property PageLayout As IPageLayout
     End Interface
 
     Public Delegate Sub IDocumentEvents_OpenDocumentEventHandler()

@@ -87,6 +87,7 @@ Namespace ESRI.ArcGIS.Carto
         Property MapScale As Double
         Property SpatialReference As ISpatialReference
         ReadOnly Property MapUnits As esriUnits
+        ReadOnly Property BasicGraphicsLayer As IGraphicsLayer
     End Interface
 
     Public Interface IActiveView
@@ -96,6 +97,7 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property FocusMap As IMap
         Sub Refresh()
         Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope)
+        ReadOnly Property GraphicsContainer As IGraphicsContainer
     End Interface
 
     Friend Class LayerEnum
@@ -437,9 +439,11 @@ Namespace ESRI.ArcGIS.Carto
         End Property
 
         Public Sub Refresh() Implements IActiveView.Refresh
+            Refreshes += 1
         End Sub
 
         Public Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope) Implements IActiveView.PartialRefresh
+            Refreshes += 1
         End Sub
 
         ' Degrees for a geographic coordinate system; metres or feet as the projected one's linear unit says.

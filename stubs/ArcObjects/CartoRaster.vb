@@ -53,11 +53,12 @@ Namespace ESRI.ArcGIS.esriSystem
         Inherits IObjectCopy
     End Interface
 
-    ' A copy with the same field values (a shallow copy).
+    ' A copy with the same field values (a shallow copy); a map is copied with its layers, extent and graphics.
     Public Class ObjectCopyClass
         Implements ObjectCopy
         Public Function Copy(inObject As Object) As Object Implements IObjectCopy.Copy
             If inObject Is Nothing Then Return Nothing
+            If TypeOf inObject Is ESRI.ArcGIS.Carto.MapClass Then Return CType(inObject, ESRI.ArcGIS.Carto.MapClass).Copy()
             Return inObject.GetType().GetMethod("MemberwiseClone", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(inObject, Nothing)
         End Function
     End Class

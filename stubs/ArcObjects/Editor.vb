@@ -158,7 +158,7 @@ Namespace ESRI.ArcGIS.Editor
 
     ' The Editor extension ("ESRI Object Editor").
     Public Class EditorClass
-        Implements ESRI.ArcGIS.Framework.IExtension, IEditor, IEditTaskSearch, IEditProperties, IEditProperties2, ISnapEnvironment, IEditEvents_Event, IEditEvents2_Event
+        Implements ESRI.ArcGIS.esriSystem.IExtension, IEditor, IEditTaskSearch, IEditProperties, IEditProperties2, ISnapEnvironment, IEditEvents_Event, IEditEvents2_Event
         ' The edit tasks, by the unique names the parts ask for.
         Public Shared ReadOnly TaskNames As String() = {"GarciaUI_CutPolygonFeaturesTask", "TitusUI_AutoCompletePolygonTask", "LanrotraUI_ReshapeFeatureTask", "NordatoUI_ReshapeEdgeTask", "NordatoUI_ModifyEdgeTask"}
         Private ReadOnly m_app As ArcMapStandIn.MxApplication
@@ -177,14 +177,14 @@ Namespace ESRI.ArcGIS.Editor
             AddHandler ESRI.ArcGIS.Carto.MapClass.SelectionChangedEvent, Sub() If m_state = esriEditState.esriStateEditing Then RaiseEvent OnSelectionChanged()
         End Sub
 
-        Public ReadOnly Property Name As String Implements ESRI.ArcGIS.Framework.IExtension.Name
+        Public ReadOnly Property Name As String Implements ESRI.ArcGIS.esriSystem.IExtension.Name
             Get
                 Return "ESRI Object Editor"
             End Get
         End Property
-        Public Sub Startup(ByRef initializationData As Object) Implements ESRI.ArcGIS.Framework.IExtension.Startup
+        Public Sub Startup(ByRef initializationData As Object) Implements ESRI.ArcGIS.esriSystem.IExtension.Startup
         End Sub
-        Public Sub Shutdown() Implements ESRI.ArcGIS.Framework.IExtension.Shutdown
+        Public Sub Shutdown() Implements ESRI.ArcGIS.esriSystem.IExtension.Shutdown
         End Sub
 
         Public ReadOnly Property EditState As esriEditState Implements IEditor.EditState

@@ -1,5 +1,6 @@
 ' Stand-in for the ArcObjects libraries and the ArcMap/ArcScene hosts, written from this project's calls.
 Imports ESRI.ArcGIS.SystemUI
+Imports ESRI.ArcGIS.esriSystem
 
 Namespace ESRI.ArcGIS.Framework
 
@@ -106,12 +107,6 @@ Namespace ESRI.ArcGIS.Framework
 
     Public Interface IDockableWindowManager
         Function GetDockableWindow(guid As ESRI.ArcGIS.esriSystem.UID) As IDockableWindow
-    End Interface
-
-    Public Interface IExtension
-        ReadOnly Property Name As String
-        Sub Startup(ByRef initializationData As Object)
-        Sub Shutdown()
     End Interface
 
     Public Interface IExtensionConfig

@@ -1,9 +1,19 @@
 ' Stand-in for the ArcObjects libraries and the ArcMap/ArcScene hosts, written from this project's calls.
 ' The GPS receiver: one current fix, set by the host (`gps LAT LON [ALT]`), read through the GPS extension's
 ' real-time feed in WGS84 degrees.
+Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.Geometry
+
+Namespace ESRI.ArcGIS.esriSystem
+
+    Public Interface IExtensionManager
+        Function FindExtension(nameOrID As Object) As IExtension
+    End Interface
+
+End Namespace
 
 Namespace ESRI.ArcGIS.Carto
 
@@ -24,6 +34,9 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property CurrentPosition As esriGpsPositionInfo
         ReadOnly Property Status As esriGpsConnectionStatus
         ReadOnly Property SpatialReference As ISpatialReference
+    End Interface
+
+    Public Interface IGpsDisplayProperties
     End Interface
 
     Public Interface IRealTimeFeedManager
@@ -93,6 +106,21 @@ Namespace ESRI.ArcGIS.ArcMapUI
         End Sub
         Public Sub Shutdown() Implements IExtension.Shutdown
         End Sub
+    End Class
+
+End Namespace
+
+Namespace ArcMapStandIn
+
+    ' The application finds its extensions by UID or name: the GPS extension, or an add-in extension.
+    Partial Public Class MxApplication
+        Implements IExtensionManager
+
+        Public Function FindExtension(nameOrID As Object) As IExtension Implements IExtensionManager.FindExtension
+            Dim id = MxApplication.KeyOf(nameOrID).Item1
+            Dim byId = TryCast(FindExtensionByCLSID(New UIDClass() With {.Value = id}), IExtension)
+            Return If(byId, FindExtensionByName(id))
+        End Function
     End Class
 
 End Namespace

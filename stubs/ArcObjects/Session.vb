@@ -93,6 +93,12 @@ Namespace ArcMapStandIn
             Next
             Return GeometryBridge.FromNts(New NetTopologySuite.Geometries.LineString(pts.ToArray()), Map.SpatialReference)
         End Function
+        ' In the host program (which echoes what it shows), runs the action after this prompt line, so that the
+        ' prompt goes on while a dialog it opens is up; at once otherwise (tests).
+        Private Shared Sub Later(action As Action)
+            Dim ctx = Threading.SynchronizationContext.Current
+            If DialogWatcher.Echo AndAlso ctx IsNot Nothing Then ctx.Post(Sub(o) action(), Nothing) Else action()
+        End Sub
 
         ' Runs one prompt line and returns what the host shows for it.
         Public Function Run(line As String) As String
@@ -156,7 +162,7 @@ Namespace ArcMapStandIn
                     ElseIf Not item.Command.Enabled Then
                         out.AppendLine(w(1) & " is disabled")
                     Else
-                        App.RunItem(item)
+                        Later(Sub() App.RunItem(item))
                         out.AppendLine("ran " & w(1))
                     End If
                 Case "tool"
@@ -199,7 +205,8 @@ Namespace ArcMapStandIn
                     FormPrompt.SetValue(FormPrompt.Find(w(1), w(2)), String.Join(" ", w.Skip(3)))
                     out.AppendLine(w(2) & " = " & FormPrompt.Find(w(1), w(2)).Text)
                 Case "press"
-                    CType(FormPrompt.Find(w(1), w(2)), Button).PerformClick()
+                    Dim button = CType(FormPrompt.Find(w(1), w(2)), Button)
+                    Later(Sub() button.PerformClick())
                     out.AppendLine("pressed " & w(2))
                 Case "row"
                     FormPrompt.RowAction(CType(FormPrompt.Find(w(1), w(2)), DataGrid), Integer.Parse(w(3)), If(w.Length > 4, w(4).ToLowerInvariant(), "click"))
@@ -213,6 +220,18 @@ Namespace ArcMapStandIn
                 Case "gps"
                     GpsFeed.SetFix(Num(w(1)), Num(w(2)), If(w.Length > 3, Num(w(3)), CType(Nothing, Double?)))
                     out.AppendLine("gps fix " & String.Join(" ", w.Skip(1)))
+                Case "file"
+                    ' Answers the open file dialog: types the path and presses Open.
+                    Dim fd = Application.OpenForms.Cast(Of Form)().Last(Function(x) x.Visible AndAlso Not x.GetType().Name.EndsWith("MessageBoxForm"))
+                    Dim all = FormPrompt.Controls(fd)
+                    all.OfType(Of ComboBox)().First(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown).Text = String.Join(" ", w.Skip(1))
+                    Dim open = all.OfType(Of Button)().First(Function(x) x.Text.Replace("&", "") = "Open")
+                    Later(Sub() open.PerformClick())
+                    out.AppendLine("file " & String.Join(" ", w.Skip(1)))
+                Case "map"
+                    Dim mc = CType(FormPrompt.Find(w(1), w(2)), ESRI.ArcGIS.MapControl.AxMapControl)
+                    If w(3).ToLowerInvariant() = "down" Then mc.MouseDownAt(Num(w(4)), Num(w(5))) Else mc.MouseMoveAt(Num(w(4)), Num(w(5)))
+                    out.AppendLine("mouse " & w(3) & " on " & w(2))
                 Case Else
                     out.AppendLine("unknown command " & w(0))
             End Select

@@ -17,6 +17,15 @@ Namespace ArcMapStandIn
             Return f
         End Function
 
+        ' The form and all the controls in it.
+        Public Shared Function Controls(parent As Control) As List(Of Control)
+            Dim all As New List(Of Control) From {parent}
+            For Each c As Control In parent.Controls
+                all.AddRange(Controls(c))
+            Next
+            Return all
+        End Function
+
         Public Shared Function Find(formName As String, name As String) As Control
             Dim found = OpenForm(formName).Controls.Find(name, True)
             If found.Length = 0 Then Throw New ArgumentException("No control " & name & " on " & formName)
@@ -57,6 +66,8 @@ Namespace ArcMapStandIn
                 ElseIf TypeOf c Is ListBox Then
                     Dim lb = CType(c, ListBox)
                     line &= "[" & String.Join(" | ", Enumerable.Range(0, lb.Items.Count).Select(Function(i) If(lb.GetSelected(i), "*", "") & lb.GetItemText(lb.Items(i)))) & "]"
+                ElseIf TypeOf c Is ESRI.ArcGIS.MapControl.AxMapControl Then
+                    line &= CType(CType(c, ESRI.ArcGIS.MapControl.AxMapControl).Map.BasicGraphicsLayer, ESRI.ArcGIS.Carto.GraphicsLayerClass).Elements.Count & " graphics"
                 ElseIf Not c.Enabled Then
                     line &= c.Text & " (disabled)"
                 ElseIf g IsNot Nothing Then
