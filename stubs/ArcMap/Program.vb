@@ -9,7 +9,6 @@ Module Program
         Dim invoker As New Form()
         Dim handle = invoker.Handle
         DialogWatcher.Echo = True
-        DialogWatcher.AcceptForms = True
         Dim session As New Session(args)
         Console.WriteLine("ArcMap started: " & session.App.Doc.Map.LayerCount & " layer(s), " & session.App.Toolbars.Count & " toolbar(s), " & session.App.Extensions.Count & " extension(s)")
         Dim reader As New Thread(

@@ -23,6 +23,7 @@ Namespace ArcMapStandIn
         ' What the user enters in a modal form before pressing OK (set by a test); the form is then accepted.
         Public Shared FillForm As Action(Of Form)
         <ThreadStatic> Private Shared m_timer As Timer
+        Private Shared ReadOnly m_accepted As New HashSet(Of Form)
 
         Public Shared Sub Start()
             If m_timer IsNot Nothing Then Return
@@ -34,7 +35,14 @@ Namespace ArcMapStandIn
         Private Shared Sub Tick(sender As Object, e As EventArgs)
             For Each f In Application.OpenForms.Cast(Of Form)().ToList()
                 If (AcceptForms OrElse FillForm IsNot Nothing) AndAlso f.Modal AndAlso f.Visible AndAlso f.AcceptButton IsNot Nothing AndAlso Not f.GetType().Name.EndsWith("MessageBoxForm") Then
-                    If Echo Then Console.WriteLine("dialog: " & f.Text & " [OK]")
+                    ' A form that refused OK is cancelled, as a user would give up.
+                    If m_accepted.Contains(f) Then
+                        If f.CancelButton IsNot Nothing Then f.CancelButton.PerformClick() Else f.Close()
+                        Continue For
+                    End If
+                    m_accepted.Add(f)
+                    Dim shown = f
+                    AddHandler f.VisibleChanged, Sub() If Not shown.Visible Then m_accepted.Remove(shown)
                     If FillForm IsNot Nothing Then FillForm(f)
                     If f.DialogResult = DialogResult.None Then f.AcceptButton.PerformClick()
                     Continue For

@@ -54,6 +54,12 @@ Public Class QaQcTests
         ' soils_a as the domain: its symbols (a NULL and an empty one among them) are 10, 20, 12 and the blank.
         Host.Run(s, "click CALVATIA.IllegalSymbols", "set Illegal cbDomains soils_a", "set Illegal cbNull false", "press Illegal btnSearch")
         Assert.Equal({"domain 2 15 is outside domain", "soils_b 3 15 is outside domain", "soils_b 5 99 is outside domain"}, Host.IllegalItems(s))
+        ' The inspector then replaces the symbol of an item's polygon.
+        DialogWatcher.FillForm = Sub(f) f.Controls.OfType(Of TextBox)().Single().Text = "12"
+        Host.Run(s, "click EditToolbar.QCErrorInspectorCommand", "row QCErrorInspector dataGrid1 0 right", "menu QCErrorInspector dataGrid1 Replace Symbol")
+        DialogWatcher.FillForm = Nothing
+        Dim domainClass = CType(s.FindLayer("domain"), ESRI.ArcGIS.Carto.IFeatureLayer).FeatureClass
+        Assert.Equal("12", domainClass.GetFeature(2).Value(domainClass.FindField("MUSYM")))
         Assert.Empty(DialogWatcher.Messages)
     End Sub
 
