@@ -1,23 +1,15 @@
 using System;
 using System.Globalization;
-using System.Windows.Forms;
 using ESRI.ArcGIS.Editor;
 
 namespace EditToolbar {
     /// <summary>
-    /// Modeless dialog for the stream mode tolerance. The command makes one and reuses it: it
-    /// sets EditProps, which fills in the current tolerance, then shows the form. OK writes the
-    /// entered value back and hides the form; Cancel and the close box only hide it.
+    /// Modeless dialog for the stream mode tolerance; the command sets EditProps before showing it.
     /// </summary>
-    public class StreamTolDialog : System.Windows.Forms.Form {
-        private System.Windows.Forms.Label label1;
-        private System.Windows.Forms.TextBox textBoxTolerance;
-        private System.Windows.Forms.Button buttonOK;
-        private System.Windows.Forms.Button buttonCancel;
+    public class StreamTolDialog : ToleranceDialog {
         private IEditProperties editProps;
 
-        public StreamTolDialog() {
-            InitializeComponent();
+        public StreamTolDialog() : base("Stream Tolerance", "Tolerance (map units):") {
         }
 
         /// <summary>The editor properties whose StreamTolerance (in map units) is edited; may be null.</summary>
@@ -31,92 +23,16 @@ namespace EditToolbar {
             }
         }
 
-        #region Windows Form Designer generated code
-        private void InitializeComponent() {
-            this.label1 = new System.Windows.Forms.Label();
-            this.textBoxTolerance = new System.Windows.Forms.TextBox();
-            this.buttonOK = new System.Windows.Forms.Button();
-            this.buttonCancel = new System.Windows.Forms.Button();
-            this.SuspendLayout();
-            // 
-            // label1
-            // 
-            this.label1.Location = new System.Drawing.Point(8, 11);
-            this.label1.Name = "label1";
-            this.label1.Size = new System.Drawing.Size(120, 16);
-            this.label1.Text = "Tolerance (map units):";
-            // 
-            // textBoxTolerance
-            // 
-            this.textBoxTolerance.Location = new System.Drawing.Point(132, 8);
-            this.textBoxTolerance.Name = "textBoxTolerance";
-            this.textBoxTolerance.Size = new System.Drawing.Size(80, 20);
-            this.textBoxTolerance.TabIndex = 0;
-            // 
-            // buttonOK
-            // 
-            this.buttonOK.Location = new System.Drawing.Point(56, 40);
-            this.buttonOK.Name = "buttonOK";
-            this.buttonOK.Size = new System.Drawing.Size(75, 23);
-            this.buttonOK.TabIndex = 1;
-            this.buttonOK.Text = "OK";
-            this.buttonOK.Click += new System.EventHandler(this.buttonOK_Click);
-            // 
-            // buttonCancel
-            // 
-            this.buttonCancel.Location = new System.Drawing.Point(137, 40);
-            this.buttonCancel.Name = "buttonCancel";
-            this.buttonCancel.Size = new System.Drawing.Size(75, 23);
-            this.buttonCancel.TabIndex = 2;
-            this.buttonCancel.Text = "Cancel";
-            this.buttonCancel.Click += new System.EventHandler(this.buttonCancel_Click);
-            // 
-            // StreamTolDialog
-            // 
-            this.AcceptButton = this.buttonOK;
-            this.CancelButton = this.buttonCancel;
-            this.ClientSize = new System.Drawing.Size(220, 72);
-            this.Controls.Add(this.label1);
-            this.Controls.Add(this.textBoxTolerance);
-            this.Controls.Add(this.buttonOK);
-            this.Controls.Add(this.buttonCancel);
-            this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow;
-            this.Name = "StreamTolDialog";
-            this.ShowInTaskbar = false;
-            // The command sets Left and Top to place the dialog at the cursor.
-            this.StartPosition = System.Windows.Forms.FormStartPosition.Manual;
-            this.Text = "Stream Tolerance";
-            this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.StreamTolDialog_FormClosing);
-            this.ResumeLayout(false);
-            this.PerformLayout();
-        }
-        #endregion
-
-        private void buttonOK_Click(object sender, System.EventArgs e) {
+        protected override bool WriteTolerance(string text) {
             double tolerance;
-            if(!Double.TryParse(textBoxTolerance.Text.Trim(), NumberStyles.Float, CultureInfo.CurrentCulture, out tolerance) || tolerance < 0){
-                MessageBox.Show("Please enter a number of 0 or more.", this.Text);
-                return;
+            if(!Double.TryParse(text, NumberStyles.Float, CultureInfo.CurrentCulture, out tolerance) || tolerance < 0){
+                return Refuse("Please enter a number of 0 or more.");
             }
             if(editProps == null){
-                MessageBox.Show("The editor was not found, so the stream tolerance cannot be set.", this.Text);
-                return;
+                return Refuse("The editor was not found, so the stream tolerance cannot be set.");
             }
             editProps.StreamTolerance = tolerance;
-            this.Hide();
-        }
-
-        private void buttonCancel_Click(object sender, System.EventArgs e) {
-            this.Hide();
-        }
-
-        private void StreamTolDialog_FormClosing(object sender, System.Windows.Forms.FormClosingEventArgs e) {
-            // The command shows this same form again on its next click, so closing by the user
-            // only hides it.
-            if(e.CloseReason == CloseReason.UserClosing){
-                e.Cancel = true;
-                this.Hide();
-            }
+            return true;
         }
     }
 }

@@ -22,7 +22,6 @@ Namespace ArcMapStandIn
         Public ReadOnly Doc As MxDocument
         Public ReadOnly Status As New StatusBar()
         Public ReadOnly TemplateList As New Templates()
-        Private ReadOnly m_commandBars As New CommandBars()
         Private ReadOnly m_commands As New Dictionary(Of String, ICommand)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly m_standalone As New Dictionary(Of String, CommandItem)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly m_windows As New Dictionary(Of String, DockableWindow)(StringComparer.OrdinalIgnoreCase)
@@ -61,8 +60,7 @@ Namespace ArcMapStandIn
             For Each f In files
                 app.Doc.AddFile(f)
             Next
-            app.Doc.TemplatePath = Path.Combine(Path.GetTempPath(), "Untitled.mxd")
-            app.TemplateList.Paths.Add(app.Doc.TemplatePath)
+            app.TemplateList.Paths.Add(Path.Combine(Path.GetTempPath(), "Untitled.mxd"))
             For Each t In AddInClasses.OfKind(Of IExtension)()
                 Dim ext = Activator.CreateInstance(t)
                 app.Extensions.Add(ext)
@@ -347,7 +345,6 @@ Namespace ArcMapStandIn
         Private ReadOnly m_app As MxApplication
         Public ReadOnly Map As New MapClass()
         Public Selected As Object
-        Public TemplatePath As String
         Public Property Title As String = "Untitled" Implements IDocument.Title
 
         Public Event OpenDocument As IDocumentEvents_OpenDocumentEventHandler Implements IDocumentEvents_Event.OpenDocument
