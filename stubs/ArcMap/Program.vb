@@ -17,7 +17,12 @@ Module Program
                 While line IsNot Nothing AndAlso line.Trim().ToLowerInvariant() <> "quit"
                     Dim cmd = line
                     invoker.Invoke(New MethodInvoker(Sub() RunLine(session, cmd)))
+                    WaitSettled(invoker)
                     line = Console.ReadLine()
+                End While
+                ' Dialogs still up are closed first (the code that opened them goes on), then the host ends.
+                While CBool(invoker.Invoke(New Func(Of Boolean)(AddressOf CloseDialogs)))
+                    WaitSettled(invoker)
                 End While
                 invoker.Invoke(New MethodInvoker(Sub() RunLine(session, "quit")))
                 invoker.BeginInvoke(New MethodInvoker(Sub() Application.ExitThread()))
@@ -26,6 +31,21 @@ Module Program
         reader.Start()
         Application.Run()
     End Sub
+
+    ' The next line waits until this one has settled: its message boxes answered, or its dialog up.
+    Private Sub WaitSettled(invoker As Form)
+        While Not CBool(invoker.Invoke(New Func(Of Boolean)(AddressOf Session.Settled)))
+            Thread.Sleep(20)
+        End While
+    End Sub
+
+    Private Function CloseDialogs() As Boolean
+        Dim up = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).ToList()
+        For Each f In up
+            f.Close()
+        Next
+        Return up.Count > 0
+    End Function
 
     Private Sub RunLine(session As Session, line As String)
         Try

@@ -81,6 +81,7 @@ Namespace ESRI.ArcGIS.EditorExt
             Dim source = CType(layer, IRasterLayer).FilePath
             outPath = Path.Combine(m_folder, layer.Name & Path.GetExtension(source))
             File.Copy(source, outPath, True)
+            If extent IsNot Nothing Then FileRaster.SavedExtents(FileRaster.FullPathOf(outPath)) = extent
         End Sub
 
         Public Sub Flush() Implements IArcPadDataTransfer.Flush

@@ -176,11 +176,14 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
-        ' The grid's extent; empty for a raster whose cells are not read.
+        ' The grid's extent, or the clip's for a raster saved from a clip; empty for another raster whose cells are not read.
         Public ReadOnly Property AreaOfInterest As IEnvelope Implements ILayer.AreaOfInterest
             Get
                 Dim e As IEnvelope = New EnvelopeClass()
-                If m_grid Is Nothing Then
+                Dim clip As IEnvelope = Nothing
+                If m_grid Is Nothing AndAlso FileRaster.SavedExtents.TryGetValue(FileRaster.FullPathOf(FilePath), clip) Then
+                    e.PutCoords(clip.XMin, clip.YMin, clip.XMax, clip.YMax)
+                ElseIf m_grid Is Nothing Then
                     e.SetEmpty()
                 Else
                     e.PutCoords(m_grid.XMin, m_grid.YMin, m_grid.XMin + m_grid.Cols * m_grid.CellSize, m_grid.YMin + m_grid.Rows * m_grid.CellSize)

@@ -137,7 +137,7 @@ Namespace ESRI.ArcGIS.DataSourcesFile
             If wkt <> "" Then opts.Projection = wkt
             Using w = Shapefile.OpenWrite(shp, opts)
                 For Each r In fc.Table.Select("", "[" & fc.Table.Columns(0).ColumnName & "] ASC")
-                    w.Geometry = If(IsDBNull(r(1)), Nothing, CType(r(1), NtsGeometry))
+                    w.Geometry = If(IsDBNull(r(1)), NullShapeOf(fc.ShapeType), CType(r(1), NtsGeometry))
                     For i = 2 To fields.FieldCount - 1
                         w.Fields(i - 2).Value = If(IsDBNull(r(i)), Nothing, r(i))
                     Next
@@ -169,6 +169,16 @@ Namespace ESRI.ArcGIS.DataSourcesFile
                 Case ShapeType.PolyLine, ShapeType.PolyLineM, ShapeType.PolyLineZM : Return esriGeometryType.esriGeometryPolyline
                 Case ShapeType.Polygon, ShapeType.PolygonM, ShapeType.PolygonZM : Return esriGeometryType.esriGeometryPolygon
                 Case Else : Return esriGeometryType.esriGeometryNull
+            End Select
+        End Function
+
+        ' An empty geometry of the kind the class holds: the writer stores it as a null shape.
+        Private Shared Function NullShapeOf(ByVal t As esriGeometryType) As NtsGeometry
+            Select Case t
+                Case esriGeometryType.esriGeometryPoint : Return NetTopologySuite.Geometries.Point.Empty
+                Case esriGeometryType.esriGeometryMultipoint : Return NetTopologySuite.Geometries.MultiPoint.Empty
+                Case esriGeometryType.esriGeometryPolyline : Return NetTopologySuite.Geometries.MultiLineString.Empty
+                Case Else : Return NetTopologySuite.Geometries.MultiPolygon.Empty
             End Select
         End Function
 

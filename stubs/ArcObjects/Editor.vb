@@ -242,7 +242,7 @@ Namespace ESRI.ArcGIS.Editor
             ArcMapStandIn.HostLog.Add("start editing " & workspace.PathName)
         End Sub
         Public Sub StopEditing(saveChanges As Boolean) Implements IEditor.StopEditing
-            If m_state <> esriEditState.esriStateEditing Then Throw New COMException("Not editing.")
+            If m_state <> esriEditState.esriStateEditing Then Return
             CType(m_workspace, IWorkspaceEdit).StopEditing(saveChanges)
             m_state = esriEditState.esriStateNotEditing
             ArcMapStandIn.HostLog.Add("stop editing, save " & saveChanges)
@@ -313,7 +313,7 @@ Namespace ESRI.ArcGIS.Editor
 
         Private Sub Cut(f As IFeature, line As NetTopologySuite.Geometries.Geometry)
             Dim poly = GeometryBridge.ToNts(f.Shape)
-            If poly.Dimension <> NetTopologySuite.Geometries.Dimension.Surface Then Return
+            If poly.Dimension <> NetTopologySuite.Geometries.Dimension.Surface OrElse Not line.Intersects(poly) Then Return
             Dim polygonizer As New NetTopologySuite.Operation.Polygonize.Polygonizer()
             polygonizer.Add(poly.Boundary.Union(line))
             Dim pieces = polygonizer.GetPolygons().Where(Function(p) poly.Contains(p.InteriorPoint)).ToList()

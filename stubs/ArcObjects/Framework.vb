@@ -5,9 +5,9 @@ Imports ESRI.ArcGIS.esriSystem
 Namespace ESRI.ArcGIS.Framework
 
     Public Enum esriExtensionState
-        esriESEnabled = 0
-        esriESDisabled = 1
-        esriESUnavailable = 2
+        esriESEnabled = 1
+        esriESDisabled = 2
+        esriESUnavailable = 4
     End Enum
 
     <Flags>

@@ -40,6 +40,12 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Public ReadOnly FilePath As String
         Public Property ClipExtent As IEnvelope
+        ' The extent of each raster file saved from a clip, by its full path: a layer made from the file has it.
+        Public Shared ReadOnly SavedExtents As New Dictionary(Of String, IEnvelope)
+
+        Public Shared Function FullPathOf(ByVal file As String) As String
+            Return Path.GetFullPath(file.Replace("\"c, "/"c))
+        End Function
 
         Public Sub New(ByVal filePath As String)
             Me.FilePath = filePath
@@ -84,6 +90,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             Else
                 File.Copy(FilePath, target, True)
             End If
+            If ClipExtent IsNot Nothing Then SavedExtents(FullPathOf(target)) = ClipExtent
             Return New FileRaster(target)
         End Function
 

@@ -53,7 +53,7 @@ Namespace ESRI.ArcGIS.Carto
         Public Shared Sub SetFix(latitude As Double, longitude As Double, Optional altitude As Double? = Nothing)
             Fix = New esriGpsPositionInfo With {.latitude = latitude, .longitude = longitude,
                 .altitude = altitude.GetValueOrDefault(), .altitudeValid = If(altitude.HasValue, 1, 0)}
-            HasFix = True
+            HasFix = latitude <> 0 OrElse longitude <> 0
         End Sub
 
         Public ReadOnly Property CurrentPosition As esriGpsPositionInfo Implements IGpsRealTimeFeed.CurrentPosition

@@ -65,6 +65,8 @@ Namespace ArcMapStandIn
                 Dim ext = Activator.CreateInstance(t)
                 app.Extensions.Add(ext)
                 CType(ext, IExtension).Startup(CObj(app))
+                ' Each extension is enabled, as one ticked in ArcMap's Extensions dialog.
+                If TypeOf ext Is IExtensionConfig Then CType(ext, IExtensionConfig).State = esriExtensionState.esriESEnabled
             Next
             app.BuildToolbars()
             app.Doc.RaiseOpen()

@@ -93,6 +93,11 @@ Namespace ArcMapStandIn
             Return Double.Parse(s, Globalization.CultureInfo.InvariantCulture)
         End Function
 
+        ' The text of the line after its first n words, as typed.
+        Private Shared Function Rest(line As String, n As Integer) As String
+            Return Text.RegularExpressions.Regex.Match(line.Trim(), "^(\S+\s+){" & n & "}(.*)$").Groups(2).Value
+        End Function
+
         ' The line through the coordinates X Y X Y … that follow the command word.
         Private Function LineOf(w As String()) As IGeometry
             Dim pts As New List(Of NetTopologySuite.Geometries.Coordinate)
@@ -101,12 +106,36 @@ Namespace ArcMapStandIn
             Next
             Return GeometryBridge.FromNts(New NetTopologySuite.Geometries.LineString(pts.ToArray()), Map.SpatialReference)
         End Function
+        ' Actions that Later posted and that have not started yet, and those still running.
+        Private Shared m_posted, m_running As Integer
+
         ' In the host program (which echoes what it shows), runs the action after this prompt line, so that the
         ' prompt goes on while a dialog it opens is up; at once otherwise (tests).
         Private Shared Sub Later(action As Action)
             Dim ctx = Threading.SynchronizationContext.Current
-            If DialogWatcher.Echo AndAlso ctx IsNot Nothing Then ctx.Post(Sub(o) action(), Nothing) Else action()
+            If Not DialogWatcher.Echo OrElse ctx Is Nothing Then
+                action()
+                Return
+            End If
+            m_posted += 1
+            ctx.Post(Sub(o)
+                         m_posted -= 1
+                         m_running += 1
+                         Try
+                             action()
+                         Finally
+                             m_running -= 1
+                         End Try
+                     End Sub, Nothing)
         End Sub
+
+        ' The last line has settled once what it posted has started, no message box is up, and what still runs waits
+        ' in a modal dialog (the next line answers it).
+        Public Shared Function Settled() As Boolean
+            Dim shown = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToList()
+            If m_posted > 0 OrElse shown.Any(Function(f) f.GetType().Name.EndsWith("MessageBoxForm")) Then Return False
+            Return m_running = 0 OrElse shown.Any(Function(f) f.Modal AndAlso f.DialogResult = DialogResult.None)
+        End Function
 
         ' Runs one prompt line and returns what the host shows for it.
         Public Function Run(line As String) As String
@@ -181,11 +210,14 @@ Namespace ArcMapStandIn
                     Dim tool = TryCast(App.CurrentTool?.Command, ITool)
                     If tool Is Nothing Then Return "no current tool" & vbLf
                     Dim s = ScreenOf(w(1), w(2))
-                    Select Case w(0).ToLowerInvariant()
-                        Case "down" : tool.OnMouseDown(1, 0, s.Item1, s.Item2)
-                        Case "move" : tool.OnMouseMove(1, 0, s.Item1, s.Item2)
-                        Case "up" : tool.OnMouseUp(1, 0, s.Item1, s.Item2)
-                    End Select
+                    Dim button = w(0).ToLowerInvariant()
+                    Later(Sub()
+                              Select Case button
+                                  Case "down" : tool.OnMouseDown(1, 0, s.Item1, s.Item2)
+                                  Case "move" : tool.OnMouseMove(1, 0, s.Item1, s.Item2)
+                                  Case "up" : tool.OnMouseUp(1, 0, s.Item1, s.Item2)
+                              End Select
+                          End Sub)
                 Case "track"
                     RubberLineClass.NextTrack = LineOf(w)
                     out.AppendLine("next track has " & (w.Length - 1) \ 2 & " points")
@@ -210,7 +242,7 @@ Namespace ArcMapStandIn
                 Case "form"
                     out.Append(If(w.Length = 1, FormPrompt.List(), FormPrompt.Show(w(1))))
                 Case "set"
-                    FormPrompt.SetValue(FormPrompt.Find(w(1), w(2)), String.Join(" ", w.Skip(3)))
+                    FormPrompt.SetValue(FormPrompt.Find(w(1), w(2)), Rest(line, 3))
                     out.AppendLine(w(2) & " = " & FormPrompt.Find(w(1), w(2)).Text)
                 Case "press"
                     Dim button = CType(FormPrompt.Find(w(1), w(2)), Button)
@@ -220,8 +252,9 @@ Namespace ArcMapStandIn
                     FormPrompt.RowAction(CType(FormPrompt.Find(w(1), w(2)), DataGrid), Integer.Parse(w(3)), If(w.Length > 4, w(4).ToLowerInvariant(), "click"))
                     out.AppendLine(If(w.Length > 4, w(4), "click") & " row " & w(3))
                 Case "menu"
-                    FormPrompt.MenuClick(FormPrompt.Find(w(1), w(2)), String.Join(" ", w.Skip(3)))
-                    out.AppendLine("chose " & String.Join(" ", w.Skip(3)))
+                    Dim c = FormPrompt.Find(w(1), w(2))
+                    Later(Sub() FormPrompt.MenuClick(c, Rest(line, 3)))
+                    out.AppendLine("chose " & Rest(line, 3))
                 Case "extent"
                     Dim e = Map.Extent
                     out.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "extent {0} {1} {2} {3}", e.XMin, e.YMin, e.XMax, e.YMax))
@@ -229,13 +262,13 @@ Namespace ArcMapStandIn
                     GpsFeed.SetFix(Num(w(1)), Num(w(2)), If(w.Length > 3, Num(w(3)), CType(Nothing, Double?)))
                     out.AppendLine("gps fix " & String.Join(" ", w.Skip(1)))
                 Case "file"
-                    ' Answers the open file dialog: types the path and presses Open.
+                    ' Answers the open or save file dialog: types the path and presses Open or Save.
                     Dim fd = Application.OpenForms.Cast(Of Form)().Last(Function(x) x.Visible AndAlso Not x.GetType().Name.EndsWith("MessageBoxForm"))
                     Dim all = FormPrompt.Controls(fd)
-                    all.OfType(Of ComboBox)().First(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown).Text = String.Join(" ", w.Skip(1))
-                    Dim open = all.OfType(Of Button)().First(Function(x) x.Text.Replace("&", "") = "Open")
+                    all.OfType(Of ComboBox)().First(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown).Text = Rest(line, 1)
+                    Dim open = all.OfType(Of Button)().First(Function(x) {"Open", "Save"}.Contains(x.Text.Replace("&", "")))
                     Later(Sub() open.PerformClick())
-                    out.AppendLine("file " & String.Join(" ", w.Skip(1)))
+                    out.AppendLine("file " & Rest(line, 1))
                 Case "map"
                     Dim mc = CType(FormPrompt.Find(w(1), w(2)), ESRI.ArcGIS.MapControl.AxMapControl)
                     If w(3).ToLowerInvariant() = "down" Then mc.MouseDownAt(Num(w(4)), Num(w(5))) Else mc.MouseMoveAt(Num(w(4)), Num(w(5)))

@@ -61,11 +61,12 @@ Namespace ArcMapStandIn
                 Dim g = TryCast(c, DataGrid)
                 If TypeOf c Is ComboBox Then
                     line &= c.Text & " [" & String.Join(" | ", CType(c, ComboBox).Items.Cast(Of Object)()) & "]"
-                ElseIf TypeOf c Is CheckBox Then
-                    line &= c.Text & " " & CType(c, CheckBox).Checked.ToString()
+                ElseIf TypeOf c Is CheckBox OrElse TypeOf c Is RadioButton Then
+                    line &= c.Text & " " & CObj(c).Checked.ToString()
                 ElseIf TypeOf c Is ListBox Then
                     Dim lb = CType(c, ListBox)
-                    line &= "[" & String.Join(" | ", Enumerable.Range(0, lb.Items.Count).Select(Function(i) If(lb.GetSelected(i), "*", "") & lb.GetItemText(lb.Items(i)))) & "]"
+                    Dim clb = TryCast(c, CheckedListBox)
+                    line &= "[" & String.Join(" | ", Enumerable.Range(0, lb.Items.Count).Select(Function(i) If(lb.GetSelected(i), "*", "") & lb.GetItemText(lb.Items(i)) & If(clb Is Nothing, "", "=" & clb.GetItemChecked(i).ToString()))) & "]"
                 ElseIf TypeOf c Is ESRI.ArcGIS.MapControl.AxMapControl Then
                     line &= CType(CType(c, ESRI.ArcGIS.MapControl.AxMapControl).Map.BasicGraphicsLayer, ESRI.ArcGIS.Carto.GraphicsLayerClass).Elements.Count & " graphics"
                 ElseIf Not c.Enabled Then
@@ -89,20 +90,25 @@ Namespace ArcMapStandIn
             Next
         End Sub
 
-        ' Chooses a combo box item (or types the text), selects a list box item, ticks a check box (true/false), or
-        ' types into the control.
+        ' Chooses a combo box item (or types the text), selects a list box item, ticks a checked list box item
+        ' (ITEM=true/false), checks a check box or radio button (true/false), or types into the control.
         Public Shared Sub SetValue(c As Control, value As String)
             Dim cb = TryCast(c, ComboBox)
             Dim lb = TryCast(c, ListBox)
-            If lb IsNot Nothing Then
+            Dim clb = TryCast(c, CheckedListBox)
+            If clb IsNot Nothing Then
+                Dim i = clb.FindStringExact(value.Substring(0, value.LastIndexOf("="c)))
+                If i < 0 Then Throw New ArgumentException("No item " & value & " in " & c.Name)
+                clb.SetItemChecked(i, Boolean.Parse(value.Substring(value.LastIndexOf("="c) + 1)))
+            ElseIf lb IsNot Nothing Then
                 Dim i = lb.FindStringExact(value)
                 If i < 0 Then Throw New ArgumentException("No item " & value & " in " & c.Name)
                 lb.SetSelected(i, True)
             ElseIf cb IsNot Nothing Then
                 Dim i = cb.FindStringExact(value)
                 If i >= 0 Then cb.SelectedIndex = i Else cb.Text = value
-            ElseIf TypeOf c Is CheckBox Then
-                CType(c, CheckBox).Checked = Boolean.Parse(value)
+            ElseIf TypeOf c Is CheckBox OrElse TypeOf c Is RadioButton Then
+                CObj(c).Checked = Boolean.Parse(value)
             Else
                 c.Text = value
             End If
@@ -113,6 +119,12 @@ Namespace ArcMapStandIn
             For i = 0 To Rows(g).Count - 1
                 g.UnSelect(i)
             Next
+            ' The grid scrolls to show row n, as a user scrolls to it before clicking.
+            If g.HitTest(g.GetCellBounds(n, 0).Location).Type <> DataGrid.HitTestType.Cell Then
+                Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                Dim bar = CType(GetType(DataGrid).GetProperty("VertScrollBar", flags).GetValue(g), ScrollBar)
+                GetType(DataGrid).GetMethod("GridVScrolled", flags).Invoke(g, {bar, New ScrollEventArgs(ScrollEventType.ThumbPosition, Math.Min(n, bar.Maximum - bar.LargeChange + 1))})
+            End If
             g.Select(n)
             Select Case action
                 Case "double"

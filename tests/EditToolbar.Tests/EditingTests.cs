@@ -170,6 +170,13 @@ namespace EditToolbar.Tests
 			// The listener fires once: a second sketch cuts but does not attribute again.
 			s.Run("sketch 480170 4979990 480170 4980110");
 			Assert.DoesNotContain("ran esriEditor.AttributionCommand", Log());
+			// A sketch that misses a selected multipart piece leaves it whole.
+			IFeatureClass soils = ((IFeatureLayer)s.FindLayer("soils")).FeatureClass;
+			int count = soils.FeatureCount(null), multipart = Enumerable.Range(0, count).First(i => ((ESRI.ArcGIS.Geometry.IPolygon4)Feature(s, i).Shape).ExteriorRingCount > 1);
+			s.Run("select none");
+			s.Run("select soils " + multipart);
+			s.Run("sketch 481000 4981000 481100 4981100");
+			Assert.Equal(count, soils.FeatureCount(null));
 		}
 
 		[Fact]

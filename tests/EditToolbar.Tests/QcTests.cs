@@ -171,6 +171,8 @@ namespace EditToolbar.Tests
 			RightClick(inspector, 3, "Replace Symbol");
 			Assert.Equal("Zz", Soils(s).GetFeature(2).get_Value(Soils(s).FindField("MUSYM")));
 
+			// Edit Attributes opens its own edit session, also when none is open.
+			s.Run("edit stop");
 			HostLog.Take();
 			RightClick(inspector, 0, "Edit Attributes");
 			Assert.Contains("ran esriEditor.AttributionCommand", HostLog.Take());

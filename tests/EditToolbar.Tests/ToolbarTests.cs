@@ -109,6 +109,10 @@ namespace EditToolbar.Tests
 			{
 				host.StandardInput.WriteLine("click EditToolbar.ToolbarSwitchNext");
 				host.StandardInput.WriteLine("toolbars");
+				// Lines piped at once run one after another: the dialog's change is made before quit.
+				host.StandardInput.WriteLine("click EditToolbar.ShowPreferencesDialog");
+				host.StandardInput.WriteLine("set ExtensionPreferences comboBoxDock Right");
+				host.StandardInput.WriteLine("press ExtensionPreferences buttonOK");
 				host.StandardInput.WriteLine("quit");
 				string output = host.StandardOutput.ReadToEnd();
 				Assert.True(host.WaitForExit(60000));
@@ -117,6 +121,7 @@ namespace EditToolbar.Tests
 			Assert.True(File.Exists(Host.PrefsFile(home)));
 			DEPrefs saved = (DEPrefs)new XmlSerializer(typeof(DEPrefs)).Deserialize(new StringReader(File.ReadAllText(Host.PrefsFile(home))));
 			Assert.Equal(2, saved.loadoutNames.Count);
+			Assert.Equal(ESRI.ArcGIS.Framework.esriDockFlags.esriDockRight, saved.dockSide);
 		}
 
 		[Fact]

@@ -98,7 +98,8 @@ Public Class Launch3dViewTests
             Assert.Equal(TempFolder & "/dem.tif", CType(CType(p.BaseSurface, IRasterSurface).RasterBand, FileRasterBand).Raster.FilePath)
             Assert.Equal(If(TypeOf l Is IRasterLayer, 10, 0), CInt(p.DepthPriorityValue))
         Next
-        Assert.Equal({5.0, 5.0, 25.0, 25.0}, {sc.CameraBox.XMin, sc.CameraBox.YMin, sc.CameraBox.XMax, sc.CameraBox.YMax})
+        ' The raster copy has the extent it was clipped to: the view.
+        Assert.Equal({0.0, 0.0, 30.0, 30.0}, {sc.CameraBox.XMin, sc.CameraBox.YMin, sc.CameraBox.XMax, sc.CameraBox.YMax})
         Assert.Empty(DialogWatcher.Messages)
     End Sub
 

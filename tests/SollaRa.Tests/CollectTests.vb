@@ -106,4 +106,17 @@ Public Class CollectTests
         Assert.Equal(1, Points(s, "obs_op").Count)
     End Sub
 
+    <Fact>
+    Public Sub AStoreThatFailsLeavesARowWithNoShapeAndTheNextPointIsSaved()
+        Dim folder = NewFolder()
+        Dim s = Start(PointFile(folder, "obs_op", Utm13, 500000, 3873000))
+        s.Run("gps 35 -105")
+        ClickDialog(s, "SollaRa.CollectGPSPointCmd", Sub(f) Store(f, "", Nothing))
+        ClickDialog(s, "SollaRa.CollectGPSPointCmd", Sub(f) Store(f, "13", Nothing))
+        Assert.Single(DialogWatcher.Messages)
+        Dim saved = NetTopologySuite.IO.Esri.Shapefile.ReadAllFeatures(Path.Combine(folder, "obs_op.shp"))
+        Assert.Equal({"1", "", "13"}, saved.Select(Function(x) Convert.ToString(x.Attributes("obs_id"))))
+        Assert.True(saved(1).Geometry Is Nothing OrElse saved(1).Geometry.IsEmpty)
+    End Sub
+
 End Class
