@@ -123,7 +123,8 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Class FeatureLayerClass
-        Implements FeatureLayer, IFeatureSelection, ILayerExtensions, IFeatureLayerDefinition, ITable
+        Inherits LayerExtensionsBase
+        Implements FeatureLayer, IFeatureSelection, IFeatureLayerDefinition, ITable
         Private m_class As IFeatureClass
         Private m_selection As New SelectionSet(Nothing)
 
@@ -232,20 +233,6 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Property Renderer As IFeatureRenderer = New SimpleRendererClass() Implements IGeoFeatureLayer.Renderer
         Public Property DefinitionExpression As String = "" Implements IFeatureLayerDefinition.DefinitionExpression
-        Private ReadOnly m_extensions As New List(Of Object)
-        Public ReadOnly Property ExtensionCount As Integer Implements ILayerExtensions.ExtensionCount
-            Get
-                Return m_extensions.Count
-            End Get
-        End Property
-        Public ReadOnly Property Extension(index As Integer) As Object Implements ILayerExtensions.Extension
-            Get
-                Return m_extensions(index)
-            End Get
-        End Property
-        Public Sub AddExtension(extension As Object) Implements ILayerExtensions.AddExtension
-            m_extensions.Add(extension)
-        End Sub
 
         ' The layer as a table: its feature class's fields.
         Public ReadOnly Property Fields As IFields Implements IClass.Fields

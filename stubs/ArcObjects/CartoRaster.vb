@@ -96,6 +96,25 @@ Namespace ESRI.ArcGIS.Carto
         Sub AddExtension(extension As Object)
     End Interface
 
+    ' The extensions of a feature or raster layer.
+    Public MustInherit Class LayerExtensionsBase
+        Implements ILayerExtensions
+        Private ReadOnly m_extensions As New List(Of Object)
+        Public ReadOnly Property ExtensionCount As Integer Implements ILayerExtensions.ExtensionCount
+            Get
+                Return m_extensions.Count
+            End Get
+        End Property
+        Public ReadOnly Property Extension(index As Integer) As Object Implements ILayerExtensions.Extension
+            Get
+                Return m_extensions(index)
+            End Get
+        End Property
+        Public Sub AddExtension(extension As Object) Implements ILayerExtensions.AddExtension
+            m_extensions.Add(extension)
+        End Sub
+    End Class
+
     Public Interface IFeatureLayerDefinition
         Property DefinitionExpression As String
     End Interface
@@ -152,9 +171,9 @@ Namespace ESRI.ArcGIS.Carto
 
     ''' <summary>A raster layer over a raster file or GRID folder, named after the file.</summary>
     Public Class RasterLayerClass
-        Implements IRasterLayer, IIdentify, ILayerExtensions, IDataset
+        Inherits LayerExtensionsBase
+        Implements IRasterLayer, IIdentify, IDataset
         Private m_grid As AsciiGrid
-        Private ReadOnly m_extensions As New List(Of Object)
         Public Property Name As String Implements ILayer.Name
         Public Property Visible As Boolean = True Implements ILayer.Visible
         Public ReadOnly Property FilePath As String Implements IRasterLayer.FilePath
@@ -199,20 +218,6 @@ Namespace ESRI.ArcGIS.Carto
             a.Add(New RasterIdentifyObj(v))
             Return a
         End Function
-
-        Public ReadOnly Property ExtensionCount As Integer Implements ILayerExtensions.ExtensionCount
-            Get
-                Return m_extensions.Count
-            End Get
-        End Property
-        Public ReadOnly Property Extension(index As Integer) As Object Implements ILayerExtensions.Extension
-            Get
-                Return m_extensions(index)
-            End Get
-        End Property
-        Public Sub AddExtension(extension As Object) Implements ILayerExtensions.AddExtension
-            m_extensions.Add(extension)
-        End Sub
 
         Private ReadOnly Property DatasetName As String Implements IDataset.Name
             Get
