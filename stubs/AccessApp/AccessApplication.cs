@@ -12,7 +12,6 @@ namespace Microsoft.Office.Interop.Access
 
     internal interface Application
     {
-        bool Visible { get; set; }
         DoCmd DoCmd { get; }
         void OpenCurrentDatabase(string filepath, bool Exclusive, string bstrPassword);
     }
@@ -20,8 +19,6 @@ namespace Microsoft.Office.Interop.Access
     internal class ApplicationClass : Application
     {
         private readonly DoCmd doCmd = new DoCmd();
-
-        public bool Visible { get; set; }
 
         public DoCmd DoCmd
         {

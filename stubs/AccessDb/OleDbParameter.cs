@@ -7,7 +7,6 @@ namespace System.Data.OleDb
 {
     internal class OleDbParameter
     {
-        public string ParameterName;
         public object Value;
     }
 
@@ -19,7 +18,6 @@ namespace System.Data.OleDb
         public OleDbParameter AddWithValue(string parameterName, object value)
         {
             OleDbParameter p = new OleDbParameter();
-            p.ParameterName = parameterName;
             p.Value = value;
             Items.Add(p);
             return p;

@@ -12,8 +12,6 @@ Namespace ESRI.ArcGIS.ADF.BaseClasses
         Protected m_message As String
         Protected m_name As String
         Protected m_toolTip As String
-        Protected m_helpFile As String
-        Protected m_helpID As Integer
         Protected m_enabled As Boolean = True
         Protected m_checked As Boolean
 
@@ -40,16 +38,6 @@ Namespace ESRI.ArcGIS.ADF.BaseClasses
         Public Overridable ReadOnly Property Enabled As Boolean Implements ICommand.Enabled
             Get
                 Return m_enabled
-            End Get
-        End Property
-        Public Overridable ReadOnly Property HelpContextID As Integer Implements ICommand.HelpContextID
-            Get
-                Return m_helpID
-            End Get
-        End Property
-        Public Overridable ReadOnly Property HelpFile As String Implements ICommand.HelpFile
-            Get
-                Return m_helpFile
             End Get
         End Property
         Public Overridable ReadOnly Property Message As String Implements ICommand.Message

@@ -24,7 +24,6 @@ Namespace ESRI.ArcGIS.ArcMapUI
     Public Interface IDocumentEvents_Event
         Event OpenDocument As IDocumentEvents_OpenDocumentEventHandler
         Event NewDocument As IDocumentEvents_NewDocumentEventHandler
-        Event MapsChanged As IDocumentEvents_MapsChangedEventHandler
         Event CloseDocument As IDocumentEvents_CloseDocumentEventHandler
     End Interface
 

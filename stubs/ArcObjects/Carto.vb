@@ -28,7 +28,6 @@ Namespace ESRI.ArcGIS.Carto
         Property Name As String
         Property Visible As Boolean
         ReadOnly Property AreaOfInterest As IEnvelope
-        ReadOnly Property Valid As Boolean
     End Interface
 
     Public Interface IFeatureLayer
@@ -78,12 +77,10 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property LayerCount As Integer
         ReadOnly Property Layers(Optional uid As UID = Nothing, Optional recursive As Boolean = False) As IEnumLayer
         Sub AddLayer(layer As ILayer)
-        Sub DeleteLayer(layer As ILayer)
         Sub ClearSelection()
         ReadOnly Property SelectionCount As Integer
         ReadOnly Property FeatureSelection As Object
         Sub SelectByShape(shape As IGeometry, env As Object, justOne As Boolean)
-        Sub SelectFeature(layer As ILayer, feature As IFeature)
         Property MapScale As Double
         Property SpatialReference As ISpatialReference
         ReadOnly Property MapUnits As esriUnits
@@ -151,11 +148,6 @@ Namespace ESRI.ArcGIS.Carto
         Public ReadOnly Property DisplayFeatureClass As IFeatureClass Implements IGeoFeatureLayer.DisplayFeatureClass
             Get
                 Return m_class
-            End Get
-        End Property
-        Public ReadOnly Property Valid As Boolean Implements ILayer.Valid
-            Get
-                Return m_class IsNot Nothing
             End Get
         End Property
 
@@ -307,10 +299,6 @@ Namespace ESRI.ArcGIS.Carto
             End If
         End Sub
 
-        Public Sub DeleteLayer(layer As ILayer) Implements IMap.DeleteLayer
-            LayerList.Remove(layer)
-        End Sub
-
         Public ReadOnly Property FeatureLayers As List(Of FeatureLayerClass)
             Get
                 Return LayerList.OfType(Of FeatureLayerClass)().ToList()
@@ -351,10 +339,6 @@ Namespace ESRI.ArcGIS.Carto
                 filter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
                 l.SelectFeatures(filter, esriSelectionResultEnum.esriSelectionResultAdd, justOne)
             Next
-        End Sub
-
-        Public Sub SelectFeature(layer As ILayer, feature As IFeature) Implements IMap.SelectFeature
-            CType(layer, IFeatureSelection).Add(feature)
         End Sub
 
         ' Metres across one pixel, at 96 pixels an inch; map units in degrees count 111,320 m a degree.

@@ -189,12 +189,6 @@ Namespace ESRI.ArcGIS.Carto
             If String.IsNullOrEmpty(Name) Then Name = IO.Path.GetFileName(path)
         End Sub
 
-        Public ReadOnly Property Valid As Boolean Implements ILayer.Valid
-            Get
-                Return Raster IsNot Nothing
-            End Get
-        End Property
-
         ' The grid's extent; empty for a raster whose cells are not read.
         Public ReadOnly Property AreaOfInterest As IEnvelope Implements ILayer.AreaOfInterest
             Get

@@ -86,10 +86,6 @@ Namespace ESRI.ArcGIS.DataSourcesFile
             Return fc
         End Function
 
-        Friend Overrides Function DatasetOf(ByVal fc As MemoryFeatureClass) As IFeatureDataset
-            Return Nothing
-        End Function
-
         Friend Overrides ReadOnly Property FactoryProgID As String
             Get
                 Return "esriDataSourcesFile.ShapefileWorkspaceFactory"

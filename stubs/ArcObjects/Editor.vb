@@ -33,7 +33,6 @@ Namespace ESRI.ArcGIS.Editor
         Sub StopEditing(saveChanges As Boolean)
         Sub StartOperation()
         Sub StopOperation(menuText As String)
-        Sub AbortOperation()
         Function FindExtension(extensionID As UID) As Object
     End Interface
 
@@ -255,9 +254,6 @@ Namespace ESRI.ArcGIS.Editor
         Public Sub StopOperation(menuText As String) Implements IEditor.StopOperation
             CType(m_workspace, IWorkspaceEdit).StopEditOperation()
             RaiseEvent OnStopOperation()
-        End Sub
-        Public Sub AbortOperation() Implements IEditor.AbortOperation
-            CType(m_workspace, IWorkspaceEdit).AbortEditOperation()
         End Sub
         Public Function FindExtension(extensionID As UID) As Object Implements IEditor.FindExtension
             If String.Equals(CStr(extensionID.Value), "esriEditor.SnappingWindow", StringComparison.OrdinalIgnoreCase) Then Return SnappingWindow

@@ -66,7 +66,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Sub StopEditing(ByVal saveEdits As Boolean)
         Sub StartEditOperation()
         Sub StopEditOperation()
-        Sub AbortEditOperation()
         Function IsBeingEdited() As Boolean
     End Interface
 
@@ -90,10 +89,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property BrowseName As String
         ReadOnly Property Workspace As IWorkspace
         ReadOnly Property FullName As IName
-    End Interface
-
-    Public Interface IFeatureDataset
-        Inherits IDataset
     End Interface
 #End Region
 
@@ -182,7 +177,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property ShapeType As esriGeometryType
         ReadOnly Property ShapeFieldName As String
         ReadOnly Property FeatureType As esriFeatureType
-        ReadOnly Property FeatureDataset As IFeatureDataset
         Function Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As IFeatureCursor
         Function [Select](ByVal filter As IQueryFilter, ByVal selType As esriSelectionType, ByVal selOption As esriSelectionOption, ByVal selectionContainer As IWorkspace) As ISelectionSet
         Function FeatureCount(ByVal filter As IQueryFilter) As Integer
@@ -212,7 +206,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface ICursor
-        Function NextRow() As IRow
     End Interface
 
     Public Interface IFeatureCursor
@@ -362,10 +355,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             If pos >= items.Count Then Return Nothing
             pos += 1
             Return items(pos - 1)
-        End Function
-
-        Public Function NextRow() As IRow Implements ICursor.NextRow
-            Return NextFeature()
         End Function
     End Class
 

@@ -23,7 +23,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private ReadOnly domains As New Dictionary(Of String, IDomain)(StringComparer.OrdinalIgnoreCase)
         Private editing As Boolean
         Private sessionSnapshot As Dictionary(Of MemoryFeatureClass, DataTable)
-        Private operationSnapshot As Dictionary(Of MemoryFeatureClass, DataTable)
         Private ReadOnly dirty As New HashSet(Of MemoryFeatureClass)
         Private path As String
 
@@ -104,11 +103,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return d
         End Function
 
-        ''' <summary>The feature dataset a class of this workspace sits in (Nothing where there are none).</summary>
-        Friend Overridable Function DatasetOf(ByVal fc As MemoryFeatureClass) As IFeatureDataset
-            Return New MemoryFeatureDataset(Me)
-        End Function
-
         Friend Overridable ReadOnly Property FactoryProgID As String
             Get
                 Return "esriDataSourcesGDB.AccessWorkspaceFactory"
@@ -162,20 +156,12 @@ Namespace ESRI.ArcGIS.Geodatabase
             End If
             dirty.Clear()
             sessionSnapshot = Nothing
-            operationSnapshot = Nothing
         End Sub
 
         Public Sub StartEditOperation() Implements IWorkspaceEdit.StartEditOperation
-            operationSnapshot = Snapshot()
         End Sub
 
         Public Sub StopEditOperation() Implements IWorkspaceEdit.StopEditOperation
-            operationSnapshot = Nothing
-        End Sub
-
-        Public Sub AbortEditOperation() Implements IWorkspaceEdit.AbortEditOperation
-            Restore(operationSnapshot)
-            operationSnapshot = Nothing
         End Sub
 
         Public Function IsBeingEdited() As Boolean Implements IWorkspaceEdit.IsBeingEdited
@@ -208,40 +194,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 #End Region
-    End Class
-
-    ''' <summary>The feature dataset that holds the classes of a geodatabase workspace.</summary>
-    Public Class MemoryFeatureDataset
-        Implements IFeatureDataset
-        Private ReadOnly ws As MemoryWorkspace
-
-        Public Sub New(ByVal ws As MemoryWorkspace)
-            Me.ws = ws
-        End Sub
-
-        Public ReadOnly Property Name As String Implements IDataset.Name
-            Get
-                Return ws.Name
-            End Get
-        End Property
-
-        Public ReadOnly Property BrowseName As String Implements IDataset.BrowseName
-            Get
-                Return ws.Name
-            End Get
-        End Property
-
-        Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
-            Get
-                Return ws
-            End Get
-        End Property
-
-        Public ReadOnly Property FullName As IName Implements IDataset.FullName
-            Get
-                Return ws.FullName
-            End Get
-        End Property
     End Class
 
     Public Class CodedValueDomain
@@ -457,12 +409,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public ReadOnly Property FeatureType As esriFeatureType Implements IFeatureClass.FeatureType
             Get
                 Return esriFeatureType.esriFTSimple
-            End Get
-        End Property
-
-        Public ReadOnly Property FeatureDataset As IFeatureDataset Implements IFeatureClass.FeatureDataset
-            Get
-                Return ws.DatasetOf(Me)
             End Get
         End Property
 

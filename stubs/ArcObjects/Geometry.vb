@@ -126,12 +126,9 @@ Namespace ESRI.ArcGIS.Geometry
         Property ZMax As Double
         Property Width As Double
         Property Height As Double
-        Property LowerLeft As IPoint
-        Property UpperRight As IPoint
         Sub PutCoords(ByVal XMin As Double, ByVal YMin As Double, ByVal XMax As Double, ByVal YMax As Double)
         Sub Union(ByVal inEnvelope As IEnvelope)
         Sub Expand(ByVal dx As Double, ByVal dy As Double, ByVal asRatio As Boolean)
-        Sub CenterAt(ByVal p As IPoint)
     End Interface
 
     Public Interface ICurve

@@ -332,24 +332,6 @@ Namespace ESRI.ArcGIS.Geometry
             End Set
         End Property
 
-        Public Property LowerLeft As IPoint Implements IEnvelope.LowerLeft
-            Get
-                Return NewPoint(New CoordinateZ(m_xmin, m_ymin, m_zmin), m_sr)
-            End Get
-            Set(value As IPoint)
-                m_xmin = value.X : m_ymin = value.Y
-            End Set
-        End Property
-
-        Public Property UpperRight As IPoint Implements IEnvelope.UpperRight
-            Get
-                Return NewPoint(New CoordinateZ(m_xmax, m_ymax, m_zmax), m_sr)
-            End Get
-            Set(value As IPoint)
-                m_xmax = value.X : m_ymax = value.Y
-            End Set
-        End Property
-
         Public Sub PutCoords(ByVal XMin As Double, ByVal YMin As Double, ByVal XMax As Double, ByVal YMax As Double) Implements IEnvelope.PutCoords
             m_xmin = Math.Min(XMin, XMax) : m_xmax = Math.Max(XMin, XMax)
             m_ymin = Math.Min(YMin, YMax) : m_ymax = Math.Max(YMin, YMax)
@@ -380,11 +362,6 @@ Namespace ESRI.ArcGIS.Geometry
             Else
                 m_xmin -= dx : m_xmax += dx : m_ymin -= dy : m_ymax += dy
             End If
-        End Sub
-
-        Public Sub CenterAt(ByVal p As IPoint) Implements IEnvelope.CenterAt
-            Dim hw = (m_xmax - m_xmin) / 2, hh = (m_ymax - m_ymin) / 2
-            m_xmin = p.X - hw : m_xmax = p.X + hw : m_ymin = p.Y - hh : m_ymax = p.Y + hh
         End Sub
 
         Public ReadOnly Property Area As Double Implements IArea.Area

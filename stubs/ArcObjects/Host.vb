@@ -304,11 +304,6 @@ Namespace ArcMapStandIn
                 Return m_bars(index).Visible
             End Get
         End Property
-        Public ReadOnly Property ItemEnabled(index As Integer) As Boolean Implements IMultiItem.ItemEnabled
-            Get
-                Return True
-            End Get
-        End Property
         Public Function OnPopup(hook As Object) As Integer Implements IMultiItem.OnPopup
             m_bars = MxApplication.Current.Toolbars.ToList()
             Return m_bars.Count

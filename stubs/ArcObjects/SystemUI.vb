@@ -7,8 +7,6 @@ Namespace ESRI.ArcGIS.SystemUI
         ReadOnly Property Category As String
         ReadOnly Property Checked As Boolean
         ReadOnly Property Enabled As Boolean
-        ReadOnly Property HelpContextID As Integer
-        ReadOnly Property HelpFile As String
         ReadOnly Property Message As String
         ReadOnly Property Name As String
         ReadOnly Property Tooltip As String
@@ -54,7 +52,6 @@ Namespace ESRI.ArcGIS.SystemUI
         ReadOnly Property Name As String
         ReadOnly Property ItemCaption(index As Integer) As String
         ReadOnly Property ItemChecked(index As Integer) As Boolean
-        ReadOnly Property ItemEnabled(index As Integer) As Boolean
         Function OnPopup(hook As Object) As Integer
         Sub OnItemClick(index As Integer)
     End Interface
