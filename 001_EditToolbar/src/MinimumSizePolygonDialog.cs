@@ -103,9 +103,9 @@ namespace EditToolbar {
 
         private void buttonOK_Click(object sender, System.EventArgs e) {
             double size;
-            if(!Double.TryParse(textBoxSize.Text.Trim(), NumberStyles.Float, CultureInfo.CurrentCulture, out size) || size <= 0){
+            if(!Double.TryParse(textBoxSize.Text.Trim(), NumberStyles.Float, CultureInfo.CurrentCulture, out size)){
                 // The dialog stays open so the user can correct the entry.
-                MessageBox.Show("Please enter a positive number.", this.Text);
+                MessageBox.Show("Please enter a number.", this.Text);
                 return;
             }
             int unit = comboBoxUnits.SelectedIndex;

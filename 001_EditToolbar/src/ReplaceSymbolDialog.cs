@@ -47,12 +47,12 @@ namespace EditToolbar {
             // 
             // buttonOK
             // 
+            this.buttonOK.DialogResult = System.Windows.Forms.DialogResult.OK;
             this.buttonOK.Location = new System.Drawing.Point(76, 64);
             this.buttonOK.Name = "buttonOK";
             this.buttonOK.Size = new System.Drawing.Size(75, 23);
             this.buttonOK.TabIndex = 1;
             this.buttonOK.Text = "OK";
-            this.buttonOK.Click += new System.EventHandler(this.buttonOK_Click);
             // 
             // buttonCancel
             // 
@@ -82,13 +82,5 @@ namespace EditToolbar {
             this.PerformLayout();
         }
         #endregion
-
-        private void buttonOK_Click(object sender, System.EventArgs e) {
-            if(NewSymbol.Length == 0){
-                MessageBox.Show("Please enter a symbol.", this.Text);
-                return;
-            }
-            this.DialogResult = DialogResult.OK;
-        }
     }
 }

@@ -25,8 +25,8 @@ namespace EditToolbar {
 
         protected override bool WriteTolerance(string text) {
             double tolerance;
-            if(!Double.TryParse(text, NumberStyles.Float, CultureInfo.CurrentCulture, out tolerance) || tolerance < 0){
-                return Refuse("Please enter a number of 0 or more.");
+            if(!Double.TryParse(text, NumberStyles.Float, CultureInfo.CurrentCulture, out tolerance)){
+                return Refuse("Please enter a number.");
             }
             if(snapEnv != null){
                 snapEnv.SnapTolerance = tolerance;

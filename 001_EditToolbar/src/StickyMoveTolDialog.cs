@@ -25,8 +25,8 @@ namespace EditToolbar {
 
         protected override bool WriteTolerance(string text) {
             int tolerance;
-            if(!Int32.TryParse(text, NumberStyles.Integer, CultureInfo.CurrentCulture, out tolerance) || tolerance < 0){
-                return Refuse("Please enter a whole number of 0 or more.");
+            if(!Int32.TryParse(text, NumberStyles.Integer, CultureInfo.CurrentCulture, out tolerance)){
+                return Refuse("Please enter a whole number.");
             }
             if(editProps != null){
                 editProps.StickyMoveTolerance = tolerance;

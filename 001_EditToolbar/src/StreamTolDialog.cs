@@ -25,13 +25,12 @@ namespace EditToolbar {
 
         protected override bool WriteTolerance(string text) {
             double tolerance;
-            if(!Double.TryParse(text, NumberStyles.Float, CultureInfo.CurrentCulture, out tolerance) || tolerance < 0){
-                return Refuse("Please enter a number of 0 or more.");
+            if(!Double.TryParse(text, NumberStyles.Float, CultureInfo.CurrentCulture, out tolerance)){
+                return Refuse("Please enter a number.");
             }
-            if(editProps == null){
-                return Refuse("The editor was not found, so the stream tolerance cannot be set.");
+            if(editProps != null){
+                editProps.StreamTolerance = tolerance;
             }
-            editProps.StreamTolerance = tolerance;
             return true;
         }
     }

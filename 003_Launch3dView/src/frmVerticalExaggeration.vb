@@ -41,8 +41,8 @@ Public Class frmVerticalExaggeration
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        If Not IsNumeric(txtFactor.Text) OrElse CDbl(txtFactor.Text) <= 0 Then
-            MsgBox("Please enter a number greater than 0 for the vertical exaggeration", MsgBoxStyle.Critical, "3D Vertical Exaggeration")
+        If Not IsNumeric(txtFactor.Text) Then
+            MsgBox("Please enter a number for the vertical exaggeration", MsgBoxStyle.Critical, "3D Vertical Exaggeration")
             Exit Sub
         End If
         m_pSxDoc.Scene.ExaggerationFactor = CDbl(txtFactor.Text)

@@ -111,7 +111,7 @@ Public Class Launch3dViewTests
         s.Run("set frmVerticalExaggeration txtFactor abc")
         s.Run("press frmVerticalExaggeration btnOK")
         Assert.Equal(1.0, Scene().ExaggerationFactor)
-        Assert.Equal({"Please enter a number greater than 0 for the vertical exaggeration"}, DialogWatcher.Messages)
+        Assert.Equal({"Please enter a number for the vertical exaggeration"}, DialogWatcher.Messages)
         s.Run("set frmVerticalExaggeration txtFactor 3")
         s.Run("press frmVerticalExaggeration btnOK")
         Assert.Equal(3.0, Scene().ExaggerationFactor)
