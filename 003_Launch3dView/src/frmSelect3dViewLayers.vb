@@ -306,15 +306,17 @@ Public Class frmSelect3dViewLayers
 
             If Not newTempDirectory.Exists Then
                 newTempDirectory.Create()
-            End If
-            If Not newLaunch3DDirectory.Exists Then
                 newLaunch3DDirectory.Create()
             Else
-                ' An existing Launch3DView folder is emptied by deleting and recreating
-                ' it, so each run starts clean. A locked file makes the delete fail and
-                ' shows the message below.
-                newLaunch3DDirectory.Delete(True)
-                newLaunch3DDirectory.Create()
+                If Not newLaunch3DDirectory.Exists Then
+                    newLaunch3DDirectory.Create()
+                Else
+                    ' An existing Launch3DView folder is emptied by deleting and recreating
+                    ' it, so each run starts clean. A locked file makes the delete fail and
+                    ' shows the message below.
+                    newLaunch3DDirectory.Delete(True)
+                    newLaunch3DDirectory.Create()
+                End If
             End If
         Catch ex As Exception
             MsgBox("Unable to clear the 'C:\temp\Launch3DView\' directory. There is a lock on one or more files in this directory. Please clear this directory before using the 3D Tool.", , )
