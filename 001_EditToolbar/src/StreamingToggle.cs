@@ -108,9 +108,6 @@ namespace EditToolbar
 		}
 
 		/// <summary>
-		/// Indicates if this command is enabled
-		/// </summary>
-		/// <summary>
 		/// Turns streaming of the Editor's sketch tool on or off; the bitmap follows it.
 		/// </summary>
 		public override void OnClick()
@@ -121,6 +118,9 @@ namespace EditToolbar
 			sketchTool.IsStreaming = !sketchTool.IsStreaming;
 		}
 
+		/// <summary>
+		/// Indicates if this command is enabled
+		/// </summary>
 		public override bool Enabled
 		{
 			get
