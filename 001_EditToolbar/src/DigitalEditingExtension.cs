@@ -987,6 +987,7 @@ namespace EditToolbar
 
 					//ESRI fails to set the enabled state based on the document - fix it
 					GotoEnabled(((ToolbarTracker)toolbars[currentToolbarName]).GOTOCommandUID,false);
+					GetCBReferences();	//The document's command bars are made anew when it opens
 					SyncToolbarDisplay();
 				}
 				catch(Exception ex)
@@ -1024,8 +1025,8 @@ namespace EditToolbar
 			ToolbarTracker currentTracker = (ToolbarTracker)toolbars[currentToolbarName];
 			ESRI.ArcGIS.Framework.ICommandBar relativeTo = null;
 
-			// Command bar references are resolved lazily the first time a tracker has none, then
-			// the tracker is read again from the table.
+			// Command bar references are fetched on each document open, and here when a tracker has
+			// none, then the tracker is read again from the table.
 			if(currentTracker.cb == null)
 			{
 				GetCBReferences();

@@ -42,6 +42,10 @@ namespace EditToolbar.Tests
 			Assert.Contains(DialogWatcher.Messages, m => m.Contains("different toolbar configuration"));
 			Assert.Contains(Log(), l => l.StartsWith("open document"));
 			Assert.Contains("EditToolbar.SelectableLayersCommand", Host.Bar(s, "SRITB - Edit Manager").Items.Select(i => i.ItemId));
+			// The reopened document's bars are the ones docked, now and after a switch.
+			Assert.True(Host.Bar(s, "SRITB - Edit Manager").DockSide.HasFlag(ESRI.ArcGIS.Framework.esriDockFlags.esriDockLeft));
+			s.Run("click EditToolbar.ToolbarSwitchNext");
+			Assert.True(Host.Bar(s, "SRITB - Edit Toolbar").DockSide.HasFlag(ESRI.ArcGIS.Framework.esriDockFlags.esriDockLeft));
 		}
 
 		[Fact]
