@@ -1228,7 +1228,7 @@ Public Class CommonL
             ' single stored change.
             pEditWS.StartEditing(False)
 
-            iMUfld = pFC.FindField("MUSYM")
+            iMUfld = pFC.FindField(sSearchKey)
 
             pFeatureToModify.Value(iMUfld) = tbNewSymbol.Text
             pFeatureToModify.Store()

@@ -59,13 +59,13 @@ Module Host
         Return shp
     End Function
 
-    ''' <summary>MUSYM of each record in the file on disk.</summary>
-    Public Function SymbolsOnDisk(shp As String) As String()
+    ''' <summary>MUSYM (field 0) or MUKEY (1) of each record in the file on disk.</summary>
+    Public Function SymbolsOnDisk(shp As String, Optional field As Integer = 0) As String()
         Dim list As New List(Of String)
         Using r = Shapefile.OpenRead(shp)
             Dim deleted As Boolean
             While r.Read(deleted)
-                list.Add(Convert.ToString(r.Fields(0).Value))
+                list.Add(Convert.ToString(r.Fields(field).Value))
             End While
         End Using
         Return list.ToArray()

@@ -91,6 +91,11 @@ Public Class QaQcTests
         Host.Run(s, "set CommonL cbEditSymbols 15", "set CommonL tbNewSymbol 12", "press CommonL btnNewOk")
         Assert.Equal({"3|10|3|12"}, Host.Rows("CommonL", "dgPolygons"))
         Assert.Equal({"10", "12", "12", "12", "20", "99", "12"}, Host.SymbolsOnDisk(files(1)))
+        ' Searched by MUKEY, the replace writes MUKEY and keeps MUSYM.
+        Host.Run(s, "set CommonL cbSearchKey MUKEY", "press CommonL btnSearch", "row CommonL dgPolygons 0 right", "set CommonL cbEditSymbols 2703", "set CommonL tbNewSymbol 2702", "press CommonL btnNewOk")
+        Assert.Equal({"3|2701|3|2702"}, Host.Rows("CommonL", "dgPolygons"))
+        Assert.Equal({"10", "12", "12", "12", "20", "99", "12"}, Host.SymbolsOnDisk(files(1)))
+        Assert.Equal({"2701", "2702", "2702", "2702", "2704", "2799", "2702"}, Host.SymbolsOnDisk(files(1), 1))
         Assert.Equal(2, DialogWatcher.Messages.Count)
     End Sub
 
