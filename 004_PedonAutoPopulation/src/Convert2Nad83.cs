@@ -228,10 +228,8 @@ namespace PedonAutoPopulation
                                         dLongM = Convert.ToDouble(strLongSec);
                                         iSid = Convert.ToInt32(strSite);
 
-                                        if (strLatDir == "")
-                                            iLatDir = 1;
-                                        if (strLongDir == "")
-                                            iLongDir = 2;
+                                        iLatDir = strLatDir == "" ? 1 : Convert.ToInt32(strLatDir);
+                                        iLongDir = strLongDir == "" ? 2 : Convert.ToInt32(strLongDir);
                                         // Worked example: 45° 30' 36" gives (36 / 60 + 30) / 60 +
                                         // 45 = 45.51. The south and west branches negate the
                                         // result.

@@ -148,9 +148,8 @@ namespace PedonAutoPopulation
                             double utmNorthingVal = 0;
                             double utmEastingVal = 0;
 
-                            // These start values decide the signs. Direction 1 keeps the value
-                            // positive and any other value negates it, so latitude is added as
-                            // north and longitude as west unless these values change.
+                            // Direction 1 keeps the value positive and any other value negates
+                            // it; these start values, north and west, stand for an empty field.
                             int LatDirInt = 1;
                             int LongDirInt = 2;
 
@@ -197,14 +196,8 @@ namespace PedonAutoPopulation
                                         longSecondsInt = Convert.ToDouble(longseconds);
                                         int site_id = Convert.ToInt32(siteiid);
 
-                                        if (latdir == "")
-                                        {
-                                            LatDirInt = 1; //positive 
-                                        }
-                                        if (longdir == "")
-                                        {
-                                            LongDirInt = 2; //negative
-                                        }
+                                        LatDirInt = latdir == "" ? 1 : Convert.ToInt32(latdir); //positive when empty
+                                        LongDirInt = longdir == "" ? 2 : Convert.ToInt32(longdir); //negative when empty
 
                                         if (LatDirInt == 1)
                                         {

@@ -11,7 +11,7 @@ namespace PedonAutoPopulation.Tests
 	public class ConvertTests
 	{
 		// One site a case: NAD83, NAD27, no datum observed in 1975 and in 1990 (two observations on site 1), UTM only,
-		// nothing, an unknown datum, WGS84.
+		// nothing, an unknown datum, WGS84; with their hemispheres, NAD83 north and east, WGS84 south and west.
 		const string Sites =
 			"INSERT INTO site (siteiid, horizdatnm, latdegrees, latminutes, latseconds, longdegrees, longminutes, longseconds) VALUES " +
 			"(1, 2, 35, 30, 0, 106, 30, 0), (2, 1, 35, 30, 0, 106, 30, 0), (3, NULL, 35, 30, 0, 106, 30, 0), (4, NULL, 35, 30, 0, 106, 30, 0), " +
@@ -29,6 +29,8 @@ namespace PedonAutoPopulation.Tests
 		{
 			Host.NewData();
 			Host.Exec(Sites);
+			Host.Exec("INSERT INTO site (siteiid, horizdatnm, latdegrees, latminutes, latseconds, latdir, longdegrees, longminutes, longseconds, longdir) VALUES " +
+				"(?, ?, ?, ?, ?, ?, ?, ?, ?, ?), (?, ?, ?, ?, ?, ?, ?, ?, ?, ?)", 9, 2, 13, 30, 0, 1, 144, 45, 0, 1, 10, 25, 14, 30, 0, 2, 170, 30, 0, 2);
 			notepad = Host.Notepad();
 			Session s = Host.Start();
 			string report = Path.Combine(Host.Dir, "report.txt");
@@ -56,14 +58,16 @@ namespace PedonAutoPopulation.Tests
 			string notepad;
 			Assert.StartsWith("Nad83 process complete.", Run("PedonAutoPopulation.Convert2Nad83", out notepad));
 			var rows = Host.Query("SELECT siteiid, Latitude, Longitude, description FROM SiteNad83 ORDER BY siteiid");
-			Assert.Equal(new object[] { 1L, 2L, 3L, 4L, 5L, 8L }, rows.Select(r => r[0]));
-			Assert.Equal(new object[] { 0L, 1L, 4L, 4L, 2L, 1L }, rows.Select(r => r[3]));
+			Assert.Equal(new object[] { 1L, 2L, 3L, 4L, 5L, 8L, 9L, 10L }, rows.Select(r => r[0]));
+			Assert.Equal(new object[] { 0L, 1L, 4L, 4L, 2L, 1L, 0L, 1L }, rows.Select(r => r[3]));
 			Row(rows[0], 35.5, -106.5, 1e-12);
 			Row(rows[1], Nad27Lat, Nad27Long, 1e-6);
 			Row(rows[2], Nad27Lat, Nad27Long, 1e-6);
 			Row(rows[3], 35.5, -106.5, 1e-12);
 			Row(rows[4], 35.5, -106.5, 1e-7);
 			Row(rows[5], 35.5, -106.5, 1e-6);
+			Row(rows[6], 13.5, 144.75, 1e-12);
+			Row(rows[7], -14.5, -170.5, 1e-6);
 		}
 
 		[Fact]
@@ -76,6 +80,8 @@ namespace PedonAutoPopulation.Tests
 				Row(rows[i], 35.5, -106.5, 1e-6);
 			Row(rows[1], Nad27Lat, Nad27Long, 1e-6);
 			Row(rows[2], Nad27Lat, Nad27Long, 1e-6);
+			Row(rows[8], 13.5, 144.75, 1e-6);
+			Row(rows[9], -14.5, -170.5, 1e-12);
 			Assert.Equal(Enumerable.Repeat(DBNull.Value, 4), rows[5].Skip(1).Concat(rows[6].Skip(1)));
 			Assert.Equal(99L, Host.One("SELECT siteiid FROM SiteNad83"));
 		}

@@ -141,22 +141,25 @@ namespace PedonAutoPopulation.Tests
 			return log;
 		}
 
-		public static void Exec(string sql) => Query(sql);
+		public static void Exec(string sql, params object[] values) => Query(sql, values);
 
-		public static List<object[]> Query(string sql)
+		public static List<object[]> Query(string sql, params object[] values)
 		{
 			List<object[]> rows = new List<object[]>();
 			using (SqliteConnection c = new SqliteConnection("Data Source=" + Db))
 			{
 				c.Open();
 				using (SqliteCommand cmd = new SqliteCommand(sql, c))
-				using (SqliteDataReader r = cmd.ExecuteReader())
-					while (r.Read())
-					{
-						object[] row = new object[r.FieldCount];
-						r.GetValues(row);
-						rows.Add(row);
-					}
+				{
+					cmd.Parameters.AddRange(values.Select(v => new SqliteParameter { Value = v }).ToArray());
+					using (SqliteDataReader r = cmd.ExecuteReader())
+						while (r.Read())
+						{
+							object[] row = new object[r.FieldCount];
+							r.GetValues(row);
+							rows.Add(row);
+						}
+				}
 			}
 			return rows;
 		}
