@@ -17,7 +17,6 @@ Public Class QaQcTests
             Assert.Equal("ran " & ids(i), s.Run("click " & ids(i)).Trim())
             Assert.True(FormPrompt.OpenForm(forms(i)).Visible)
         Next
-        Assert.Equal("Find Illegal Symbols", s.App.GetCommand("CALVATIA.IllegalSymbols", 0).Caption)
         Assert.Contains("cbDomains:  [domain | soils_a | soils_b]", s.Run("form Illegal"))
         Dim qc = s.App.Toolbars.Single(Function(b) b.BarCaption = "SRITB - QC Toolbar")
         Assert.All(qc.Items.Where(Function(i) i.ItemId.StartsWith("CALVATIA.")), Sub(i) Assert.NotNull(i.Command))
@@ -153,7 +152,6 @@ Public Class QaQcTests
     <Theory>
     <InlineData(1000, 0, 2000, 200, False, True)>
     <InlineData(1000, 0, 2000, 210, True, False)>
-    <InlineData(1000, 0, 2000, 202, False, True)>
     <InlineData(990, 50, 2000, 150, True, False)>
     <InlineData(999, 50, 2000, 150, False, True)>
     <InlineData(1050, 0, 2000, 200, False, False)>

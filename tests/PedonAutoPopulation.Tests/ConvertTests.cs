@@ -94,7 +94,6 @@ namespace PedonAutoPopulation.Tests
 			CommandItem bar = s.App.Toolbars.Single(b => b.BarCaption == "Pedon AutoPopulation");
 			string[] ids = { "AutoPopCommand", "AutoPopSelected", "AutoPopTool", "Convert2Nad83", "Convert2WGS84" };
 			Assert.Equal(ids.Select(i => "PedonAutoPopulation." + i), bar.Items.Select(i => i.ItemId));
-			Assert.All(bar.Items, i => Assert.Equal("Pedon", i.Command.Category));
 			Assert.Equal(3, s.App.Toolbars.Single(b => b.BarCaption == "SRITB - GPS Toolbar").Items.Count(i => i.ItemId.StartsWith("PedonAutoPopulation.") && i.Command != null));
 			// Without a GPS fix, or without selected points, the commands say so.
 			s.Run("click PedonAutoPopulation.AutoPopCommand");

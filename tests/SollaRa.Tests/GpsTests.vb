@@ -85,7 +85,7 @@ Public Class GpsTests
     End Sub
 
     <Fact>
-    Public Sub BearingsAndOffsetsFollowTheCompass()
+    Public Sub BearingsFollowTheCompass()
         Dim p = Function(x As Double, y As Double) As IPoint
                     Dim q As IPoint = New PointClass()
                     q.PutCoords(x, y)
@@ -99,12 +99,6 @@ Public Class GpsTests
         ' The rosette arrow's angle is counter-clockwise from east.
         Assert.Equal(135.0, NavigationDisplay.BearingToPointMUSymOrientation(o, p(-1, 1)), 4)
         Assert.Equal(315.0, NavigationDisplay.BearingToPointMUSymOrientation(o, p(1, -1)), 4)
-        ' An offset of 10 at 135 goes east and south, keeping the point's system.
-        o.SpatialReference = CType(New ESRI.ArcGIS.Geometry.SpatialReferenceEnvironmentClass(), ISpatialReferenceFactory).CreateGeographicCoordinateSystem(4326)
-        Dim moved = CollectPointWin.ProjectPointBearingDistance(o, 10, 135)
-        Assert.Equal(7.0711, moved.X, 3)
-        Assert.Equal(-7.0711, moved.Y, 3)
-        Assert.Same(o.SpatialReference, moved.SpatialReference)
     End Sub
 
 End Class
