@@ -8,7 +8,7 @@ Public Class QaQcTests
     ' J1: the toolbar's four items exist and each opens its form; 001's QC toolbar finds the three it names.
     <Fact>
     Public Sub ToolbarItemsAllRunAndOpenTheirForms()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Dim bar = s.App.Toolbars.Single(Function(b) b.BarCaption = "CALTAVO Domain QA/QC Tools")
         Dim ids = {"CALVATIA.SetExtent", "CALVATIA.IllegalSymbols", "CALVATIA.CommonLines", "CALVATIA.EdgeMismatches"}
         Dim forms = {"Extent", "Illegal", "CommonL", "EdgeMM"}
@@ -26,7 +26,7 @@ Public Class QaQcTests
     ' J2: the work extent chosen is the area of interest the searches use.
     <Fact>
     Public Sub WorkExtentChosenLimitsTheSearch()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Host.Run(s, "click CALVATIA.SetExtent", "set Extent cbExtent Visible Extent", "press Extent btnDone", Host.Zoom(-1100, 500, 3100, 1100))
         Assert.Equal(EditToolbar.QCAOIModes.VisibleExtent, Host.Items(s).AOIMode)
         Host.Run(s, "click CALVATIA.IllegalSymbols", "set Illegal cbDomains domain", "press Illegal btnSearch")
@@ -42,7 +42,7 @@ Public Class QaQcTests
     ' own, and the domain chosen decides what is outside.
     <Fact>
     Public Sub IllegalSymbolsFillTheInspector()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Host.Run(s, "click CALVATIA.IllegalSymbols", "set Illegal cbDomains domain", "press Illegal btnSearch")
         Assert.Equal({"soils_a 5 Null Polygon", "soils_a 6 Null Polygon", "soils_b 5 99 is outside domain",
                       "soils_a 5  is outside domain", "soils_a 6  is outside domain"}, Host.IllegalItems(s))
@@ -65,7 +65,7 @@ Public Class QaQcTests
     ' J4: only the pair whose symbol pairing is not the dominant one is listed; the grid's actions; Replace Symbol.
     <Fact>
     Public Sub LabelMismatchesListTheMinorityPairing()
-        Dim files = Host.WriteData()
+        Dim files = Host.CopyData()
         Dim s = Host.Start(files)
         Host.Run(s, "click CALVATIA.CommonLines", "press CommonL btnSearch", "set CommonL cbSurvey1 soils_a", "press CommonL btnSearch")
         Assert.Equal({"You must first select values for survey area 1 and 2.", "You must first select a survey area 2 value."}, DialogWatcher.Messages)
@@ -101,7 +101,7 @@ Public Class QaQcTests
     ' J5: the layer-1 polygon whose shared edge is off by more than the tolerance; click and double-click.
     <Fact>
     Public Sub EdgeMismatchesListTheOffsetEdge()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Host.Run(s, "click CALVATIA.EdgeMismatches", "set EdgeMM cbSurvey1 soils_a", "press EdgeMM btnSearch")
         Assert.Equal({"You must first select a survey area 2 value."}, DialogWatcher.Messages)
         Host.Run(s, "set EdgeMM cbSurvey2 soils_b", "press EdgeMM btnSearch")
@@ -126,7 +126,7 @@ Public Class QaQcTests
     ' to the selected polygons' envelope.
     <Fact>
     Public Sub SelectedFeaturesAreaNeedsASelectionInBothSubAreas()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Host.Run(s, "select soils_a 3", "click EditToolbar.QCExtentSelected")
         Assert.Equal(EditToolbar.QCAOIModes.SelectedFeatures, Host.Items(s).AOIMode)
         Host.Run(s, "click CALVATIA.EdgeMismatches", "set EdgeMM cbSurvey1 soils_a", "set EdgeMM cbSurvey2 soils_b", "press EdgeMM btnSearch")
