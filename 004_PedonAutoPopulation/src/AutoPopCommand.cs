@@ -89,7 +89,7 @@ namespace PedonAutoPopulation
         /// Name of the field in the "_dp" layer that receives the user pedon ID. A layer without
         /// this field still gets the feature, only without the ID.
         /// </summary>
-        public string GetAttributeDestination()
+        public static string GetAttributeDestination()
         {
             return "user_pedon_id";
         }

@@ -85,7 +85,7 @@ namespace PedonAutoPopulation
 				dlg.Dispose();
 				if (!ok)
 					return;
-				int pedonField = fields.FindField(new AutoPopCommand().GetAttributeDestination());
+				int pedonField = fields.FindField(AutoPopCommand.GetAttributeDestination());
 
 				IMultipoint points = new MultipointClass();
 				IPointCollection ptcol = (IPointCollection)points;
