@@ -95,6 +95,17 @@ namespace PedonAutoPopulation
         }
 
         /// <summary>
+        /// Both modes depend on this count: a new pedon must not exist yet, and an update needs an
+        /// existing one. A null ID is queried as an empty string.
+        /// </summary>
+        internal static bool PedonIDFound(OleDbConnection conn, object upedonid)
+        {
+            OleDbCommand chkIds = new OleDbCommand("SELECT COUNT(peiid) FROM pedon WHERE upedonid = ?", conn);
+            chkIds.Parameters.AddWithValue("@upedonid", upedonid ?? string.Empty);
+            return (int)chkIds.ExecuteScalar() > 0;
+        }
+
+        /// <summary>
         /// A position with altitudeValid of zero only increments the counter. A valid one shows how
         /// many invalid positions preceded it and resets the counter to zero.
         /// </summary>
@@ -236,12 +247,7 @@ namespace PedonAutoPopulation
                             siteLst.Add(dlg.usiteid);
                             pedonLst.Add(dlg.upedonid); //currently just accepts input from the dialog
 
-                            // Both modes depend on this count: a new pedon must not exist yet, and
-                            // an update needs an existing one. A null ID is queried as an empty
-                            // string.
-                            OleDbCommand chkIds = new OleDbCommand("SELECT COUNT(peiid) FROM pedon WHERE upedonid = ?", conn);
-                            chkIds.Parameters.AddWithValue("@upedonid", pedonLst[0] ?? string.Empty);
-                            bool foundDup = ((int)chkIds.ExecuteScalar() > 0);
+                            bool foundDup = PedonIDFound(conn, pedonLst[0]);
 
                             // New mode aborts on an existing ID and update mode aborts on a
                             // missing one. Only new mode adds a map feature.

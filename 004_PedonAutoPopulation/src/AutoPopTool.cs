@@ -74,9 +74,7 @@ namespace PedonAutoPopulation
 					OleDbConnection conn = new OleDbConnection();
 					conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source= " + dps.PedonPCPath;
 					conn.Open();
-					OleDbCommand chkIds = new OleDbCommand("SELECT COUNT(peiid) FROM pedon WHERE upedonid = ?", conn);
-					chkIds.Parameters.AddWithValue("@upedonid", dlg.upedonid ?? string.Empty);
-					bool found = (int)chkIds.ExecuteScalar() > 0;
+					bool found = AutoPopCommand.PedonIDFound(conn, dlg.upedonid);
 					conn.Close();
 					if (found != dlg.updatemode)
 						MessageBox.Show(found ? "The user pedon id you specified already exists. Aborting." : "The user pedon id you specified could not be found. Aborting.");
