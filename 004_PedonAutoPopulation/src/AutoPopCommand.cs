@@ -89,9 +89,20 @@ namespace PedonAutoPopulation
         /// Name of the field in the "_dp" layer that receives the user pedon ID. A layer without
         /// this field still gets the feature, only without the ID.
         /// </summary>
-        public string GetAttributeDestination()
+        public static string GetAttributeDestination()
         {
             return "user_pedon_id";
+        }
+
+        /// <summary>
+        /// Both modes depend on this count: a new pedon must not exist yet, and an update needs an
+        /// existing one. A null ID is queried as an empty string.
+        /// </summary>
+        internal static bool PedonIDFound(OleDbConnection conn, object upedonid)
+        {
+            OleDbCommand chkIds = new OleDbCommand("SELECT COUNT(peiid) FROM pedon WHERE upedonid = ?", conn);
+            chkIds.Parameters.AddWithValue("@upedonid", upedonid ?? string.Empty);
+            return (int)chkIds.ExecuteScalar() > 0;
         }
 
         /// <summary>
@@ -236,12 +247,7 @@ namespace PedonAutoPopulation
                             siteLst.Add(dlg.usiteid);
                             pedonLst.Add(dlg.upedonid); //currently just accepts input from the dialog
 
-                            // Both modes depend on this count: a new pedon must not exist yet, and
-                            // an update needs an existing one. A null ID is queried as an empty
-                            // string.
-                            OleDbCommand chkIds = new OleDbCommand("SELECT COUNT(peiid) FROM pedon WHERE upedonid = ?", conn);
-                            chkIds.Parameters.AddWithValue("@upedonid", pedonLst[0] ?? string.Empty);
-                            bool foundDup = ((int)chkIds.ExecuteScalar() > 0);
+                            bool foundDup = PedonIDFound(conn, pedonLst[0]);
 
                             // New mode aborts on an existing ID and update mode aborts on a
                             // missing one. Only new mode adds a map feature.

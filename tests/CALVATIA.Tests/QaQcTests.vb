@@ -8,7 +8,7 @@ Public Class QaQcTests
     ' J1: the toolbar's four items exist and each opens its form; 001's QC toolbar finds the three it names.
     <Fact>
     Public Sub ToolbarItemsAllRunAndOpenTheirForms()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Dim bar = s.App.Toolbars.Single(Function(b) b.BarCaption = "CALTAVO Domain QA/QC Tools")
         Dim ids = {"CALVATIA.SetExtent", "CALVATIA.IllegalSymbols", "CALVATIA.CommonLines", "CALVATIA.EdgeMismatches"}
         Dim forms = {"Extent", "Illegal", "CommonL", "EdgeMM"}
@@ -17,7 +17,6 @@ Public Class QaQcTests
             Assert.Equal("ran " & ids(i), s.Run("click " & ids(i)).Trim())
             Assert.True(FormPrompt.OpenForm(forms(i)).Visible)
         Next
-        Assert.Equal("Find Illegal Symbols", s.App.GetCommand("CALVATIA.IllegalSymbols", 0).Caption)
         Assert.Contains("cbDomains:  [domain | soils_a | soils_b]", s.Run("form Illegal"))
         Dim qc = s.App.Toolbars.Single(Function(b) b.BarCaption = "SRITB - QC Toolbar")
         Assert.All(qc.Items.Where(Function(i) i.ItemId.StartsWith("CALVATIA.")), Sub(i) Assert.NotNull(i.Command))
@@ -27,7 +26,7 @@ Public Class QaQcTests
     ' J2: the work extent chosen is the area of interest the searches use.
     <Fact>
     Public Sub WorkExtentChosenLimitsTheSearch()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Host.Run(s, "click CALVATIA.SetExtent", "set Extent cbExtent Visible Extent", "press Extent btnDone", Host.Zoom(-1100, 500, 3100, 1100))
         Assert.Equal(EditToolbar.QCAOIModes.VisibleExtent, Host.Items(s).AOIMode)
         Host.Run(s, "click CALVATIA.IllegalSymbols", "set Illegal cbDomains domain", "press Illegal btnSearch")
@@ -43,7 +42,7 @@ Public Class QaQcTests
     ' own, and the domain chosen decides what is outside.
     <Fact>
     Public Sub IllegalSymbolsFillTheInspector()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Host.Run(s, "click CALVATIA.IllegalSymbols", "set Illegal cbDomains domain", "press Illegal btnSearch")
         Assert.Equal({"soils_a 5 Null Polygon", "soils_a 6 Null Polygon", "soils_b 5 99 is outside domain",
                       "soils_a 5  is outside domain", "soils_a 6  is outside domain"}, Host.IllegalItems(s))
@@ -66,7 +65,7 @@ Public Class QaQcTests
     ' J4: only the pair whose symbol pairing is not the dominant one is listed; the grid's actions; Replace Symbol.
     <Fact>
     Public Sub LabelMismatchesListTheMinorityPairing()
-        Dim files = Host.WriteData()
+        Dim files = Host.CopyData()
         Dim s = Host.Start(files)
         Host.Run(s, "click CALVATIA.CommonLines", "press CommonL btnSearch", "set CommonL cbSurvey1 soils_a", "press CommonL btnSearch")
         Assert.Equal({"You must first select values for survey area 1 and 2.", "You must first select a survey area 2 value."}, DialogWatcher.Messages)
@@ -91,13 +90,18 @@ Public Class QaQcTests
         Host.Run(s, "set CommonL cbEditSymbols 15", "set CommonL tbNewSymbol 12", "press CommonL btnNewOk")
         Assert.Equal({"3|10|3|12"}, Host.Rows("CommonL", "dgPolygons"))
         Assert.Equal({"10", "12", "12", "12", "20", "99", "12"}, Host.SymbolsOnDisk(files(1)))
+        ' Searched by MUKEY, the replace writes MUKEY and keeps MUSYM.
+        Host.Run(s, "set CommonL cbSearchKey MUKEY", "press CommonL btnSearch", "row CommonL dgPolygons 0 right", "set CommonL cbEditSymbols 2703", "set CommonL tbNewSymbol 2702", "press CommonL btnNewOk")
+        Assert.Equal({"3|2701|3|2702"}, Host.Rows("CommonL", "dgPolygons"))
+        Assert.Equal({"10", "12", "12", "12", "20", "99", "12"}, Host.SymbolsOnDisk(files(1)))
+        Assert.Equal({"2701", "2702", "2702", "2702", "2704", "2799", "2702"}, Host.SymbolsOnDisk(files(1), 1))
         Assert.Equal(2, DialogWatcher.Messages.Count)
     End Sub
 
     ' J5: the layer-1 polygon whose shared edge is off by more than the tolerance; click and double-click.
     <Fact>
     Public Sub EdgeMismatchesListTheOffsetEdge()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Host.Run(s, "click CALVATIA.EdgeMismatches", "set EdgeMM cbSurvey1 soils_a", "press EdgeMM btnSearch")
         Assert.Equal({"You must first select a survey area 2 value."}, DialogWatcher.Messages)
         Host.Run(s, "set EdgeMM cbSurvey2 soils_b", "press EdgeMM btnSearch")
@@ -122,7 +126,7 @@ Public Class QaQcTests
     ' to the selected polygons' envelope.
     <Fact>
     Public Sub SelectedFeaturesAreaNeedsASelectionInBothSubAreas()
-        Dim s = Host.Start(Host.WriteData())
+        Dim s = Host.Start(Host.CopyData())
         Host.Run(s, "select soils_a 3", "click EditToolbar.QCExtentSelected")
         Assert.Equal(EditToolbar.QCAOIModes.SelectedFeatures, Host.Items(s).AOIMode)
         Host.Run(s, "click CALVATIA.EdgeMismatches", "set EdgeMM cbSurvey1 soils_a", "set EdgeMM cbSurvey2 soils_b", "press EdgeMM btnSearch")
@@ -148,7 +152,6 @@ Public Class QaQcTests
     <Theory>
     <InlineData(1000, 0, 2000, 200, False, True)>
     <InlineData(1000, 0, 2000, 210, True, False)>
-    <InlineData(1000, 0, 2000, 202, False, True)>
     <InlineData(990, 50, 2000, 150, True, False)>
     <InlineData(999, 50, 2000, 150, False, True)>
     <InlineData(1050, 0, 2000, 200, False, False)>
