@@ -106,6 +106,7 @@ Namespace ArcMapStandIn
             Next
             Return GeometryBridge.FromNts(New NetTopologySuite.Geometries.LineString(pts.ToArray()), Map.SpatialReference)
         End Function
+
         ' Actions that Later posted and that have not started yet, and those still running.
         Private Shared m_posted, m_running As Integer
 
