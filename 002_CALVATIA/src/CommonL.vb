@@ -287,6 +287,7 @@ Public Class CommonL
         Else
             dgPolygons.DataSource = Nothing
             dgPolygons.Refresh()
+            iTableSize = 0
         End If
     End Sub
 
@@ -1045,7 +1046,7 @@ Public Class CommonL
         Dim id As ESRI.ArcGIS.esriSystem.IUID
 
         pDoc = pMxDocument
-        For i = 0 To iTableSize
+        For i = 0 To iTableSize - 1
             If dgPolygons.IsSelected(i) Then
                 id = New ESRI.ArcGIS.esriSystem.UIDClass
 
@@ -1084,7 +1085,7 @@ Public Class CommonL
         Dim id As ESRI.ArcGIS.esriSystem.IUID
 
         pDoc = pMxDocument
-        For i = 0 To iTableSize
+        For i = 0 To iTableSize - 1
             If dgPolygons.IsSelected(i) Then
                 id = New ESRI.ArcGIS.esriSystem.UIDClass
 
@@ -1152,7 +1153,7 @@ Public Class CommonL
         ' Have to capture the right mouse click brfore it registers anything that is actually clicked
         If e.Button = Windows.Forms.MouseButtons.Right Then
 
-            For i = 0 To iTableSize
+            For i = 0 To iTableSize - 1
                 If dgPolygons.IsSelected(i) Then
                     iDataRowToChange = i
                     cbEditSymbols.Items.Clear()

@@ -165,6 +165,7 @@ Public Class EdgeMM
             ' nothing.
             dgPolygons.DataSource = Nothing
             dgPolygons.Refresh()
+            iTableSize = 0
         End If
 
     End Sub
@@ -509,7 +510,7 @@ Public Class EdgeMM
         pFeature2 = Nothing
 
         pDoc = pMxDocument
-        For iCount = 0 To iTableSize
+        For iCount = 0 To iTableSize - 1
             If dgPolygons.IsSelected(iCount) = True Then
 
                 '****added in ArcGIS 9****
@@ -553,7 +554,7 @@ Public Class EdgeMM
         Dim pFeature2 As IFeature
         Dim pDoc As IDocument
         pDoc = pMxDocument
-        For iCount = 0 To iTableSize
+        For iCount = 0 To iTableSize - 1
             If dgPolygons.IsSelected(iCount) = True Then
 
                 '****added in ArcGIS 9****

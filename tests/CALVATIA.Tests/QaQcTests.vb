@@ -67,7 +67,9 @@ Public Class QaQcTests
     Public Sub LabelMismatchesListTheMinorityPairing()
         Dim files = Host.CopyData()
         Dim s = Host.Start(files)
-        Host.Run(s, "click CALVATIA.CommonLines", "press CommonL btnSearch", "set CommonL cbSurvey1 soils_a", "press CommonL btnSearch")
+        Host.Run(s, "click CALVATIA.CommonLines")
+        ClickGrid("CommonL")
+        Host.Run(s, "press CommonL btnSearch", "set CommonL cbSurvey1 soils_a", "press CommonL btnSearch")
         Assert.Equal({"You must first select values for survey area 1 and 2.", "You must first select a survey area 2 value."}, DialogWatcher.Messages)
         Host.Run(s, "set CommonL cbSurvey2 soils_b", "press CommonL btnSearch")
         Assert.Equal({"3|10|3|15"}, Host.Rows("CommonL", "dgPolygons"))
@@ -102,7 +104,9 @@ Public Class QaQcTests
     <Fact>
     Public Sub EdgeMismatchesListTheOffsetEdge()
         Dim s = Host.Start(Host.CopyData())
-        Host.Run(s, "click CALVATIA.EdgeMismatches", "set EdgeMM cbSurvey1 soils_a", "press EdgeMM btnSearch")
+        Host.Run(s, "click CALVATIA.EdgeMismatches")
+        ClickGrid("EdgeMM")
+        Host.Run(s, "set EdgeMM cbSurvey1 soils_a", "press EdgeMM btnSearch")
         Assert.Equal({"You must first select a survey area 2 value."}, DialogWatcher.Messages)
         Host.Run(s, "set EdgeMM cbSurvey2 soils_b", "press EdgeMM btnSearch")
         Assert.Equal({"4|20|4|20"}, Host.Rows("EdgeMM", "dgPolygons"))
@@ -117,6 +121,7 @@ Public Class QaQcTests
         ' The 10 m offset is within 12 m, and beyond 30 feet.
         Host.Run(s, "set EdgeMM tbError 12", "press EdgeMM btnSearch")
         Assert.Empty(Host.Rows("EdgeMM", "dgPolygons"))
+        ClickGrid("EdgeMM")
         Host.Run(s, "set EdgeMM tbError 30", "set EdgeMM cbUnits Feet", "press EdgeMM btnSearch")
         Assert.Equal({"4|20|4|20"}, Host.Rows("EdgeMM", "dgPolygons"))
         Assert.Single(DialogWatcher.Messages)
@@ -135,6 +140,13 @@ Public Class QaQcTests
         ' The envelope of both selections touches rows 1 to 4 of both sub-areas: 10 meets 12 twice and 15 once.
         Assert.Equal({"3|10|3|15"}, Host.Rows("CommonL", "dgPolygons"))
         Assert.Equal({"&&&|15|1", "10|12|2"}, Host.Rows("CommonL", "dgSymbolMap"))
+    End Sub
+
+    ' A click on the form's result grid where no row is, as on an empty grid.
+    Private Shared Sub ClickGrid(form As String)
+        For Each m In {"OnClick", "OnDoubleClick"}
+            GetType(Control).GetMethod(m, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(FormPrompt.Find(form, "dgPolygons"), {EventArgs.Empty})
+        Next
     End Sub
 
     Private Shared Function Box(x1 As Double, y1 As Double, x2 As Double, y2 As Double) As IGeometry4
