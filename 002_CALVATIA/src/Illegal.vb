@@ -144,8 +144,8 @@ cont:
             End If
 
         Catch ex As Exception
-            'Handle all exceptions by doing nothing
-            ex.ToString()
+            'Show the error, so a search cut short is not taken for a full one
+            MsgBox(ex.Message)
         End Try
     End Sub
 
