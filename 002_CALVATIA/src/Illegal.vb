@@ -361,14 +361,14 @@ NextFeatureLayer:
                     'Gather all of the data in the layer
                     pFeatureCursor = pFeatureClass.Search(pExtentFilter, False)
                     pFeature = pFeatureCursor.NextFeature()
-                    ' When the domain layer has no features in the extent, the table is not
-                    ' cleared and keeps the symbols from the earlier selection.
-                    If pFeature Is Nothing Then GoTo NoFeatures
                     If pSymHashTable Is Nothing Then
                         pSymHashTable = New Hashtable
                     Else
                         pSymHashTable.Clear()
                     End If
+                    ' When the domain layer has no features in the extent, the table is left
+                    ' empty, not holding the symbols from the earlier selection.
+                    If pFeature Is Nothing Then GoTo NoFeatures
                     Do While Not pFeature Is Nothing
                         sSymbol = Convert.ToString(pFeature.Value(iMUSYMField))
                         If Not pSymHashTable.ContainsKey(sSymbol) Then

@@ -31,6 +31,9 @@ Public Class QaQcTests
         Assert.Equal(EditToolbar.QCAOIModes.VisibleExtent, Host.Items(s).AOIMode)
         Host.Run(s, "click CALVATIA.IllegalSymbols", "set Illegal cbDomains domain", "press Illegal btnSearch")
         Assert.Equal({"soils_a 6 Null Polygon", "soils_a 6  is outside domain"}, Host.IllegalItems(s))
+        ' soils_b has no polygon in view, so after soils_a it gives an empty domain, not soils_a's symbols.
+        Host.Run(s, Host.Zoom(-900, 650, 900, 950), "click CALVATIA.IllegalSymbols", "set Illegal cbDomains soils_a", "set Illegal cbDomains soils_b", "set Illegal cbNull false", "press Illegal btnSearch")
+        Assert.Equal({"domain 0 10 is outside domain", "domain 1 12 is outside domain", "soils_a 3 10 is outside domain", "soils_a 4 20 is outside domain", "soils_a 6  is outside domain"}, Host.IllegalItems(s))
 
         Host.Run(s, "click CALVATIA.SetExtent", "set Extent cbExtent Full Extent", "press Extent btnDone")
         Assert.Equal(EditToolbar.QCAOIModes.FullExtent, Host.Items(s).AOIMode)
