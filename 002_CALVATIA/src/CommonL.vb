@@ -828,7 +828,7 @@ Public Class CommonL
                         pIntersect = pTO.Intersect(pFeatureList(JJ), esriGeometryDimension.esriGeometry2Dimension)
                         If Not (pIntersect.IsEmpty) Then
                             ' dWidth receives the longest side and the return value is the
-                            ' shortest. With a tolerance of 3, a 0.5 by 40 sliver passes (0.5 < 3
+                            ' width. With a tolerance of 3, a 0.5 by 40 sliver passes (0.5 < 3
                             ' and 40 > 3).
                             If WidthOfPolygon(pIntersect, dWidth) < dTolerance Then
                                 If dWidth > dTolerance Then
@@ -908,8 +908,9 @@ Public Class CommonL
     End Function
 
     ''' <summary>
-    ''' Consecutive vertices are measured across the whole point collection. A single-point shape
-    ''' returns 0 with dMaxSide 0.
+    ''' Consecutive vertices are measured across the whole point collection for the longest side,
+    ''' dMaxSide. The width returned is the area over that side: a 0.5 by 40 sliver gives 0.5, and a
+    ''' 100 by 100 overlap gives 100 however short its other sides are.
     ''' </summary>
     Public Shared Function WidthOfPolygon(ByVal pTstGeom As IGeometry4, ByRef dMaxSide As Double) As Double
         Dim idx As Integer
@@ -918,7 +919,6 @@ Public Class CommonL
         Dim pPointFrom As IPoint
         Dim pPointTo As IPoint
         Dim dDistance As Double
-        Dim dMinDistance As Double
 
         pPolygon = pTstGeom
         pPointCollection = pPolygon
@@ -933,16 +933,10 @@ Public Class CommonL
                 dMaxSide = dDistance
             End If
 
-            If idx = 1 Then
-                dMinDistance = dDistance
-            ElseIf dDistance < dMinDistance Then
-                dMinDistance = dDistance
-            End If
-
             pPointFrom = pPointCollection.Point(idx)
         Next
 
-        Return dMinDistance
+        Return CType(pPolygon, IArea).Area / dMaxSide
     End Function
 
     Public Shared Function LengthOfLineGeometry(ByVal pTstGeom As IGeometry4) As Double

@@ -74,9 +74,16 @@ Public Class QaQcTests
         ClickGrid("CommonL")
         Host.Run(s, "press CommonL btnSearch", "set CommonL cbSurvey1 soils_a", "press CommonL btnSearch")
         Assert.Equal({"You must first select values for survey area 1 and 2.", "You must first select a survey area 2 value."}, DialogWatcher.Messages)
+        ' A soils_b polygon lying broadly over soils_a's 12, with a 1 m step in its outline, shares no edge with it.
+        Dim b = CType(s.FindLayer("soils_b"), ESRI.ArcGIS.Carto.IFeatureLayer).FeatureClass
+        Dim over = b.CreateFeature()
+        over.Shape = Shape({-900, -500, -500, -899, -899, -900}, {420, 420, 580, 580, 579, 579})
+        over.Value(b.FindField("MUSYM")) = "15"
+        over.Store()
         Host.Run(s, "set CommonL cbSurvey2 soils_b", "press CommonL btnSearch")
         Assert.Equal({"3|10|3|15"}, Host.Rows("CommonL", "dgPolygons"))
-        ' 10 meets 12 twice, 10 and 15 once each; the self-pairing 10-10 does not hide the others.
+        ' 10 meets 12 twice, 10 and 15 once each; the self-pairing 10-10 does not hide the others, and the overlap
+        ' over 12 is no common edge.
         Assert.Equal({"&&&|15|1", "10|10|1", "10|12|2"}, Host.Rows("CommonL", "dgSymbolMap"))
         Host.Run(s, "press CommonL btnSymbolMap")
         Assert.True(FormPrompt.Find("CommonL", "dgSymbolMap").Visible)
@@ -94,12 +101,12 @@ Public Class QaQcTests
         Assert.Contains("cbEditSymbols:  [10 | 15]", s.Run("form CommonL"))
         Host.Run(s, "set CommonL cbEditSymbols 15", "set CommonL tbNewSymbol 12", "press CommonL btnNewOk")
         Assert.Equal({"3|10|3|12"}, Host.Rows("CommonL", "dgPolygons"))
-        Assert.Equal({"10", "12", "12", "12", "20", "99", "12"}, Host.SymbolsOnDisk(files(1)))
+        Assert.Equal({"10", "12", "12", "12", "20", "99", "12", "15"}, Host.SymbolsOnDisk(files(1)))
         ' Searched by MUKEY, the replace writes MUKEY and keeps MUSYM.
         Host.Run(s, "set CommonL cbSearchKey MUKEY", "press CommonL btnSearch", "row CommonL dgPolygons 0 right", "set CommonL cbEditSymbols 2703", "set CommonL tbNewSymbol 2702", "press CommonL btnNewOk")
         Assert.Equal({"3|2701|3|2702"}, Host.Rows("CommonL", "dgPolygons"))
-        Assert.Equal({"10", "12", "12", "12", "20", "99", "12"}, Host.SymbolsOnDisk(files(1)))
-        Assert.Equal({"2701", "2702", "2702", "2702", "2704", "2799", "2702"}, Host.SymbolsOnDisk(files(1), 1))
+        Assert.Equal({"10", "12", "12", "12", "20", "99", "12", "15"}, Host.SymbolsOnDisk(files(1)))
+        Assert.Equal({"2701", "2702", "2702", "2702", "2704", "2799", "2702", ""}, Host.SymbolsOnDisk(files(1), 1))
         Assert.Equal(2, DialogWatcher.Messages.Count)
     End Sub
 
@@ -151,6 +158,16 @@ Public Class QaQcTests
             GetType(Control).GetMethod(m, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(FormPrompt.Find(form, "dgPolygons"), {EventArgs.Empty})
         Next
     End Sub
+
+    Private Shared Function Shape(xs As Double(), ys As Double()) As IGeometry
+        Dim p As IPointCollection = New Polygon()
+        For i = 0 To xs.Length
+            Dim pt As IPoint = New Point()
+            pt.PutCoords(Host.X0 + xs(i Mod xs.Length), Host.Y0 + ys(i Mod xs.Length))
+            p.AddPoint(pt)
+        Next
+        Return p
+    End Function
 
     Private Shared Function Box(x1 As Double, y1 As Double, x2 As Double, y2 As Double) As IGeometry4
         Dim p As IPointCollection = New Polygon()
