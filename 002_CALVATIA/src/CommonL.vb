@@ -402,6 +402,8 @@ Public Class CommonL
             iL1_OIDfld = pFeatureCls.FindField("FID")
         End If
 
+        ' The table from an earlier search is not shown again
+        pSymbolTable = Nothing
         ' We need to have the specified search item as well as a feature id field in both layers
         If Not (iL1_SearchKeyFld = -1) And Not (iL1_OIDfld = -1) Then
 
