@@ -390,8 +390,9 @@ Public Class CollectPointWin
         Dim sDigits As String = "0123456789."
 
         ' return if user has not yet completed a number that could be in range of
-        ' a valid positive distance
+        ' a valid positive distance; an empty box means no offset
         If txtDistance.Text = "" Then
+            dProjectionOffset = 0.0
             Exit Sub
         End If
 

@@ -48,8 +48,11 @@ Public Class CollectTests
                                                           kinds = CType(Field(f, "cbObsKind"), ComboBox).Items.Cast(Of String)().ToArray()
                                                           Store(f, "12", "Soil pit", "100")
                                                       End Sub)
-        ' A new dialog starts without the last one's offset.
-        ClickDialog(s, "SollaRa.CollectGPSPointCmd", Sub(f) Store(f, "13", "Auger"))
+        ' A new dialog starts without the last one's offset, and a distance typed then cleared leaves none.
+        ClickDialog(s, "SollaRa.CollectGPSPointCmd", Sub(f)
+                                                          Field(f, "txtDistance").Text = "100"
+                                                          Store(f, "13", "Auger", "")
+                                                      End Sub)
         Assert.Equal({"Soil pit", "Auger"}, kinds)
         Dim pts = Points(s, "obs_op").Skip(1).ToList()
         Assert.Equal(2, pts.Count)
