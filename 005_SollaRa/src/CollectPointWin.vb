@@ -90,7 +90,7 @@ Public Class CollectPointWin
     '
     Public ReadOnly Property ChildHWND() As Integer Implements ESRI.ArcGIS.Framework.IDockableWindowDef.ChildHWND
         Get
-            Return txtDistance.Handle.ToInt32
+            Return Me.Handle.ToInt32
         End Get
     End Property
 
