@@ -272,7 +272,7 @@ Public Class CollectPointWin
                 If InStr(pMap.Layer(j).Name, "_op") > 0 Then
                     pFLayer = pMap.Layer(j)
                     pFeatClass = pFLayer.FeatureClass
-                    sFeatDS = pFeatClass.AliasName
+                    sFeatDS = CType(pFeatClass, IDataset).Name
                     sFeatDB = CType(pFeatClass, IDataset).Workspace.PathName
                     Return True
                 End If
