@@ -98,7 +98,8 @@ Public Class GPSClearGPSDisplayCmd
         pUID.Value = "esriArcMapUI.GpsClearDisplayCommand"
 
         ' With both flags False, nested bars are searched and the item is created if no toolbar
-        ' holds it.
+        ' holds it. A hook that is not an application (an engine toolbar) has no such bars.
+        If m_pApplication Is Nothing Then Exit Sub
         pCmdItem = m_pApplication.Document.CommandBars.Find(pUID, False, False)
 
         'Execute the Command
