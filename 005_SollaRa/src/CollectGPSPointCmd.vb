@@ -44,6 +44,7 @@ Public Class CollectGPSPointCmd
     Public Overrides Sub OnClick()
         Dim addFeatureWin As New CollectPointWin
         addFeatureWin.ShowDialog()
+        addFeatureWin.Dispose()
     End Sub
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
