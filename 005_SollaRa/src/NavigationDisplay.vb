@@ -250,7 +250,7 @@ Public Class NavigationDisplay
                 MapUnitsToFeetCoversionFactor = 0.3281 'decimeters to feet conversion
 
             Case esriUnits.esriKilometers
-                MapUnitsToFeetCoversionFactor = 3281.9 'kilometers to feet conversion
+                MapUnitsToFeetCoversionFactor = 3281 'kilometers to feet conversion
 
             Case esriUnits.esriMiles
                 MapUnitsToFeetCoversionFactor = 5280 ' miles to feet conversion
