@@ -90,7 +90,7 @@ Public Class CollectPointWin
     '
     Public ReadOnly Property ChildHWND() As Integer Implements ESRI.ArcGIS.Framework.IDockableWindowDef.ChildHWND
         Get
-            Return txtDistance.Handle.ToInt32
+            Return Me.Handle.ToInt32
         End Get
     End Property
 
@@ -272,7 +272,7 @@ Public Class CollectPointWin
                 If InStr(pMap.Layer(j).Name, "_op") > 0 Then
                     pFLayer = pMap.Layer(j)
                     pFeatClass = pFLayer.FeatureClass
-                    sFeatDS = pFeatClass.AliasName
+                    sFeatDS = CType(pFeatClass, IDataset).Name
                     sFeatDB = CType(pFeatClass, IDataset).Workspace.PathName
                     Return True
                 End If
@@ -390,8 +390,9 @@ Public Class CollectPointWin
         Dim sDigits As String = "0123456789."
 
         ' return if user has not yet completed a number that could be in range of
-        ' a valid positive distance
+        ' a valid positive distance; an empty box means no offset
         If txtDistance.Text = "" Then
+            dProjectionOffset = 0.0
             Exit Sub
         End If
 
