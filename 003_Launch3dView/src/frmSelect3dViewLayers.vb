@@ -79,8 +79,9 @@ Public Class frmSelect3dViewLayers
     Private Sub frmTOCDataLayerSelector_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         DisableButtons()
         GetArcMapPointers()
-        ' GetArcMapPointers must run first because it sets pMxDoc.
-        If pMxDoc.FocusMap.LayerCount > 0 Then
+        ' GetArcMapPointers must run first because it sets pMxDoc; with no ArcMap found the list
+        ' stays empty.
+        If pMxDoc IsNot Nothing AndAlso pMxDoc.FocusMap.LayerCount > 0 Then
             LoadTOCLayers()
         End If
         Me.BringToFront()
@@ -99,8 +100,8 @@ Public Class frmSelect3dViewLayers
         pApplication = CType(pAppROT.Item(0), IApplication)
         Dim ArcMapAvailable As Boolean = False
 
-        ' The loop ends only once an application whose name is "ArcMap" appears in the
-        ' running-object table. It keeps polling until then.
+        ' The running-object table is read once: this form is opened from ArcMap, so an ArcMap
+        ' that is not listed now is not waited for.
         Do While (ArcMapAvailable <> True)
             For J As Integer = 0 To pAppROT.Count - 1
                 pApplication = CType(pAppROT.Item(J), IApplication)
@@ -109,9 +110,10 @@ Public Class frmSelect3dViewLayers
                     ArcMapAvailable = True
                 End If
             Next J
+            If Not ArcMapAvailable Then Exit Do
         Loop
         ' pMxDoc is set only on the first call and is taken from the ArcMap found above.
-        If pMxDoc Is Nothing Then
+        If pMxDoc Is Nothing AndAlso gl_pMxApp IsNot Nothing Then
             pMxDoc = CType(gl_pMxApp.Document, IMxDocument)
         End If
 
@@ -119,8 +121,8 @@ Public Class frmSelect3dViewLayers
 
 
     Private Sub LoadTOCLayers()
-        ' There is room for 36 names. The final ReDim trims the array to the number actually
-        ' found; with none found it becomes empty.
+        ' There is room for 36 names at first and the array grows as more are found. The final
+        ' ReDim trims the array to the number actually found; with none found it becomes empty.
         ReDim Preserve strLayerNamesArray(35)
 
         Dim pFeatLayer As IFeatureLayer
@@ -138,16 +140,18 @@ Public Class frmSelect3dViewLayers
                 pCompositeLayer = CType(pMxDoc.FocusMap.Layer(i), ICompositeLayer) 'Dynamic cast
                 k = 0
                 ' Only the first child is tested. A group is listed, with all of its children,
-                ' only when that first child is not a feature layer.
-                If Not (TypeOf pCompositeLayer.Layer(k) Is IFeatureLayer) Then
+                ' only when it has a first child and that child is not a feature layer.
+                If pCompositeLayer.Count > 0 AndAlso Not (TypeOf pCompositeLayer.Layer(k) Is IFeatureLayer) Then
                     For k = 0 To pCompositeLayer.Count - 1
                         lsbTOCLayers.Items.Add(pCompositeLayer.Layer(k).Name)
+                        If j > UBound(strLayerNamesArray) Then ReDim Preserve strLayerNamesArray(j)
                         strLayerNamesArray(j) = pCompositeLayer.Layer(k).Name.Trim
                         j = j + 1
                     Next k
                 End If
             Else
                 lsbTOCLayers.Items.Add(pMxDoc.FocusMap.Layer(i).Name)
+                If j > UBound(strLayerNamesArray) Then ReDim Preserve strLayerNamesArray(j)
                 strLayerNamesArray(j) = pMxDoc.FocusMap.Layer(i).Name.Trim
                 j = j + 1
             End If
@@ -239,6 +243,9 @@ Public Class frmSelect3dViewLayers
                             ' symbology object and does not share the one used by the map
                             ' layer.
                             layerRenderer = CType(pObjectCopy.Copy(pGeoFeatureLayer.Renderer), IFeatureRenderer)
+                            ' As for a top-level layer, the features in the current view are
+                            ' exported into C:\temp\Launch3DView, where AddShape opens them.
+                            CopyFeatureLayer(pFeatureLayer)
                             pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
                             gStr = pDataset.Workspace.PathName
                             layerName = pDataset.Name
@@ -262,9 +269,8 @@ Public Class frmSelect3dViewLayers
                         pFeatureLayer = CType(pMxDoc.FocusMap.Layer(i), IFeatureLayer)
                         pGeoFeatureLayer = CType(pFeatureLayer, IGeoFeatureLayer)
                         layerRenderer = CType(pObjectCopy.Copy(pGeoFeatureLayer.Renderer), IFeatureRenderer)
-                        ' For top-level feature layers this exports the features in the
-                        ' current view into C:\temp\Launch3DView. Layers inside a group are
-                        ' not exported here.
+                        ' This exports the features in the current view into
+                        ' C:\temp\Launch3DView; a layer inside a group is exported above.
                         CopyFeatureLayer(pFeatureLayer)
                         pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
                         gStr = pDataset.Workspace.PathName
@@ -366,14 +372,13 @@ Public Class frmSelect3dViewLayers
             pSxDoc = CType(pApp.Document, ISxDocument)
             pSxDoc.Scene.Name = pMxDoc.FocusMap.Name
             SetUpDocumentEvent(CType(pSxDoc, IDocument))
-            ' The arrays have eleven slots (0 to 10), so at most eleven selected layers can be
-            ' handled.
-            Dim displayName(10) As String
-            Dim layerType(10) As String
-            Dim pathName(10) As String
-            Dim dirName(10) As String
-            Dim layerFileName(10) As String
-            Dim inputLayerRenderer(10) As IFeatureRenderer
+            ' The arrays have one slot for each selected layer.
+            Dim displayName(lsbSelected.Items.Count - 1) As String
+            Dim layerType(lsbSelected.Items.Count - 1) As String
+            Dim pathName(lsbSelected.Items.Count - 1) As String
+            Dim dirName(lsbSelected.Items.Count - 1) As String
+            Dim layerFileName(lsbSelected.Items.Count - 1) As String
+            Dim inputLayerRenderer(lsbSelected.Items.Count - 1) As IFeatureRenderer
             Dim i As Integer
             Dim j As Integer
             Dim numOfLayers As Integer
@@ -384,12 +389,12 @@ Public Class frmSelect3dViewLayers
                 Dim strArray() As String
                 displayName(i) = lsbSelected.Items.Item(i).ToString
                 Dim pathLayerType As String = FindLayerPath(displayName(i), inputLayerRenderer(i))
-                ' The result is split on commas and parts 0 and 1 are read, so a path
-                ' containing a comma shifts the type. A name with no match returns an empty
-                ' string, which has no part 1, and the catch below reports the failure.
+                ' The type follows the last comma, so a path may contain commas. A name with no
+                ' match returns an empty string, which has no comma, and the catch below reports
+                ' the failure.
                 strArray = pathLayerType.ToString.Split(","c)
-                pathName(i) = strArray(0)
-                layerType(i) = strArray(1)
+                pathName(i) = pathLayerType.Substring(0, pathLayerType.LastIndexOf(","c))
+                layerType(i) = strArray(strArray.Length - 1)
                 dirName(i) = System.IO.Path.GetDirectoryName(pathName(i))
                 layerFileName(i) = System.IO.Path.GetFileName(pathName(i))
 
@@ -850,8 +855,8 @@ Public Class frmSelect3dViewLayers
             Dim lErrNumber As Long
             Dim strErrDes As String
 
-            ' Err is filled from the caught exception. The first two cases show no message, so
-            ' those failures pass silently; only other errors are shown.
+            ' Err is filled from the caught exception. The first case shows no message, so those
+            ' failures pass silently; a failed output and other errors are shown.
             Select Case Err.Number
 
                 'Errors relating to user requests
@@ -861,6 +866,7 @@ Public Class frmSelect3dViewLayers
 
                 Case -2147467259
                     'The data could not be output.
+                    MsgBox(Err.Number & vbCrLf & Err.Description, vbOKOnly + vbCritical, "Error")
 
                 Case Else
 

@@ -274,7 +274,9 @@ Namespace ESRI.ArcGIS.Carto
             Get
                 Dim kind As String = If(uid Is Nothing, "", CStr(uid.Value).ToUpperInvariant())
                 Dim keep As New List(Of ILayer)
-                For Each l In LayerList
+                ' Recursive: the layers inside group layers follow their group.
+                Dim all = If(recursive, LayerList.SelectMany(Function(x) If(TypeOf x Is GroupLayerClass, {x}.Concat(CType(x, GroupLayerClass).LayerList), {x})), LayerList)
+                For Each l In all
                     Select Case kind
                         Case "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}", "{40A9E885-5533-11D0-98BE-00805F7CED21}"
                             If TypeOf l Is IFeatureLayer Then keep.Add(l)

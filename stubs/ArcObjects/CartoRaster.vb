@@ -85,6 +85,29 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property Layer(index As Integer) As ILayer
     End Interface
 
+    ' A group layer of the map: its layers, in order (no extent of its own). Stand-in API: LayerList.
+    Public Class GroupLayerClass
+        Implements IGroupLayer, ICompositeLayer
+        Public ReadOnly LayerList As New List(Of ILayer)
+        Public Property Name As String Implements ILayer.Name
+        Public Property Visible As Boolean = True Implements ILayer.Visible
+        Public ReadOnly Property AreaOfInterest As IEnvelope Implements ILayer.AreaOfInterest
+            Get
+                Return Nothing
+            End Get
+        End Property
+        Public ReadOnly Property Count As Integer Implements ICompositeLayer.Count
+            Get
+                Return LayerList.Count
+            End Get
+        End Property
+        Public ReadOnly Property Layer(index As Integer) As ILayer Implements ICompositeLayer.Layer
+            Get
+                Return LayerList(index)
+            End Get
+        End Property
+    End Class
+
     Public Interface ITinLayer
         Inherits ILayer
         ReadOnly Property Dataset As ISurface

@@ -29,6 +29,11 @@ Public Class Launch3dViewTests
     <Fact>
     Public Sub ASecondLaunchReadsTheArcMapDocumentAndClosingTheSceneRemovesTheTempFolder()
         Dim s = Start(MakeData())
+        ' soils sits in a group whose first layer is a raster, so the group's layers are listed.
+        Dim group As New GroupLayerClass With {.Name = "survey"}
+        group.LayerList.AddRange({s.FindLayer("dem.tif"), s.FindLayer("soils")})
+        s.App.Doc.Map.LayerList.RemoveAll(AddressOf group.LayerList.Contains)
+        s.App.Doc.Map.LayerList.Add(group)
         Launch(s, "wells")
         Dim first = SceneCommands.Current()
         Launch(s, "soils")
@@ -38,6 +43,11 @@ Public Class Launch3dViewTests
         s.Run("scene close")
         Assert.False(Directory.Exists(TempFolder))
         Assert.Same(first, SceneCommands.Current())
+        Assert.Empty(DialogWatcher.Messages)
+        ' With only ArcScene left in the running-object table the form opens with no layers instead of waiting.
+        s.App.Shutdown()
+        s.Run("click Launch3dView.btnLaunch3dDataView")
+        Assert.Empty(CType(Control("lsbTOCLayers"), System.Windows.Forms.ListBox).Items)
         Assert.Empty(DialogWatcher.Messages)
     End Sub
 
@@ -63,6 +73,10 @@ Public Class Launch3dViewTests
         s.Run("press frmSelect3dViewLayers btnCancel")
         Assert.Throws(Of ArgumentException)(Function() s.Run("press frmSelect3dViewLayers btnCancel"))
         Assert.Null(SceneCommands.Current())
+        ' A map of 37 layers lists them all.
+        s = Start(Enumerable.Repeat(MakeData()(1), 37).ToArray())
+        s.Run("click Launch3dView.btnLaunch3dDataView")
+        Assert.Equal(37, CType(Control("lsbTOCLayers"), System.Windows.Forms.ListBox).Items.Count)
     End Sub
 
     <Fact>
@@ -73,6 +87,8 @@ Public Class Launch3dViewTests
         File.WriteAllText("ortho.sid", "msid")
         File.WriteAllText("dem.asc", "ncols 1 nrows 1 xllcorner 0 yllcorner 0 cellsize 10 7")
         Dim s = Start(files(1), Path.GetFullPath("elev"), Path.GetFullPath("ortho.sid"), Path.GetFullPath("dem.asc"))
+        ' An ArcScene already runs, so ArcMap is not the last application in the running-object table.
+        Launch(s, "wells")
         Launch(s, "dem.asc", "ortho.sid", "elev", "wells")
 
         Assert.Equal({"wells", "elev", "ortho.sid.sid"}, Names(Scene()))
