@@ -174,20 +174,18 @@ Public Class btnSxSet3DProps
         For i = 0 To pArrayLayers.Count - 1
             pLayer = pArrayLayers.Element(i)
             If TypeOf pLayer Is IRasterLayer Then
-                pRLayerDest = pLayer
                 p3DSource = Get3DPropsFromLayer(pLayer)
                 p3DSource.BaseOption = ESRI.ArcGIS.Analyst3D.esriBaseOption.esriBaseSurface
-                ' After the loop this holds the surface of the last selected raster, and the
-                ' scene-wide pass below drapes every layer onto it; it stays Nothing when no
-                ' raster is selected.
                 ppDataSetDest = GetSurfaceFromLayer(pLayer.Name)
+                ' Do Global Extent - especially for Image Service Layers: the first selected
+                ' raster's surface drapes every scene layer, before each selected raster takes its
+                ' own. With no raster selected the scene is left as it is.
+                If pRLayerDest Is Nothing Then Apply3DProperties(ppDataSetDest)
+                pRLayerDest = pLayer
                 p3DSource.BaseSurface = ppDataSetDest
                 p3DSource.Apply3DProperties(pLayer)
             End If
         Next i
-
-        ' Do Global Extent - especially for Image Service Layers
-        Apply3DProperties(ppDataSetDest)
 
         ' One redraw after all layers have changed, instead of one per layer.
         m_pSxDoc.Scene.SceneGraph.Invalidate(m_pSxDoc.Scene.SceneGraph.ActiveViewer, True, True)
@@ -196,8 +194,8 @@ Public Class btnSxSet3DProps
     End Sub
 
     ''' <summary>
-    ''' Takes the first layer extension, cast to I3DProperties; returns Nothing when the layer has
-    ''' no extensions.
+    ''' Takes the first layer extension that is an I3DProperties; returns Nothing when the layer has
+    ''' none.
     ''' </summary>
     Private Function Get3DPropsFromLayer(ByVal pLayer As ESRI.ArcGIS.Carto.ILayer) As ESRI.ArcGIS.Analyst3D.I3DProperties
         Dim j As Integer
@@ -207,7 +205,7 @@ Public Class btnSxSet3DProps
         Dim pLayerExtensions As ESRI.ArcGIS.Carto.ILayerExtensions
         pLayerExtensions = pLayer
         For j = 0 To pLayerExtensions.ExtensionCount - 1
-            p3DProps = pLayerExtensions.Extension(j)
+            p3DProps = TryCast(pLayerExtensions.Extension(j), I3DProperties)
             If Not p3DProps Is Nothing Then
                 Return p3DProps
             End If
@@ -243,10 +241,8 @@ Public Class btnSxSet3DProps
                     Exit For
                 End If
             Next i
-            ' A base surface the layer already has is kept; a surface is built from the layer's
-            ' own raster only when none is set.
-            pRSurface = p3DSource.BaseSurface
-
+            ' The surface is built from the layer's own raster, not taken from a base surface
+            ' an earlier run set.
             If pRSurface Is Nothing Then
                 If pRLayer.Raster Is Nothing = False Then
                     pRSurface = New ESRI.ArcGIS.Analyst3D.RasterSurface
@@ -271,8 +267,35 @@ Public Class btnSxSet3DProps
         Dim pEnumLayer As IEnumLayer
         Dim pLayer As ILayer
         Dim pMxDoc As IMxDocument
-        ' A name that parses as a number is used as a layer index, not matched by name, so a layer
-        ' called "2" resolves to the layer at position 2.
+        If TypeOf m_pApp.Document Is ESRI.ArcGIS.ArcScene.ISxDocument Then
+            Dim pSxDoc As ISxDocument
+            pSxDoc = m_pApp.Document
+            ' Layers inside group layers are searched too, as in the map search below.
+            pEnumLayer = pSxDoc.Scene.Layers(Nothing, True)
+            pLayer = pEnumLayer.Next
+            Do Until pLayer Is Nothing
+                ' Matching ignores case and the first match wins, so with duplicate names the
+                ' earliest layer is returned.
+                If UCase(sLayer) = UCase(pLayer.Name) Then
+                    Return pLayer
+                End If
+                pLayer = pEnumLayer.Next
+            Loop
+
+        ElseIf TypeOf m_pApp.Document Is IMxDocument Then
+            pMxDoc = m_pApp.Document
+            pEnumLayer = pMxDoc.FocusMap.Layers(Nothing, True)
+            pLayer = pEnumLayer.Next
+            Do Until pLayer Is Nothing
+                If UCase(sLayer) = UCase(pLayer.Name) Then
+                    Return pLayer
+                End If
+                pLayer = pEnumLayer.Next
+            Loop
+
+        End If
+        ' Only a number that names no layer is used as a layer index, so a layer called "2" is
+        ' found by its name, not taken from position 2.
         If IsNumeric(sLayer) = True Then
             If TypeOf m_pApp.Document Is ESRI.ArcGIS.ArcScene.ISxDocument Then
                 Dim pSxDoc As ISxDocument
@@ -281,35 +304,6 @@ Public Class btnSxSet3DProps
             ElseIf TypeOf m_pApp.Document Is IMxDocument Then
                 pMxDoc = m_pApp.Document
                 Return pMxDoc.FocusMap.Layer(CInt(sLayer))
-            End If
-        Else
-            If TypeOf m_pApp.Document Is ESRI.ArcGIS.ArcScene.ISxDocument Then
-                Dim pSxDoc As ISxDocument
-                pSxDoc = m_pApp.Document
-                ' In a scene only top-level layers are searched, so a layer inside a group layer
-                ' is not found by name; the map search below recurses into groups.
-                pEnumLayer = pSxDoc.Scene.Layers(Nothing, False)
-                pLayer = pEnumLayer.Next
-                Do Until pLayer Is Nothing
-                    ' Matching ignores case and the first match wins, so with duplicate names the
-                    ' earliest layer is returned.
-                    If UCase(sLayer) = UCase(pLayer.Name) Then
-                        Return pLayer
-                    End If
-                    pLayer = pEnumLayer.Next
-                Loop
-
-            ElseIf TypeOf m_pApp.Document Is IMxDocument Then
-                pMxDoc = m_pApp.Document
-                pEnumLayer = pMxDoc.FocusMap.Layers(Nothing, True)
-                pLayer = pEnumLayer.Next
-                Do Until pLayer Is Nothing
-                    If UCase(sLayer) = UCase(pLayer.Name) Then
-                        Return pLayer
-                    End If
-                    pLayer = pEnumLayer.Next
-                Loop
-
             End If
         End If
         ' If we get here it was not found

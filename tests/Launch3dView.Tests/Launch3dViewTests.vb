@@ -100,22 +100,35 @@ Public Class Launch3dViewTests
 
     <Fact>
     Public Sub Set3DPropertiesDrapesTheSceneOnTheSelectedRasterAndZoomsToTheSelection()
-        Dim s = Start(MakeData())
+        Dim files = MakeData()
+        ' A GRID named by its year.
+        File.WriteAllText(Directory.CreateDirectory("2010").FullName & "/hdr.adf", "grid")
+        Dim s = Start(files.Concat({Path.GetFullPath("2010")}).ToArray())
         s.Run("zoom 0 0 30 30")
-        Launch(s, "wells", "soils", "dem.tif")
+        Launch(s, "wells", "soils", "dem.tif", "2010")
         s.Run("scene toc wells dem.tif")
         s.Run("scene click Launch3dView.btnSxSet3DProps")
 
         Dim sc = Scene()
-        Assert.Equal({"soils", "wells", "dem.tif"}, Names(sc))
+        Dim surface = Function(l As ILayer) CType(CType(CType(CType(l, ILayerExtensions).Extension(0), I3DProperties).BaseSurface, IRasterSurface).RasterBand, FileRasterBand).Raster.FilePath
+        Assert.Equal({"soils", "wells", "dem.tif", "2010"}, Names(sc))
         For Each l In sc.LayerList
             Dim p = CType(CType(l, ILayerExtensions).Extension(0), I3DProperties)
             Assert.Equal(esriBaseOption.esriBaseSurface, p.BaseOption)
-            Assert.Equal(TempFolder & "/dem.tif", CType(CType(p.BaseSurface, IRasterSurface).RasterBand, FileRasterBand).Raster.FilePath)
+            Assert.Equal(TempFolder & "/dem.tif", surface(l))
             Assert.Equal(If(TypeOf l Is IRasterLayer, 10, 0), CInt(p.DepthPriorityValue))
         Next
         ' The raster copy has the extent it was clipped to: the view.
         Assert.Equal({0.0, 0.0, 30.0, 30.0}, {sc.CameraBox.XMin, sc.CameraBox.YMin, sc.CameraBox.XMax, sc.CameraBox.YMax})
+        ' Each selected raster takes its own heights, 2010 by its name; the other layers take the first one's.
+        Dim own = {TempFolder & "/dem.tif", TempFolder & "/dem.tif", TempFolder & "/dem.tif", TempFolder & "/2010"}
+        s.Run("scene toc dem.tif 2010")
+        s.Run("scene click Launch3dView.btnSxSet3DProps")
+        Assert.Equal(own, sc.LayerList.Select(surface))
+        ' With no raster selected the surfaces stay.
+        s.Run("scene toc wells")
+        s.Run("scene click Launch3dView.btnSxSet3DProps")
+        Assert.Equal(own, sc.LayerList.Select(surface))
         Assert.Empty(DialogWatcher.Messages)
     End Sub
 
