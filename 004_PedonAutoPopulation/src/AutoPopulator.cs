@@ -562,9 +562,10 @@ namespace PedonAutoPopulation
                     if (!overwrite || !coordsonly)
                         IntersectLayers(temppoint, MUSLayer, CntyLayer, QuadLayer, MLRALayer, ref areasymbol, ref countycode, ref statecode, ref quadcode, ref MLRAcode, ref MUsym);
 
-                    // Its return value is ignored. On failure the site row may lack coordinate
-                    // keys and is still written.
-                    ReprojectPoint(temppoint, ref site);
+                    // A failed projection stops the run, so no site row is written with
+                    // missing or partial coordinates.
+                    if (!ReprojectPoint(temppoint, ref site))
+                        return false;
 
                     if (!updatemode)
                     {
@@ -626,9 +627,10 @@ namespace PedonAutoPopulation
                     else
                     {
 
-                        // Its result is ignored. If the pedon is missing, the IDs from the
-                        // previous point, or 0 for the first, are used for the updates below.
-                        GetIDsForGivenPedonID(upedonids[i].ToString(), ref SiteID, ref PedonID, ref SiteObsID);
+                        // A pedon that is missing, or whose observation or site is, stops the run,
+                        // so no other pedon's rows are updated with the IDs left from before.
+                        if (!GetIDsForGivenPedonID(upedonids[i].ToString(), ref SiteID, ref PedonID, ref SiteObsID))
+                            return false;
 
                         if (overwrite)
                         {

@@ -1,6 +1,8 @@
 using System;
+using System.Collections;
 using System.Linq;
 using ArcMapStandIn;
+using ESRI.ArcGIS.ArcMapUI;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Geometry;
@@ -99,10 +101,19 @@ namespace PedonAutoPopulation.Tests
 			s.Run("click PedonAutoPopulation.AutoPopCommand");
 			Host.IDs("S-3", "P-3");
 			s.Run("click PedonAutoPopulation.AutoPopCommand");
+			// Two points updated at once, the second pedon missing: its rows are not written over the first's.
+			AutoPopulator pop = new AutoPopulator();
+			pop.SetAppRef(s.App);
+			IMultipoint two = new MultipointClass { SpatialReference = Host.Sr(4326) };
+			object missing = Type.Missing;
+			foreach (double lat in new[] { 35.5, 35.6 })
+				((IPointCollection)two).AddPoint(new PointClass { X = -106.5, Y = lat }, ref missing, ref missing);
+			Assert.False(pop.AutoPop(two, new ArrayList { "S-1", "S-X" }, new ArrayList { "P-1", "P-X" }, (IMxDocument)s.App.Document, true, true, false));
 
 			Assert.Contains("The user pedon id you specified already exists. Aborting.", DialogWatcher.Messages);
 			Assert.Contains("The user pedon id you specified could not be found. Aborting.", DialogWatcher.Messages);
-			Assert.Contains("Failed to update the site row.", DialogWatcher.Messages);
+			Assert.Equal(2, DialogWatcher.Messages.Count(m => m.StartsWith("The specified pedon was not found in the database.")));
+			Assert.DoesNotContain("Failed to update the site row.", DialogWatcher.Messages);
 			Assert.Equal(new object[] { "S-1", "S-3" }, Host.Query("SELECT usiteid FROM site ORDER BY siteiid").Select(r => r[0]));
 			Assert.Equal(new object[] { "ORPHAN", "P-1", "P-3" }, Host.Query("SELECT upedonid FROM pedon ORDER BY upedonid").Select(r => r[0]));
 		}
