@@ -129,6 +129,7 @@ namespace PedonAutoPopulation
 		/// </summary>
         public override void OnClick()
         {
+            OleDbConnection conn = new OleDbConnection();
             try
             {
                 // Stays true only while each step succeeds; once it is false the later steps are
@@ -142,7 +143,6 @@ namespace PedonAutoPopulation
 
                 autopop.SetAppRef(m_app);
 
-                OleDbConnection conn = new OleDbConnection();
                 // The Access database path comes from the toolkit preferences. An empty or wrong
                 // path makes Open throw, which is reported and skips all GPS work.
                 conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source= " + dps.PedonPCPath;
@@ -329,6 +329,7 @@ namespace PedonAutoPopulation
             catch (System.Exception err)
             {
                 MessageBox.Show(err.Message + "\n" + err.StackTrace);
+                conn.Close();
             }
         }
 
