@@ -74,9 +74,10 @@ namespace PedonAutoPopulation
 			}
 			catch (Exception ex)
 			{
-				// The exception is shown and not rethrown, so the installer carries on and reports
-				// success even when registration failed.
+				// The exception is shown and then rethrown, so the install fails and is rolled back
+				// instead of reporting success with the classes unregistered.
 				System.Windows.Forms.MessageBox.Show(ex.Message, "Install Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
+				throw;
 			}
 		}
 

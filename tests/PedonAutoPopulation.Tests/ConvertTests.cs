@@ -103,11 +103,11 @@ namespace PedonAutoPopulation.Tests
 		}
 
 		[Fact]
-		public void TheInstallerShowsWhyRegistrationFailsAndGoesOn()
+		public void TheInstallerShowsWhyRegistrationFailsAndFailsTheInstall()
 		{
 			Host.NewData();
 			Host.Start();
-			new Installer().Install(new Hashtable());
+			Assert.ThrowsAny<Exception>(() => new Installer().Install(new Hashtable()));
 			Assert.Single(DialogWatcher.Messages);
 		}
 	}
