@@ -360,11 +360,11 @@ namespace PedonAutoPopulation
                                                 //test if the point is empty, if so -- error
                                                 if (pointUTM.IsEmpty)
                                                     System.Windows.Forms.MessageBox.Show("Projection attempt failed.");
-
                                                 // Y holds the northing and X the easting, which are
                                                 // now latitude and longitude after projecting to
-                                                // NAD83.
-                                                Store2DB(conn, iSid, pointUTM.Y, pointUTM.X, desc);
+                                                // NAD83; an empty point is not stored.
+                                                else
+                                                    Store2DB(conn, iSid, pointUTM.Y, pointUTM.X, desc);
                                             }
                                             catch (System.Exception er)
                                             {

@@ -351,14 +351,14 @@ namespace PedonAutoPopulation
                                                 myPoint.X = utmEastingVal;
                                                 myPoint.Project(WGS84);
 
-                                                // An empty point still goes on to Store2DB after
-                                                // this message.
+                                                // An empty point is not stored; only this message
+                                                // is shown.
                                                 if (myPoint.IsEmpty)
                                                 {
                                                     MessageBox.Show("Projection attempt failed.");
                                                 }
-
-                                                Store2DB(conn, site_id, myPoint.Y, myPoint.X, newDatum);
+                                                else
+                                                    Store2DB(conn, site_id, myPoint.Y, myPoint.X, newDatum);
                                             }
                                             catch (Exception myException)
                                             {
