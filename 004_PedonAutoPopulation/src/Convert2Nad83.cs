@@ -36,6 +36,8 @@ namespace PedonAutoPopulation
         /// Set only by OnCreate when hosted by ArcMap; while it is null, OnClick ends in its catch.
         /// </summary>
         private IApplication m_app; 
+        // Rows this run has inserted into SiteNad83, counted by Store2DB for the report.
+        private int SuccessFullyCnvrtd;
 
 		#region COM Registration Function(s)
 		[ComRegisterFunction()]
@@ -72,6 +74,7 @@ namespace PedonAutoPopulation
 		public override void OnClick()
 		{
             OleDbConnection conn = new OleDbConnection();
+            SuccessFullyCnvrtd = 0;
             try
             {
                 bool cont = true;
@@ -429,7 +432,7 @@ namespace PedonAutoPopulation
                             {
                                 string filename = saveLogDialog.FileName;
                                 // Writes every used slot and then the totals; the converted count
-                                // is iCount minus the reported rows.
+                                // is the rows Store2DB inserted.
                                 System.IO.TextWriter tw = new System.IO.StreamWriter(filename);
                                 tw.WriteLine("Convert-to-NAD83 tool");
                                 tw.WriteLine("");
@@ -452,7 +455,6 @@ namespace PedonAutoPopulation
                                         tw.WriteLine("----------------------------------------");
                                     }
                                 }
-                                int SuccessFullyCnvrtd = iCount - NumIncompleteRows;
                                 tw.WriteLine("");
                                 tw.WriteLine("Total records to convert : " + iCount);
                                 tw.WriteLine("Records successfully converted to Nad83: " + SuccessFullyCnvrtd);
@@ -494,7 +496,7 @@ namespace PedonAutoPopulation
                 insertCmd.Parameters.AddWithValue("@Latitude", iLat);
                 insertCmd.Parameters.AddWithValue("@Longitude", iLong);
                 insertCmd.Parameters.AddWithValue("@description", iDesc);
-                insertCmd.ExecuteNonQuery();
+                SuccessFullyCnvrtd += insertCmd.ExecuteNonQuery();
             }
         }
 

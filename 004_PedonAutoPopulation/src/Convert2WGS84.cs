@@ -40,6 +40,8 @@ namespace PedonAutoPopulation
         #endregion
         
         private IApplication m_app;
+        // Site rows this run has updated, counted by Store2DB for the report.
+        private int convertedCount;
 
         public Convert2WGS84()
         {
@@ -59,6 +61,7 @@ namespace PedonAutoPopulation
         public override void OnClick()
         {
             OleDbConnection conn = new OleDbConnection();
+            convertedCount = 0;
             try
             {
                 bool good = true;
@@ -450,10 +453,8 @@ namespace PedonAutoPopulation
                                         tw.WriteLine("----------------------------------------");
                                     }
                                 }
-                                // The converted count is joined rows minus reported sites.
-                                // Duplicate rows for the same site and skipped rows are counted as
-                                // converted.
-                                int convertedCount = numRows2 - incompleteCount;
+                                // The converted count is the site rows actually updated, so
+                                // duplicate rows for the same site and skipped rows are not in it.
                                 tw.WriteLine("");
                                 tw.WriteLine("Total records to convert : " + numRows2);
                                 tw.WriteLine("Records successfully converted to WGS84: " + convertedCount);
@@ -504,7 +505,7 @@ namespace PedonAutoPopulation
                 command.Parameters.AddWithValue("@lat", iLat);
                 command.Parameters.AddWithValue("@long", iLong);
                 command.Parameters.AddWithValue("@sid", iSid);
-                command.ExecuteNonQuery();
+                convertedCount += command.ExecuteNonQuery();
             }
         }
               
