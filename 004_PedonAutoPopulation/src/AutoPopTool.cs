@@ -57,6 +57,7 @@ namespace PedonAutoPopulation
 
 		public override void OnMouseDown(int Button, int Shift, int X, int Y)
 		{
+			OleDbConnection conn = new OleDbConnection();
 			try
 			{
 				IMxDocument mxDoc = (IMxDocument)m_app.Document;
@@ -71,7 +72,6 @@ namespace PedonAutoPopulation
 				if (dlg.ShowDialog() == DialogResult.OK)
 				{
 					// As in the GPS command: a new pedon ID must not exist yet, an updated one must.
-					OleDbConnection conn = new OleDbConnection();
 					conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source= " + dps.PedonPCPath;
 					conn.Open();
 					bool found = AutoPopCommand.PedonIDFound(conn, dlg.upedonid);
@@ -93,6 +93,7 @@ namespace PedonAutoPopulation
 			catch (Exception err)
 			{
 				MessageBox.Show(err.Message + "\n" + err.StackTrace);
+				conn.Close();
 			}
 		}
 	}
