@@ -116,25 +116,23 @@ namespace EditToolbar
         }
 
         /// <summary>
-        /// AOIMode is set before the layer check, so with no selected item the mode is still
-        /// FullExtent while AOIExtent keeps its earlier value.
+        /// AOIMode and AOIExtent are set together, only once a feature layer is selected.
         /// </summary>
         public override void OnClick()
         {
-            //adjust qcitems
-            items.AOIMode = QCAOIModes.FullExtent;
-
             //get full extent for selected dataset
             IMxDocument doc = (IMxDocument)m_application.Document;
-            // A null selection casts to null and is handled below. Any other selected item must
-            // implement IFeatureLayer, or the cast throws.
-            IFeatureLayer pFL = (IFeatureLayer)doc.SelectedItem;
+            // No selection, or a selected item that is not a feature layer (a group or raster
+            // layer), gives null and is handled below.
+            IFeatureLayer pFL = doc.SelectedItem as IFeatureLayer;
 
             if (pFL == null)
             {
                 System.Windows.Forms.MessageBox.Show("No layer is selected!");
                 return;
             }
+            //adjust qcitems
+            items.AOIMode = QCAOIModes.FullExtent;
             ILayer pLay;
             pLay = doc.SelectedLayer;
             // The extent is read from SelectedLayer, not from pFL, and is that layer's area of

@@ -257,6 +257,11 @@ namespace EditToolbar {
 
         private void contextMenu1_Popup(object sender, System.EventArgs e) {
             this.contextMenu1.MenuItems.Clear();
+            // Once the items are cleared currentRow can point past the table's end; with no item
+            // there the menu stays empty.
+            if(currentRow >= itemsList.itemsTable.Rows.Count){
+                return;
+            }
 
             this.contextMenu1.MenuItems.AddRange(new MenuItem[]{this.menuItemZoom, this.menuItemPan, this.menuItemSelect, this.menuItemSelectAndZoom, this.menuItemSaveShape});
             this.contextMenu1.MenuItems.Add("-");
@@ -302,7 +307,9 @@ namespace EditToolbar {
 
         private void menuItemReplaceSymbol_Click(object sender, System.EventArgs e) {
             IFeature feature = itemsList.GetFeatureAt(currentRow, 1);
-            this.StartEditSession((IDataset)feature.Class);
+            if(!this.StartEditSession((IDataset)feature.Class)){
+                return;
+            }
             // The attribute is written only when the dialog returns OK. The edit session is opened
             // before the dialog is shown.
             if(rsd.ShowDialog()==DialogResult.OK){
@@ -359,6 +366,11 @@ namespace EditToolbar {
                     selectLayer2 = (IFeatureSelection)layer;
                 }
             }
+            // A layer renamed or inside a group layer is not found by the loop.
+            if(selectLayer1==null || (feature2!=null && selectLayer2==null)){
+                MessageBox.Show("No layer in the map has the name of the feature class of this item.");
+                return;
+            }
 
             selectLayer1.Add(feature);
             if(feature2!=null){
@@ -392,6 +404,11 @@ namespace EditToolbar {
                     selectLayer2 = (IFeatureSelection)layer;
                 }
             }
+            // A layer renamed or inside a group layer is not found by the loop.
+            if(selectLayer1==null || (feature2!=null && selectLayer2==null)){
+                MessageBox.Show("No layer in the map has the name of the feature class of this item.");
+                return;
+            }
 
             selectLayer1.Add(feature);
             if(feature2!=null){
@@ -409,8 +426,8 @@ namespace EditToolbar {
 
         /// <summary>
         /// Selects the features of every item, not only the filtered ones, then exports from the
-        /// layer selected in the table of contents. Any failure along the way ends in the empty
-        /// catch, with no message shown.
+        /// layer selected in the table of contents. Any failure along the way ends in the catch,
+        /// which shows its message.
         /// </summary>
         private void menuItemSaveShape_Click(object sender, System.EventArgs e) {
             try {
@@ -510,6 +527,9 @@ namespace EditToolbar {
                 IExportOperation pExportOp = new ExportOperationClass();
                 //Opens a formal dialog for the user to set output and options
                 pOutDSName = pExportOp.GetOptions(pFeatureClass, pFeatureLayer.Name, true, false, 0, out pCancel, out ExportOption);
+                if (pCancel) {
+                    return;
+                }
 
                 switch (ExportOption) {
                     case esriExportTableOptions.esriExportVisibleFeatures:
@@ -543,8 +563,8 @@ namespace EditToolbar {
                 layerAdd.FeatureClass = fWs.OpenFeatureClass(pOutDSName.Name);
                 layerAdd.Name = pOutDSName.Name;
                 mxDoc.FocusMap.AddLayer(layerAdd);
-            } catch(Exception) {
-
+            } catch(Exception ex) {
+                MessageBox.Show(ex.Message);
             }
         }
 
@@ -576,6 +596,10 @@ namespace EditToolbar {
             while((feat=pFCursor.NextFeature())!=null){
                 features.Add(feat);
                 count++;
+            }
+            // A geodatabase cursor holds resources until its COM object is freed.
+            if(System.Runtime.InteropServices.Marshal.IsComObject(pFCursor)){
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(pFCursor);
             }
             // With exactly one neighbour the merge happens without asking. With none or several,
             // the dialog is shown, with an empty list when there are none.
@@ -646,6 +670,10 @@ namespace EditToolbar {
                     selectLayer2 = (IFeatureSelection)layer;
                 }
             }
+            if(selectLayer1==null || (feature2!=null && selectLayer2==null)){
+                MessageBox.Show("No layer in the map has the name of the feature class of this item.");
+                return;
+            }
             selectLayer1.Add(feature);
             if(feature2!=null){
                 selectLayer2.Add(feature2);
@@ -690,12 +718,15 @@ namespace EditToolbar {
         }
         /// <summary>
         /// Replaces keeper's shape with the union of both shapes and deletes garbage, all in one
-        /// edit operation, so a single undo reverts both. Always returns true here.
+        /// edit operation, so a single undo reverts both. Returns false, merging nothing, when
+        /// no edit session can be opened on keeper's workspace.
         /// </summary>
         private bool MergeFeatures(IFeature keeper, IFeature garbage){
             IEditor edit = (IEditor)this.itemsList.m_app.FindExtensionByName("ESRI Object Editor");
             IDataset dataSet = (IDataset)keeper.Class;
-            this.StartEditSession(dataSet);
+            if(!this.StartEditSession(dataSet)){
+                return false;
+            }
             edit.StartOperation();
             // ShapeCopy lets the union be built on a copy rather than on the keeper's live
             // geometry.
@@ -716,7 +747,8 @@ namespace EditToolbar {
         }
 
         private void UpdateTaskList() {
-            // The chosen task is chosen again after the list is rebuilt, so its filter stays.
+            // The chosen task is chosen again after the list is rebuilt, so its filter stays; a
+            // chosen task that has no items left gives way to all tasks.
             object chosen = comboBox1.SelectedItem;
             comboBox1.Items.Clear();
             // The filter handler relies on index 0 being this entry, which clears the filter. Each
@@ -733,6 +765,8 @@ namespace EditToolbar {
             }
             if(chosen != null && comboBox1.Items.Contains(chosen)){
                 comboBox1.SelectedItem = chosen;
+            }else if(chosen != null){
+                comboBox1.SelectedIndex = 0;
             }
         }
 

@@ -77,7 +77,9 @@ namespace EditToolbar.Tests
 		public void AreaOfInterestModesLimitWhatTheChecksLookAt()
 		{
 			Host.NewHome();
-			Session s = Host.Start(Host.Soils());
+			string soils = Host.Soils(), dem = Path.Combine(Path.GetDirectoryName(soils), "dem.asc");
+			File.WriteAllText(dem, "ncols 1\nnrows 1\nxllcorner 480000\nyllcorner 4980000\ncellsize 100\nNODATA_value -9999\n10\n");
+			Session s = Host.Start(soils, dem);
 			QCItemList items = Items(s);
 			s.Run("click EditToolbar.QCExtentFull");
 			Assert.Contains("No layer is selected!", DialogWatcher.Messages);
@@ -89,6 +91,12 @@ namespace EditToolbar.Tests
 			s.Run("zoom 480990 4980990 481100 4981100");
 			s.Run("click EditToolbar.QCExtentVisible");
 			Assert.Equal(QCAOIModes.VisibleExtent, items.AOIMode);
+			// A raster layer is no feature layer: the full extent is refused and the mode stays.
+			s.Run("toc dem.asc");
+			s.Run("click EditToolbar.QCExtentFull");
+			Assert.Equal(2, DialogWatcher.Messages.Count(m => m == "No layer is selected!"));
+			Assert.Equal(QCAOIModes.VisibleExtent, items.AOIMode);
+			s.Run("toc soils");
 			s.Run("click EditToolbar.QCFindMinimumSizePolygons");
 			Assert.Equal(new[] { "4" }, Musyms(s, "Minimum Size Polygons"));
 
@@ -141,6 +149,21 @@ namespace EditToolbar.Tests
 			RightClick(inspector, 0, "Clear All Items");
 			Assert.Empty(Musyms(s, "Minimum Size Polygons"));
 			Assert.Single(Musyms(s, "Common Soil Boundaries"));
+			// A right-click on the grid left empty pops up no menu.
+			DataGrid grid = All(inspector).OfType<DataGrid>().Single();
+			typeof(Menu).Assembly.GetType("System.Windows.Forms.ContextMenu").GetMethod("OnPopup", BindingFlags.NonPublic | BindingFlags.Instance)
+				.Invoke(grid.ContextMenu, new object[] { EventArgs.Empty });
+			Assert.Empty(grid.ContextMenu.MenuItems);
+			// The chosen task is gone: another run shows all tasks' rows.
+			s.Run("click EditToolbar.QCFindCommonBoundaries");
+			Assert.Equal(1, Items(s).itemsTable.DefaultView.Count);
+
+			// A renamed layer is not found by the name of its class: a message, and nothing selected.
+			s.Run("select none");
+			s.FindLayer("soils").Name = "Soils (renamed)";
+			RightClick(inspector, 0, "Select Feature(s)");
+			Assert.Contains(DialogWatcher.Messages, m => m.StartsWith("No layer in the map"));
+			Assert.Equal(0, s.App.Doc.Map.SelectionCount);
 		}
 
 		[Fact]
@@ -148,6 +171,16 @@ namespace EditToolbar.Tests
 		{
 			Session s = RunBothChecks();
 			QCErrorInspector inspector = Inspector(s);
+			// Editing another workspace, the user cancels the switch: nothing is merged.
+			s.Run("edit stop");
+			s.App.Editor.StartEditing((IWorkspace)new ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass().OpenFromFile(Path.GetDirectoryName(Host.Squares("other", 26915, 0, 0, 1, "0 0 1 Ab 1")), 0));
+			DialogWatcher.Answer = DialogResult.Cancel;
+			RightClick(inspector, 0, "Merge");
+			Assert.Equal(10000, ((IArea)Soils(s).GetFeature(1).Shape).Area, 6);
+			Assert.Single(Musyms(s, "Common Soil Boundaries"));
+			DialogWatcher.Answer = DialogResult.None;
+			s.App.Editor.StopEditing(false);
+
 			RightClick(inspector, 0, "Merge");
 			Assert.Equal(20000, ((IArea)Soils(s).GetFeature(0).Shape).Area, 6);
 			Assert.Throws<System.Runtime.InteropServices.COMException>(() => Soils(s).GetFeature(1));
