@@ -198,7 +198,7 @@ namespace EditToolbar
                     }
                     // With fewer than two valid vertices the 3D polyline has no segments and its
                     // length is zero.
-                    double line3d = pPoly.Length;
+                    double line3d = ((ICurve3D)pPoly).Length3D;
 
                     MessageBox.Show(line + " 2d - 3d " + line3d);
                 }

@@ -77,8 +77,8 @@ namespace EditToolbar
 
                 UID dockWinID = new UIDClass();
 
-                // ProgID of the standard table of contents dockable window.
-                dockWinID.Value = "esriCore.TOCDockableWindow";
+                // CLSID of the standard table of contents dockable window.
+                dockWinID.Value = "{368131A0-F15F-11D3-A67E-0008C7DF97B9}";
                 IDockableWindowManager dockWinMgr = (IDockableWindowManager)m_app;
                 IDockableWindow dockWin = dockWinMgr.GetDockableWindow(dockWinID);
 

@@ -138,6 +138,10 @@ Namespace ESRI.ArcGIS.Geometry
         Property ToPoint As IPoint
     End Interface
 
+    Public Interface ICurve3D
+        ReadOnly Property Length3D As Double
+    End Interface
+
     Public Interface IPolyline
         Inherits ICurve
     End Interface

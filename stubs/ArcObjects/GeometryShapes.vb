@@ -521,13 +521,18 @@ Namespace ESRI.ArcGIS.Geometry
     ''' <summary>Polylines and polygons: a curve with a length and end points.</summary>
     Public MustInherit Class CurveGeometry
         Inherits MultipartGeometry
-        Implements ICurve
+        Implements ICurve, ICurve3D
 
-        ''' <summary>Through NetTopologySuite: the 2-D length, for a polygon its perimeter; a Z-aware polyline
-        ''' measures along its heights too.</summary>
+        ''' <summary>Through NetTopologySuite: the 2-D length, for a polygon its perimeter.</summary>
         Public ReadOnly Property Length As Double Implements ICurve.Length
             Get
-                If Not (ZAware AndAlso TypeOf Me Is IPolyline) Then Return ToNtsGeometry().Length
+                Return ToNtsGeometry().Length
+            End Get
+        End Property
+
+        ''' <summary>The length along the heights too: the sum of the 3-D distances between the vertices.</summary>
+        Public ReadOnly Property Length3D As Double Implements ICurve3D.Length3D
+            Get
                 Return Parts.Sum(Function(p) Enumerable.Range(1, Math.Max(0, p.Count - 1)).Sum(
                     Function(i) Math.Sqrt((p(i).X - p(i - 1).X) ^ 2 + (p(i).Y - p(i - 1).Y) ^ 2 + (p(i).Z - p(i - 1).Z) ^ 2)))
             End Get

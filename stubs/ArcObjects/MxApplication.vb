@@ -135,6 +135,8 @@ Namespace ArcMapStandIn
 
         ' Host items are named "esri…" ProgIDs or GUIDs; any other ID names an add-in class of a part that is not loaded.
         Private Shared Function IsHostId(id As String) As Boolean
+            ' The esriCore library of the host's early versions is gone: its ids name nothing.
+            If id.StartsWith("esriCore.", StringComparison.OrdinalIgnoreCase) Then Return False
             Return id.StartsWith("esri", StringComparison.OrdinalIgnoreCase) OrElse id.StartsWith("{")
         End Function
 

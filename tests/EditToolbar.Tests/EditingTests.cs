@@ -55,7 +55,7 @@ namespace EditToolbar.Tests
 			s.Run("zoom 480000 4980000 480400 4980300");
 			double scale = s.App.Doc.Map.MapScale;
 			s.Run("click EditToolbar.ToggleTOCCommand");
-			Assert.True(s.App.GetDockableWindow(new ESRI.ArcGIS.esriSystem.UIDClass { Value = "esriCore.TOCDockableWindow" }).IsVisible());
+			Assert.True(s.App.GetDockableWindow(new ESRI.ArcGIS.esriSystem.UIDClass { Value = "{368131A0-F15F-11D3-A67E-0008C7DF97B9}" }).IsVisible());
 			s.Run("click EditToolbar.ToggleSnapCommand");
 			Assert.True(s.App.Editor.SnappingWindow.Visible);
 			s.Run("click EditToolbar.ToggleSnapCommand");
