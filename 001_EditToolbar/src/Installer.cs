@@ -39,9 +39,10 @@ namespace EditToolbar
       }
       catch (Exception ex)
       {
-        // Failures, including those from base.Install, are shown and then swallowed, so the
-        // install continues even when registration fails.
+        // Failures, including those from base.Install, are shown and then thrown on, so setup
+        // fails and rolls back instead of reporting success.
         System.Windows.Forms.MessageBox.Show(ex.Message, "Install Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop);
+        throw;
       }
     }
 

@@ -125,11 +125,11 @@ namespace EditToolbar.Tests
 		}
 
 		[Fact]
-		public void TheInstallerShowsWhyRegistrationFailsAndGoesOn()
+		public void TheInstallerShowsWhyRegistrationFailsAndFailsTheSetup()
 		{
 			Host.NewHome();
 			Host.Start();
-			new Installer().Install(new Hashtable());
+			Assert.ThrowsAny<Exception>(() => new Installer().Install(new Hashtable()));
 			Assert.Single(DialogWatcher.Messages);
 		}
 	}
