@@ -83,12 +83,12 @@ namespace EditToolbar
 					uidFL.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}";		// feature layers
 					IEnumLayer layerEnum = null;
 					bool doEdit = true;
-					// Layer enumeration failure leaves doEdit false and the command returns
-					// without starting an edit session.
+					// Layer enumeration failure is shown, leaves doEdit false and the command
+					// returns without starting an edit session.
 					try { layerEnum = mxdoc.FocusMap.get_Layers(uidFL, true); }
 					catch (Exception ex)
 					{
-						ex.ToString();
+						System.Windows.Forms.MessageBox.Show(ex.Message);
 						doEdit = false;
 					}
 					if (doEdit)

@@ -80,13 +80,13 @@ namespace EditToolbar
 
 					try
 					{
-						// A failure while listing feature layers ends the click without starting
-						// editing or changing the tool.
+						// A failure while listing feature layers is shown and ends the click without
+						// starting editing or changing the tool.
 						bogusLayers = mxDoc.FocusMap.get_Layers(bogusId, true);
 					}
 					catch (Exception ex)
 					{
-						ex.ToString();
+						System.Windows.Forms.MessageBox.Show(ex.Message);
 						haveBogusLayers = false;
 					}
 

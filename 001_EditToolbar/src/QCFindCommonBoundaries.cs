@@ -109,7 +109,12 @@ namespace EditToolbar
 				if (qcitems.AOIMode == QCAOIModes.FullExtent)
 				{
 					if (System.Windows.Forms.MessageBox.Show("Finding Common Soil Boundaries Error with Full Extent setting will take a long time to finish!\n Do you still want to process?", "Warning", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1) == System.Windows.Forms.DialogResult.No)
+					{
+						// The select-all made above by this run is cleared again.
+						if(NothingSelected == true)
+							pDoc.FocusMap.ClearSelection();
 						return;
+					}
 				}
 				else if (qcitems.AOIMode == QCAOIModes.SelectedFeatures)
 				{

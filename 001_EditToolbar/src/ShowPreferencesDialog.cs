@@ -82,6 +82,9 @@ namespace EditToolbar
 				this.prefswindow.SetPrefsObject(this.preferences);
 			    this.prefswindow.SetExtensionReference(extension);
 				this.prefswindow.ShowDialog();
+				// A closed modal dialog is only hidden; its window is freed here, before the next
+				// click makes a new one.
+				this.prefswindow.Dispose();
                 // A new toolbar loadout only appears when a document is loaded, so the document is
                 // saved, replaced with a blank one and reopened.
                 if (this.preferences.currentToolbarLoadout != oldIndex && MessageBox.Show("You have selected a different toolbar configuration. The new configuration will not appear until the next time you load an ArcMap document. Would you like your map document to be automatically saved and reloaded?",
