@@ -229,18 +229,6 @@ Public Class btnSxSet3DProps
         If TypeOf pLayer Is IRasterLayer Then
             pRLayer = pLayer
             Dim sName As String
-            ' Find Hidden 3D Properties Interface on Layer
-            Dim i As Integer
-            Dim p3DSource As I3DProperties
-            p3DSource = Nothing
-            Dim pLayerExtensions As ESRI.ArcGIS.Carto.ILayerExtensions
-            pLayerExtensions = pLayer
-            For i = 0 To pLayerExtensions.ExtensionCount - 1
-                If TypeOf pLayerExtensions.Extension(i) Is ESRI.ArcGIS.Analyst3D.I3DProperties Then
-                    p3DSource = pLayerExtensions.Extension(i)
-                    Exit For
-                End If
-            Next i
             ' The surface is built from the layer's own raster, not taken from a base surface
             ' an earlier run set.
             If pRSurface Is Nothing Then
