@@ -829,7 +829,7 @@ Public Class CommonL
                     Else
                         pIntersect = pTO.Intersect(pFeatureList(JJ), esriGeometryDimension.esriGeometry2Dimension)
                         If Not (pIntersect.IsEmpty) Then
-                            ' dWidth receives the longest side and the return value is the
+                            ' dWidth receives the overlap's length and the return value is its
                             ' width. With a tolerance of 3, a 0.5 by 40 sliver passes (0.5 < 3
                             ' and 40 > 3).
                             If WidthOfPolygon(pIntersect, dWidth) < dTolerance Then
@@ -910,35 +910,22 @@ Public Class CommonL
     End Function
 
     ''' <summary>
-    ''' Consecutive vertices are measured across the whole point collection for the longest side,
-    ''' dMaxSide. The width returned is the area over that side: a 0.5 by 40 sliver gives 0.5, and a
-    ''' 100 by 100 overlap gives 100 however short its other sides are.
+    ''' The overlap is measured as the rectangle with its area and perimeter, whatever its vertex
+    ''' spacing: dMaxSide receives the long side and the short side, the width, is returned. A 0.5
+    ''' by 40 sliver gives 0.5 and 40, and a 100 by 100 overlap gives 100 however short its steps are.
     ''' </summary>
     Public Shared Function WidthOfPolygon(ByVal pTstGeom As IGeometry4, ByRef dMaxSide As Double) As Double
-        Dim idx As Integer
         Dim pPolygon As IPolygon4
-        Dim pPointCollection As IPointCollection
-        Dim pPointFrom As IPoint
-        Dim pPointTo As IPoint
-        Dim dDistance As Double
+        Dim dHalfPerimeter As Double
+        Dim dRoot As Double
 
         pPolygon = pTstGeom
-        pPointCollection = pPolygon
-        pPointFrom = pPointCollection.Point(0)
-
-        dMaxSide = 0
-        For idx = 1 To pPointCollection.PointCount - 1
-            ' Find the distance between the points
-            pPointTo = pPointCollection.Point(idx)
-            dDistance = Math.Sqrt((pPointTo.X - pPointFrom.X) ^ 2 + (pPointTo.Y - pPointFrom.Y) ^ 2)
-            If dDistance > dMaxSide Then
-                dMaxSide = dDistance
-            End If
-
-            pPointFrom = pPointCollection.Point(idx)
-        Next
-
-        Return CType(pPolygon, IArea).Area / dMaxSide
+        ' The sides add up to half the perimeter and multiply to the area. A shape more compact than
+        ' a square has no such rectangle and is taken as the square.
+        dHalfPerimeter = pPolygon.Length / 2
+        dRoot = Math.Sqrt(Math.Max(dHalfPerimeter ^ 2 - 4 * CType(pPolygon, IArea).Area, 0))
+        dMaxSide = (dHalfPerimeter + dRoot) / 2
+        Return (dHalfPerimeter - dRoot) / 2
     End Function
 
     Public Shared Function LengthOfLineGeometry(ByVal pTstGeom As IGeometry4) As Double

@@ -118,6 +118,13 @@ Public Class QaQcTests
         ClickGrid("EdgeMM")
         Host.Run(s, "set EdgeMM cbSurvey1 soils_a", "press EdgeMM btnSearch")
         Assert.Equal({"You must first select a survey area 2 value."}, DialogWatcher.Messages)
+        ' A 1 m by 190 m soils_b sliver inside soils_a's 12, with a vertex every 10 m along its sides, is no mismatch.
+        Dim b = CType(s.FindLayer("soils_b"), ESRI.ArcGIS.Carto.IFeatureLayer).FeatureClass
+        Dim sliver = b.CreateFeature()
+        Dim ys = Enumerable.Range(0, 20).Select(Function(i) 405.0 + 10 * i).ToArray()
+        sliver.Shape = Shape(Enumerable.Repeat(-998.5, 20).Concat(Enumerable.Repeat(-999.5, 20)).ToArray(), ys.Concat(ys.Reverse()).ToArray())
+        sliver.Value(b.FindField("MUSYM")) = "12"
+        sliver.Store()
         Host.Run(s, "set EdgeMM cbSurvey2 soils_b", "press EdgeMM btnSearch")
         Assert.Equal({"4|20|4|20"}, Host.Rows("EdgeMM", "dgPolygons"))
 
