@@ -175,6 +175,8 @@ Public Class btnSxSet3DProps
             pLayer = pArrayLayers.Element(i)
             If TypeOf pLayer Is IRasterLayer Then
                 p3DSource = Get3DPropsFromLayer(pLayer)
+                ' A raster with no 3D properties takes no base heights and is passed over.
+                If p3DSource Is Nothing Then Continue For
                 p3DSource.BaseOption = ESRI.ArcGIS.Analyst3D.esriBaseOption.esriBaseSurface
                 ppDataSetDest = GetSurfaceFromLayer(pLayer.Name)
                 ' Do Global Extent - especially for Image Service Layers: the first selected

@@ -212,6 +212,7 @@ Public Class frmSelect3dViewLayers
         Dim pStr As String = ""
         Dim gStr As String
         Dim fStr As String
+        Dim bExported As Boolean
         Dim pObjectCopy As IObjectCopy
         pObjectCopy = New ObjectCopy
         ' Every top-level layer and group child is checked, so when names repeat the last
@@ -245,11 +246,11 @@ Public Class frmSelect3dViewLayers
                             layerRenderer = CType(pObjectCopy.Copy(pGeoFeatureLayer.Renderer), IFeatureRenderer)
                             ' As for a top-level layer, the features in the current view are
                             ' exported into C:\temp\Launch3DView, where AddShape opens them.
-                            CopyFeatureLayer(pFeatureLayer)
+                            bExported = CopyFeatureLayer(pFeatureLayer)
                             pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
                             gStr = pDataset.Workspace.PathName
                             layerName = pDataset.Name
-                            fStr = "Feature"
+                            fStr = If(bExported, "Feature", "")
                             ' The path is workspace plus dataset name with no extension.
                             ' AddShape appends ".shp" when it opens the exported copy.
                             pStr = gStr & "\" & layerName & "," & fStr
@@ -271,11 +272,11 @@ Public Class frmSelect3dViewLayers
                         layerRenderer = CType(pObjectCopy.Copy(pGeoFeatureLayer.Renderer), IFeatureRenderer)
                         ' This exports the features in the current view into
                         ' C:\temp\Launch3DView; a layer inside a group is exported above.
-                        CopyFeatureLayer(pFeatureLayer)
+                        bExported = CopyFeatureLayer(pFeatureLayer)
                         pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
                         gStr = pDataset.Workspace.PathName
                         layerName = pDataset.Name
-                        fStr = "Feature"
+                        fStr = If(bExported, "Feature", "")
                         pStr = gStr & "\" & layerName & "," & fStr
                     End If
                 End If
@@ -407,10 +408,10 @@ Public Class frmSelect3dViewLayers
                     ' Rasters pass their source directory; AddRaster does its own clip and
                     ' copy into the temp folder before adding the copy.
                     AddRaster(pDoc, pApp, dirName(j), layerFileName(j), displayName(j))
-                Else
+                ElseIf layerType(j) = "Feature" Then
                     ' Shapes are opened from the temp folder, not from their source directory,
                     ' so the scene shows the exported, view-clipped copy under its dataset
-                    ' name.
+                    ' name. A layer whose export failed has no type and is left out.
                     AddShape(pDoc, pApp, launch3dDirectory, layerFileName(j), inputLayerRenderer(j))
                 End If
             Next
@@ -723,9 +724,9 @@ Public Class frmSelect3dViewLayers
     ''' <summary>
     ''' Exports the map feature layer named like layer2copy through the ArcPad extension as a
     ''' shapefile in C:\temp\Launch3DView. Only features in the current view that pass the
-    ''' definition query are written.
+    ''' definition query are written. Returns False when the layer was not exported.
     ''' </summary>
-    Public Sub CopyFeatureLayer(ByRef layer2copy As IFeatureLayer)
+    Public Function CopyFeatureLayer(ByRef layer2copy As IFeatureLayer) As Boolean
 
         Dim lWindowStyle As Long
         Dim numberOfFiles As Long
@@ -847,9 +848,10 @@ Public Class frmSelect3dViewLayers
             If Not bLayerExported Then
 
                 MsgBox("No layers were exported for 3D Viewing.", MsgBoxStyle.Exclamation, strAppName)
-                Exit Sub
+                Return False
 
             End If
+            Return True
 
         Catch ex As Exception
             Dim lErrNumber As Long
@@ -875,7 +877,8 @@ Public Class frmSelect3dViewLayers
             End Select
 
         End Try
-    End Sub
+        Return False
+    End Function
 
     '   This procdure performs a zoom to the list of layers that includes:
     '       Gets a list of scene layers
