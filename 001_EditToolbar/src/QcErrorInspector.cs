@@ -366,9 +366,7 @@ namespace EditToolbar {
                     selectLayer2 = (IFeatureSelection)layer;
                 }
             }
-            // A layer renamed or inside a group layer is not found by the loop.
-            if(selectLayer1==null || (feature2!=null && selectLayer2==null)){
-                MessageBox.Show("No layer in the map has the name of the feature class of this item.");
+            if(!LayersFound(selectLayer1, feature2, selectLayer2)){
                 return;
             }
 
@@ -404,9 +402,7 @@ namespace EditToolbar {
                     selectLayer2 = (IFeatureSelection)layer;
                 }
             }
-            // A layer renamed or inside a group layer is not found by the loop.
-            if(selectLayer1==null || (feature2!=null && selectLayer2==null)){
-                MessageBox.Show("No layer in the map has the name of the feature class of this item.");
+            if(!LayersFound(selectLayer1, feature2, selectLayer2)){
                 return;
             }
 
@@ -670,8 +666,7 @@ namespace EditToolbar {
                     selectLayer2 = (IFeatureSelection)layer;
                 }
             }
-            if(selectLayer1==null || (feature2!=null && selectLayer2==null)){
-                MessageBox.Show("No layer in the map has the name of the feature class of this item.");
+            if(!LayersFound(selectLayer1, feature2, selectLayer2)){
                 return;
             }
             selectLayer1.Add(feature);
@@ -688,6 +683,17 @@ namespace EditToolbar {
 
             ICommandItem pCmdItem = itemsList.m_app.Document.CommandBars.Find(id, false, false);
             pCmdItem.Execute();
+        }
+        /// <summary>
+        /// True when the item's layers were found by name; else says so. A layer renamed or inside a
+        /// group layer is not found by the name searches.
+        /// </summary>
+        private static bool LayersFound(IFeatureSelection selectLayer1, IFeature feature2, IFeatureSelection selectLayer2){
+            if(selectLayer1==null || (feature2!=null && selectLayer2==null)){
+                MessageBox.Show("No layer in the map has the name of the feature class of this item.");
+                return false;
+            }
+            return true;
         }
         /// <summary>
         /// Ensures an edit session is open on the target's workspace. Returns false only when the
