@@ -5,7 +5,7 @@ Imports Xunit
 
 Public Class QaQcTests
 
-    ' J1: the toolbar's four items exist and each opens its form; 001's QC toolbar finds the three it names.
+    ' The toolbar's four items exist and each opens its form; 001's QC toolbar finds the three it names.
     <Fact>
     Public Sub ToolbarItemsAllRunAndOpenTheirForms()
         Dim s = Host.Start(Host.CopyData())
@@ -23,7 +23,7 @@ Public Class QaQcTests
         Assert.Empty(DialogWatcher.Messages)
     End Sub
 
-    ' J2: the work extent chosen is the area of interest the searches use.
+    ' The work extent chosen is the area of interest the searches use.
     <Fact>
     Public Sub WorkExtentChosenLimitsTheSearch()
         Dim s = Host.Start(Host.CopyData())
@@ -41,7 +41,7 @@ Public Class QaQcTests
         Assert.Equal(5, Host.IllegalItems(s).Length)
     End Sub
 
-    ' J3: NULL and empty symbols, and symbols the domain lacks, become items of the QC inspector; each check on its
+    ' NULL and empty symbols, and symbols the domain lacks, become items of the QC inspector; each check on its
     ' own, and the domain chosen decides what is outside.
     <Fact>
     Public Sub IllegalSymbolsFillTheInspector()
@@ -65,7 +65,7 @@ Public Class QaQcTests
         Assert.Empty(DialogWatcher.Messages)
     End Sub
 
-    ' J4: only the pair whose symbol pairing is not the dominant one is listed; the grid's actions; Replace Symbol.
+    ' Only the pair whose symbol pairing is not the dominant one is listed; the grid's actions; Replace Symbol.
     <Fact>
     Public Sub LabelMismatchesListTheMinorityPairing()
         Dim files = Host.CopyData()
@@ -110,7 +110,7 @@ Public Class QaQcTests
         Assert.Equal(2, DialogWatcher.Messages.Count)
     End Sub
 
-    ' J5: the layer-1 polygon whose shared edge is off by more than the tolerance; click and double-click.
+    ' The layer-1 polygon whose shared edge is off by more than the tolerance; click and double-click.
     <Fact>
     Public Sub EdgeMismatchesListTheOffsetEdge()
         Dim s = Host.Start(Host.CopyData())
