@@ -1103,27 +1103,27 @@ Public Class CommonL
         Dim pEnv As IEnvelope
 
         pEnv = New Envelope()
-        Dim iXMax As Double = pExtent1.XMax
-        If pExtent2.XMax > iXMax Then
-            iXMax = pExtent2.XMax
+        Dim dXMax As Double = pExtent1.XMax
+        If pExtent2.XMax > dXMax Then
+            dXMax = pExtent2.XMax
         End If
-        Dim iXMin As Double = pExtent1.XMin
-        If pExtent2.XMin < iXMin Then
-            iXMin = pExtent2.XMin
+        Dim dXMin As Double = pExtent1.XMin
+        If pExtent2.XMin < dXMin Then
+            dXMin = pExtent2.XMin
         End If
-        Dim iYMax As Double = pExtent1.YMax
-        If pExtent2.YMax > iYMax Then
-            iYMax = pExtent2.YMax
+        Dim dYMax As Double = pExtent1.YMax
+        If pExtent2.YMax > dYMax Then
+            dYMax = pExtent2.YMax
         End If
-        Dim iYMin As Double = pExtent1.YMin
-        If pExtent2.YMin < iYMin Then
-            iYMin = pExtent2.YMin
+        Dim dYMin As Double = pExtent1.YMin
+        If pExtent2.YMin < dYMin Then
+            dYMin = pExtent2.YMin
         End If
 
-        pEnv.XMax = iXMax
-        pEnv.XMin = iXMin
-        pEnv.YMax = iYMax
-        pEnv.YMin = iYMin
+        pEnv.XMax = dXMax
+        pEnv.XMin = dXMin
+        pEnv.YMax = dYMax
+        pEnv.YMin = dYMin
         Return pEnv
     End Function
     ''' <summary>
