@@ -1190,7 +1190,7 @@ Public Class CommonL
     End Sub
 
     Private Sub btnNewOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNewOk.Click
-        Dim iMUfld As Integer
+        Dim iSearchKeyFld As Integer
         Dim pEWS As IDataset              ' just Geodatabase or shapefile stuff
         Dim pEWSpace As IWorkspace        ' just Geodatabase or shapefile stuff
         Dim pEditWS As IWorkspaceEdit     ' just geodatabase, but not shapefile stuff
@@ -1212,9 +1212,9 @@ Public Class CommonL
             ' single stored change.
             pEditWS.StartEditing(False)
 
-            iMUfld = pFC.FindField(sSearchKey)
+            iSearchKeyFld = pFC.FindField(sSearchKey)
 
-            pFeatureToModify.Value(iMUfld) = tbNewSymbol.Text
+            pFeatureToModify.Value(iSearchKeyFld) = tbNewSymbol.Text
             pFeatureToModify.Store()
             pEditWS.StopEditing(True)
             gbNewSymbol.Visible = False
