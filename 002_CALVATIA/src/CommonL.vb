@@ -801,7 +801,7 @@ Public Class CommonL
         Dim JJ As Integer
         Dim pIntersect As IGeometry4
         Dim pTO As ITopologicalOperator3
-        Dim dWidth As Double
+        Dim dLength As Double
 
         ' Double check to see if we have any commonedge(s) with features in layer 2
         pTO = pGeom
@@ -829,11 +829,11 @@ Public Class CommonL
                     Else
                         pIntersect = pTO.Intersect(pFeatureList(JJ), esriGeometryDimension.esriGeometry2Dimension)
                         If Not (pIntersect.IsEmpty) Then
-                            ' dWidth receives the overlap's length and the return value is its
+                            ' dLength receives the overlap's length and the return value is its
                             ' width. With a tolerance of 3, a 0.5 by 40 sliver passes (0.5 < 3
                             ' and 40 > 3).
-                            If WidthOfPolygon(pIntersect, dWidth) < dTolerance Then
-                                If dWidth > dTolerance Then
+                            If WidthOfPolygon(pIntersect, dLength) < dTolerance Then
+                                If dLength > dTolerance Then
                                     ' OK So we have to worry about the margin of error both in the width of the intersect (to prevent
                                     ' an e-line from bing identified as a commonedge with its containing e-poly) as well as the lenght of the intersect 
                                     ' which must be tested agains twice the error of margin of allowed for width.

@@ -372,7 +372,7 @@ Public Class EdgeMM
         Dim pGeo As IGeometry4
         Dim pPoly As IPolygon4
         Dim pTOper As ITopologicalOperator
-        Dim dWidth As Double
+        Dim dLength As Double
         ' A cheap envelope test runs before the topological operations. Pairs that are far apart
         ' decide nothing.
         If CommonL.ExtentsNotClose(pGeo1.Envelope, pGeo2.Envelope, dTolerance) Then
@@ -414,10 +414,10 @@ Public Class EdgeMM
 
         If Not pGeo.IsEmpty Then 'find a polygon match.  See if the line belongs.
             ' For overlapping polygons, a WidthOfPolygon result at or above the tolerance is a
-            ' mismatch. Below it, dWidth decides between a full match (above tolerance) and no
+            ' mismatch. Below it, dLength decides between a full match (above tolerance) and no
             ' decision.
-            If CommonL.WidthOfPolygon(pGeo, dWidth) < dTolerance Then
-                If dWidth <= dTolerance Then
+            If CommonL.WidthOfPolygon(pGeo, dLength) < dTolerance Then
+                If dLength <= dTolerance Then
                     bMatch = False
                     Return False
                 Else
