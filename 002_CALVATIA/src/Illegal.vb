@@ -410,7 +410,7 @@ NoFeatures:
         pPoint.X = pExt.XMin
         pPoint.Y = pExt.YMin
         CType(pPoly, IPointCollection).AddPoint(pPoint)
-        Return CType(pPoly, IPolygon)
+        Return pPoly
     End Function
 
 End Class
