@@ -464,7 +464,7 @@ Public Class CommonL
 
             End While
 
-            ' Sort the list of symbol pairs and add up their total edge lengths
+            ' Sort the list of symbol pairs by their counts
             SortSymbolsByCount(pDataTable, pSymbolTable)
 
             ' Within each run of one layer-1 symbol the rows come in ascending count order. Every
@@ -616,7 +616,7 @@ Public Class CommonL
     ''' one already placed goes before it.
     ''' </summary>
     Private Sub SortSymbolsByCount(ByVal pSymbolTable As DataTable, ByVal pSymbolTableOut As DataTable)
-        ' find enties with same symbol and order them by total length of matching edge
+        ' find enties with same symbol and order them by count
         Dim idx1 As Integer
         Dim idx2 As Integer
         Dim i As Integer
@@ -641,7 +641,7 @@ Public Class CommonL
 
                     While idx2 < pSymbolTable.Rows.Count AndAlso pSymbolTable.Rows(idx1).Item(0) = pSymbolTable.Rows(idx2).Item(0)
 
-                        ' Sort the symbols by total length
+                        ' Sort the symbols by count
                         For i = 0 To jdx - 1
                             If pSymbolTable.Rows(idx2).Item(2) <= iItemIdx(1, i) Then
                                 For iTmp = jdx To i + 1 Step -1
