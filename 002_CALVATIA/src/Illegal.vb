@@ -161,7 +161,7 @@ cont:
         Dim pLayerFeatureCursor As IFeatureCursor = Nothing
         Dim pFeature As IFeature
         Dim iMUSYMField As Integer
-        Dim iOMField As Integer
+        Dim iOIDField As Integer
         Dim iOID As Integer
 
         Dim sMUSYM As String
@@ -173,11 +173,11 @@ cont:
 
                 'Ensure that the layer has a MUSYM and OBJECTID or FID
                 iMUSYMField = pFeatureClass.FindField("MUSYM")
-                iOMField = pFeatureClass.FindField("OBJECTID")
-                If iOMField = -1 Then
-                    iOMField = pFeatureClass.FindField("FID")
+                iOIDField = pFeatureClass.FindField("OBJECTID")
+                If iOIDField = -1 Then
+                    iOIDField = pFeatureClass.FindField("FID")
                 End If
-                If iMUSYMField = -1 Or iOMField = -1 Then
+                If iMUSYMField = -1 Or iOIDField = -1 Then
                     'Layer must contain MUSYM/OBJECTID/FID
                 Else
                     'Get the features based upon the specifed area of interest
@@ -195,7 +195,7 @@ cont:
                         While Not pFeature Is Nothing
                             ' Values into variables
                             sMUSYM = Convert.ToString(pFeature.Value(iMUSYMField))
-                            iOID = pFeature.Value(iOMField)
+                            iOID = pFeature.Value(iOIDField)
                             ' Only an empty string or a single space counts as null. Two spaces or
                             ' a tab are not flagged here.
                             If sMUSYM = "" Or sMUSYM = " " Then
@@ -222,7 +222,7 @@ cont:
         Dim pLayerFeatureCursor As IFeatureCursor = Nothing
         Dim pFeature As IFeature
         Dim iMUSYMField As Integer
-        Dim iOMField As Integer
+        Dim iOIDField As Integer
         Dim iOID As Integer
         Dim iFeatCount As Integer
 
@@ -238,13 +238,13 @@ cont:
 
                 'Ensure that the layer has a MUSYM and OBJECTID or FID
                 iMUSYMField = pFeatureClass.FindField("MUSYM")
-                iOMField = pFeatureClass.FindField("OBJECTID")
-                If iOMField = -1 Then
-                    iOMField = pFeatureClass.FindField("FID")
+                iOIDField = pFeatureClass.FindField("OBJECTID")
+                If iOIDField = -1 Then
+                    iOIDField = pFeatureClass.FindField("FID")
                 End If
                 ' The domain layer is matched by name, so every layer with that name is left out
                 ' of the check, not just the one the symbols came from.
-                If pFCLayer.Name = sDomain Or iMUSYMField = -1 Or iOMField = -1 Then
+                If pFCLayer.Name = sDomain Or iMUSYMField = -1 Or iOIDField = -1 Then
                     GoTo NextFeatureLayer    'Exclude this map unit domain itself from resulting polygons    
                     'Layer must contain MUSYM/OBJECTID/FID
                 Else
@@ -272,7 +272,7 @@ cont:
 
                             ' Values into variables
                             sMUSYM = Convert.ToString(pFeature.Value(iMUSYMField))
-                            iOID = pFeature.Value(iOMField)
+                            iOID = pFeature.Value(iOIDField)
                             ' Hashtable keys on strings match exactly and case-sensitively, so
                             ' "Ab" is outside a domain that only holds "AB". A blank symbol is
                             ' reported here too unless the domain itself contains a blank.
