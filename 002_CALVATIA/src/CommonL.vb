@@ -464,7 +464,7 @@ Public Class CommonL
 
             End While
 
-            ' Sort the list of symbol pairs and add up their total edge lengths
+            ' Sort the list of symbol pairs by their counts
             SortSymbolsByCount(pDataTable, pSymbolTable)
 
             ' Within each run of one layer-1 symbol the rows come in ascending count order. Every
@@ -616,7 +616,7 @@ Public Class CommonL
     ''' one already placed goes before it.
     ''' </summary>
     Private Sub SortSymbolsByCount(ByVal pSymbolTable As DataTable, ByVal pSymbolTableOut As DataTable)
-        ' find enties with same symbol and order them by total length of matching edge
+        ' find enties with same symbol and order them by count
         Dim idx1 As Integer
         Dim idx2 As Integer
         Dim i As Integer
@@ -641,7 +641,7 @@ Public Class CommonL
 
                     While idx2 < pSymbolTable.Rows.Count AndAlso pSymbolTable.Rows(idx1).Item(0) = pSymbolTable.Rows(idx2).Item(0)
 
-                        ' Sort the symbols by total length
+                        ' Sort the symbols by count
                         For i = 0 To jdx - 1
                             If pSymbolTable.Rows(idx2).Item(2) <= iItemIdx(1, i) Then
                                 For iTmp = jdx To i + 1 Step -1
@@ -801,7 +801,7 @@ Public Class CommonL
         Dim JJ As Integer
         Dim pIntersect As IGeometry4
         Dim pTO As ITopologicalOperator3
-        Dim dWidth As Double
+        Dim dLength As Double
 
         ' Double check to see if we have any commonedge(s) with features in layer 2
         pTO = pGeom
@@ -829,11 +829,11 @@ Public Class CommonL
                     Else
                         pIntersect = pTO.Intersect(pFeatureList(JJ), esriGeometryDimension.esriGeometry2Dimension)
                         If Not (pIntersect.IsEmpty) Then
-                            ' dWidth receives the overlap's length and the return value is its
+                            ' dLength receives the overlap's length and the return value is its
                             ' width. With a tolerance of 3, a 0.5 by 40 sliver passes (0.5 < 3
                             ' and 40 > 3).
-                            If WidthOfPolygon(pIntersect, dWidth) < dTolerance Then
-                                If dWidth > dTolerance Then
+                            If WidthOfPolygon(pIntersect, dLength) < dTolerance Then
+                                If dLength > dTolerance Then
                                     ' OK So we have to worry about the margin of error both in the width of the intersect (to prevent
                                     ' an e-line from bing identified as a commonedge with its containing e-poly) as well as the lenght of the intersect 
                                     ' which must be tested agains twice the error of margin of allowed for width.
@@ -1103,27 +1103,27 @@ Public Class CommonL
         Dim pEnv As IEnvelope
 
         pEnv = New Envelope()
-        Dim iXMax As Double = pExtent1.XMax
-        If pExtent2.XMax > iXMax Then
-            iXMax = pExtent2.XMax
+        Dim dXMax As Double = pExtent1.XMax
+        If pExtent2.XMax > dXMax Then
+            dXMax = pExtent2.XMax
         End If
-        Dim iXMin As Double = pExtent1.XMin
-        If pExtent2.XMin < iXMin Then
-            iXMin = pExtent2.XMin
+        Dim dXMin As Double = pExtent1.XMin
+        If pExtent2.XMin < dXMin Then
+            dXMin = pExtent2.XMin
         End If
-        Dim iYMax As Double = pExtent1.YMax
-        If pExtent2.YMax > iYMax Then
-            iYMax = pExtent2.YMax
+        Dim dYMax As Double = pExtent1.YMax
+        If pExtent2.YMax > dYMax Then
+            dYMax = pExtent2.YMax
         End If
-        Dim iYMin As Double = pExtent1.YMin
-        If pExtent2.YMin < iYMin Then
-            iYMin = pExtent2.YMin
+        Dim dYMin As Double = pExtent1.YMin
+        If pExtent2.YMin < dYMin Then
+            dYMin = pExtent2.YMin
         End If
 
-        pEnv.XMax = iXMax
-        pEnv.XMin = iXMin
-        pEnv.YMax = iYMax
-        pEnv.YMin = iYMin
+        pEnv.XMax = dXMax
+        pEnv.XMin = dXMin
+        pEnv.YMax = dYMax
+        pEnv.YMin = dYMin
         Return pEnv
     End Function
     ''' <summary>
@@ -1190,7 +1190,7 @@ Public Class CommonL
     End Sub
 
     Private Sub btnNewOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNewOk.Click
-        Dim iMUfld As Integer
+        Dim iSearchKeyFld As Integer
         Dim pEWS As IDataset              ' just Geodatabase or shapefile stuff
         Dim pEWSpace As IWorkspace        ' just Geodatabase or shapefile stuff
         Dim pEditWS As IWorkspaceEdit     ' just geodatabase, but not shapefile stuff
@@ -1212,9 +1212,9 @@ Public Class CommonL
             ' single stored change.
             pEditWS.StartEditing(False)
 
-            iMUfld = pFC.FindField(sSearchKey)
+            iSearchKeyFld = pFC.FindField(sSearchKey)
 
-            pFeatureToModify.Value(iMUfld) = tbNewSymbol.Text
+            pFeatureToModify.Value(iSearchKeyFld) = tbNewSymbol.Text
             pFeatureToModify.Store()
             pEditWS.StopEditing(True)
             gbNewSymbol.Visible = False
