@@ -19,7 +19,7 @@ Public Class Launch3dViewTests
         Assert.Equal({"wells", "dem.tif"}, Names(sc))
         Assert.NotSame(CType(s.FindLayer("wells"), IGeoFeatureLayer).Renderer, CType(sc.Layer(0), IGeoFeatureLayer).Renderer)
         Assert.IsType(Of SimpleRendererClass)(CType(sc.Layer(0), IGeoFeatureLayer).Renderer)
-        ' Only the wells in the view that pass the layer's definition query are exported (S3: C:/temp was missing).
+        ' Only the wells in the view that pass the layer's definition query are exported (C:/temp was missing).
         Assert.Equal({"W2", "W3"}, Shapefile.ReadAllFeatures(TempFolder & "/wells.shp").Select(Function(f) CStr(f.Attributes("NAME"))))
         Assert.Equal(TempFolder & "/dem.tif", CType(sc.Layer(1), IRasterLayer).FilePath)
         Assert.True(File.Exists(TempFolder & "/dem.tif"))
