@@ -294,11 +294,11 @@ Public Class frmSelect3dViewLayers
     End Sub
 
     Public Sub DeleteTemp3DFiles()
-        Dim launch3dZDirectory As String = "C:\temp\Launch3DView"
+        Dim launch3DDirectory As String = "C:\temp\Launch3DView"
         Try
             ' The delete is recursive. Errors such as a missing folder or a locked file are
             ' swallowed.
-            System.IO.Directory.Delete(launch3dZDirectory, True)
+            System.IO.Directory.Delete(launch3DDirectory, True)
         Catch ex As Exception
 
         End Try
@@ -306,10 +306,10 @@ Public Class frmSelect3dViewLayers
 
     Private Function DetermineIfDirectoryExists() As Integer
         Try
-            Dim launch3DDirectory As String = "C:/temp"
-            Dim launch3DZDirectory As String = "C:/temp/Launch3DView"
-            Dim newTempDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(launch3DDirectory)
-            Dim newLaunch3DDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(launch3DZDirectory)
+            Dim tempDirectory As String = "C:/temp"
+            Dim launch3DDirectory As String = "C:/temp/Launch3DView"
+            Dim newTempDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(tempDirectory)
+            Dim newLaunch3DDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(launch3DDirectory)
 
             If Not newTempDirectory.Exists Then
                 newTempDirectory.Create()
