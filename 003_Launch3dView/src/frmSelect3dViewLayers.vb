@@ -209,9 +209,9 @@ Public Class frmSelect3dViewLayers
         Dim l As Integer = 0
         Dim pDataset As IDataset
         Dim pGeoFeatureLayer As IGeoFeatureLayer
-        Dim pStr As String = ""
-        Dim gStr As String
-        Dim fStr As String
+        Dim strPathAndType As String = ""
+        Dim strPath As String
+        Dim strType As String
         Dim bExported As Boolean
         Dim pObjectCopy As IObjectCopy
         pObjectCopy = New ObjectCopy
@@ -234,9 +234,9 @@ Public Class frmSelect3dViewLayers
                     If (imslayerName = strLayerName) Then
                         If (TypeOf pCompositeLayer.Layer(j) Is IRasterLayer) Then
                             imsRasterLayer = CType(pCompositeLayer.Layer(j), IRasterLayer)
-                            gStr = imsRasterLayer.FilePath
-                            fStr = "Raster"
-                            pStr = gStr & "," & fStr
+                            strPath = imsRasterLayer.FilePath
+                            strType = "Raster"
+                            strPathAndType = strPath & "," & strType
                         Else
                             pFeatureLayer = CType(pCompositeLayer.Layer(j), IFeatureLayer)
                             pGeoFeatureLayer = CType(pFeatureLayer, IGeoFeatureLayer)
@@ -248,12 +248,12 @@ Public Class frmSelect3dViewLayers
                             ' exported into C:\temp\Launch3DView, where AddShape opens them.
                             bExported = CopyFeatureLayer(pFeatureLayer)
                             pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
-                            gStr = pDataset.Workspace.PathName
+                            strPath = pDataset.Workspace.PathName
                             layerName = pDataset.Name
-                            fStr = If(bExported, "Feature", "")
+                            strType = If(bExported, "Feature", "")
                             ' The path is workspace plus dataset name with no extension.
                             ' AddShape appends ".shp" when it opens the exported copy.
-                            pStr = gStr & "\" & layerName & "," & fStr
+                            strPathAndType = strPath & "\" & layerName & "," & strType
                         End If
                     End If
                 Next
@@ -262,10 +262,10 @@ Public Class frmSelect3dViewLayers
                 If (layerName = strLayerName) Then
                     If (TypeOf pMxDoc.FocusMap.Layer(i) Is IRasterLayer) Then
                         pRasterLayer = CType(pMxDoc.FocusMap.Layer(i), IRasterLayer)
-                        gStr = pRasterLayer.FilePath
-                        Dim rasterFile As String = System.IO.Path.GetDirectoryName(gStr)
-                        fStr = "Raster"
-                        pStr = gStr & "," & fStr
+                        strPath = pRasterLayer.FilePath
+                        Dim rasterFile As String = System.IO.Path.GetDirectoryName(strPath)
+                        strType = "Raster"
+                        strPathAndType = strPath & "," & strType
                     Else
                         pFeatureLayer = CType(pMxDoc.FocusMap.Layer(i), IFeatureLayer)
                         pGeoFeatureLayer = CType(pFeatureLayer, IGeoFeatureLayer)
@@ -274,15 +274,15 @@ Public Class frmSelect3dViewLayers
                         ' C:\temp\Launch3DView; a layer inside a group is exported above.
                         bExported = CopyFeatureLayer(pFeatureLayer)
                         pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
-                        gStr = pDataset.Workspace.PathName
+                        strPath = pDataset.Workspace.PathName
                         layerName = pDataset.Name
-                        fStr = If(bExported, "Feature", "")
-                        pStr = gStr & "\" & layerName & "," & fStr
+                        strType = If(bExported, "Feature", "")
+                        strPathAndType = strPath & "\" & layerName & "," & strType
                     End If
                 End If
             End If
         Next
-        Return pStr
+        Return strPathAndType
     End Function
 
     ''' <summary>
