@@ -216,7 +216,7 @@ Public Class frmSelect3dViewLayers
         Dim pObjectCopy As IObjectCopy
         pObjectCopy = New ObjectCopy
         ' Every top-level layer and group child is checked, so when names repeat the last
-        ' match sets the result and renderer. Each matching top-level feature layer is also
+        ' match sets the result and renderer. Each matching feature layer is also
         ' exported again.
         For i As Integer = 0 To pMxDoc.FocusMap.LayerCount - 1
             Dim pRasterLayer As IRasterLayer
