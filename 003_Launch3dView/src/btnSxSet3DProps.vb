@@ -379,15 +379,15 @@ Public Class btnSxSet3DProps
         End If
 
         Dim maxZ, minZ As Double
-        Dim bZFound, bFound As Boolean
+        Dim bInMap, bInScene As Boolean
         Dim p3DScene As IScene
         Dim pLayerEnv As IEnvelope
         Dim pLayer As ILayer
         Dim SxEnvelope As IEnvelope
         pLayerEnv = New Envelope
         SxEnvelope = New Envelope
-        bFound = InScene()
-        bZFound = InMap()
+        bInScene = InScene()
+        bInMap = InMap()
         ' The first selected layer seeds the bounds and the loop starts at 1. For example, X
         ' ranges 0..10 and 5..20 give 0..20.
         pLayer = pArrayLayers.Element(0)
@@ -400,7 +400,7 @@ Public Class btnSxSet3DProps
         Dim y1 As Double = ext.YMin
         Dim y2 As Double = ext.YMax
         ' Only the scene supplies a Z range; in a map minZ and maxZ stay 0.
-        If bFound Then
+        If bInScene Then
             p3DScene = GetScene()
             ' AreaOfInterest gives only X and Y, so the Z range comes from the layer's extent in
             ' the scene graph.
@@ -428,7 +428,7 @@ Public Class btnSxSet3DProps
             If Layerext.YMin < y1 Then
                 y1 = Layerext.YMin
             End If
-            If bFound Then
+            If bInScene Then
                 pLayerEnv = p3DScene.SceneGraph.OwnerExtent(pLayer, False)
                 If pLayerEnv.ZMax > maxZ Then
                     maxZ = pLayerEnv.ZMax
@@ -452,12 +452,12 @@ Public Class btnSxSet3DProps
             .ZMin = minZ
             .ZMax = maxZ
         End With
-        If bFound Then
+        If bInScene Then
             Dim pSxDoc As ISxDocument
             pSxDoc = m_pApp.Document
             ' Resets the camera to view the whole box.
             pSxDoc.Scene.SceneGraph.ActiveViewer.Camera.SetDefaultsMBB(SxEnvelope)
-        ElseIf bZFound Then
+        ElseIf bInMap Then
             Dim pMxDoc As IMxDocument
             Dim pDis As IDisplayTransformation
             pMxDoc = m_pApp.Document
