@@ -97,16 +97,16 @@ Public Class frmSelect3dViewLayers
     ''' </summary>
     Private Sub GetArcMapPointers()
         pAppROT = New AppROTClass
-        pApplication = CType(pAppROT.Item(0), IApplication)
+        pApplication = pAppROT.Item(0)
         Dim ArcMapAvailable As Boolean = False
 
         ' The running-object table is read once: this form is opened from ArcMap, so an ArcMap
         ' that is not listed now is not waited for.
         Do While (ArcMapAvailable <> True)
             For J As Integer = 0 To pAppROT.Count - 1
-                pApplication = CType(pAppROT.Item(J), IApplication)
+                pApplication = pAppROT.Item(J)
                 If (pApplication.Name.Trim = "ArcMap") Then
-                    gl_pMxApp = CType(pApplication, IApplication)
+                    gl_pMxApp = pApplication
                     ArcMapAvailable = True
                 End If
             Next J
@@ -352,9 +352,9 @@ Public Class frmSelect3dViewLayers
                 pApp = pDoc.Parent
                 pApp.Visible = True
             Else
-                DirectCast(pDoc.Parent, IApplication).NewDocument(False)
+                pDoc.Parent.NewDocument(False)
 
-                DirectCast(pDoc.Parent, IApplication).RefreshWindow()
+                pDoc.Parent.RefreshWindow()
                 pApp = pDoc.Parent
             End If
 
@@ -362,7 +362,7 @@ Public Class frmSelect3dViewLayers
 
             m_pSxApp = pDoc.Parent
 
-            Dim MapSR As ISpatialReference = (pMxDoc).FocusMap.SpatialReference
+            Dim MapSR As ISpatialReference = pMxDoc.FocusMap.SpatialReference
 
 
             pSxViewExtent = New EnvelopeClass
@@ -393,7 +393,7 @@ Public Class frmSelect3dViewLayers
                 ' The type follows the last comma, so a path may contain commas. A name with no
                 ' match returns an empty string, which has no comma, and the catch below reports
                 ' the failure.
-                strArray = pathLayerType.ToString.Split(","c)
+                strArray = pathLayerType.Split(","c)
                 pathName(i) = pathLayerType.Substring(0, pathLayerType.LastIndexOf(","c))
                 layerType(i) = strArray(strArray.Length - 1)
                 dirName(i) = System.IO.Path.GetDirectoryName(pathName(i))
@@ -462,7 +462,7 @@ Public Class frmSelect3dViewLayers
                   IWorkspaceFactory)
 
             Dim pRasterWSp As IRasterWorkspace
-            pRasterWSp = CType(pWSFactory.OpenFromFile(strRasterDirectory, CInt(0)), _
+            pRasterWSp = CType(pWSFactory.OpenFromFile(strRasterDirectory, 0), _
                      IRasterWorkspace)
 
             'Create a raster layer. 
@@ -494,7 +494,7 @@ Public Class frmSelect3dViewLayers
             If Not (rasterFormat = "Invalid") Then
                 Dim pRasterTempDirectory As String = "C:\temp\Launch3DView"
                 Dim pRasterTempWSp As IRasterWorkspace
-                pRasterTempWSp = CType(pWSFactory.OpenFromFile(pRasterTempDirectory, CInt(0)), _
+                pRasterTempWSp = CType(pWSFactory.OpenFromFile(pRasterTempDirectory, 0), _
                                             IRasterWorkspace)
                 ' For MrSID, the temp copy comes from the ArcPad export, and it is opened with
                 ' ".sid" appended to the name. The other formats keep the source file name
@@ -510,11 +510,11 @@ Public Class frmSelect3dViewLayers
 
 
                 tempLayer.CreateFromFilePath(strTempRasterFullName)
-                pAnScene.AddLayer(CType(tempLayer, ILayer), False)
+                pAnScene.AddLayer(tempLayer, False)
                 Dim lyrCount As Integer = pAnScene.LayerCount
                 ' After the move the temp layer is at index lyrCount - 1, so the GRID check
                 ' below hides that same layer.
-                pAnScene.MoveLayer(CType(tempLayer, ILayer), lyrCount - 1)
+                pAnScene.MoveLayer(tempLayer, lyrCount - 1)
                 ' GRID copies are added to the scene but left hidden.
                 If (rasterFormat = "GRID") Then
                     pAnScene.Layer(lyrCount - 1).Visible = False
@@ -570,10 +570,10 @@ Public Class frmSelect3dViewLayers
         ' the map.
         slayer.Name = slayer.FeatureClass.AliasName
         slayer.Renderer = fLayerRenderer
-        slayer2 = CType(slayer, IFeatureLayer)
+        slayer2 = slayer
         shpiTable = CType(slayer, ITable)
-        pAnScene.AddLayer(CType(slayer, ILayer), False)
-        pAnScene.MoveLayer(CType(slayer, ILayer), 0)
+        pAnScene.AddLayer(slayer, False)
+        pAnScene.MoveLayer(slayer, 0)
 
     End Sub
 
@@ -1039,7 +1039,7 @@ Public Class frmSelect3dViewLayers
                     pRasterDS = pInWSp.OpenRasterDataset(strRasterFileName)
                     If pRasterDS.CanCopy() = True Then 'dyn cast
                         pWSFact = New RasterWorkspaceFactory
-                        pOutWSp = CType(pWSFact.OpenFromFile(strRasterOutDirectory, CType(0, Integer)), _
+                        pOutWSp = CType(pWSFact.OpenFromFile(strRasterOutDirectory, 0), _
                         IRasterWorkspace)
                         'Get extent from MapExtent if raster is of format SID
                         Dim pFeatLayer As IFeatureLayer
