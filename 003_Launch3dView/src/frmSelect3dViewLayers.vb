@@ -953,9 +953,7 @@ Public Class frmSelect3dViewLayers
             End With
             ' bUseZ is always True here, so the camera is always reset to the combined box.
             If bUseZ Then
-                Dim pViewing As ISxDocument
-                pViewing = m_pSxDoc
-                pViewing.Scene.SceneGraph.ActiveViewer.Camera.SetDefaultsMBB(pSxEnvelope)
+                m_pSxDoc.Scene.SceneGraph.ActiveViewer.Camera.SetDefaultsMBB(pSxEnvelope)
             Else
 
 
@@ -1092,9 +1090,8 @@ Public Class frmSelect3dViewLayers
                                         ' and the SaveAs below writes that clipped raster
                                         ' under the source file name and format.
                                         pRasterGeoProc.Clip(pClipEnv, pRaster)
-                                        Dim strOutRasterName As String = strRasterFileName
                                         pSaveAs = CType(pRaster, ISaveAs)
-                                        pSaveAs.SaveAs(strOutRasterName, pOutWSp, strRasterFormat)
+                                        pSaveAs.SaveAs(strRasterFileName, pOutWSp, strRasterFormat)
                                         Exit Do
                                     End If
 
