@@ -117,7 +117,7 @@ Public Class btnSxSet3DProps
     Public Shared Sub DeleteTemp3DFiles()
 
         Dim root As String = "c:\temp"
-        Dim tdr3d As String = "C:\temp\Launch3DView"
+        Dim launch3DDirectory As String = "C:\temp\Launch3DView"
 
         Try
             ' Creating the folders first means Delete never fails on a missing folder. Afterwards
@@ -127,14 +127,14 @@ Public Class btnSxSet3DProps
                 System.IO.Directory.CreateDirectory(root)
             End If
 
-            If System.IO.Directory.Exists(tdr3d) = False Then
-                System.IO.Directory.CreateDirectory(tdr3d)
+            If System.IO.Directory.Exists(launch3DDirectory) = False Then
+                System.IO.Directory.CreateDirectory(launch3DDirectory)
             End If
 
-            Console.WriteLine("I am about to attempt to delete {0}", tdr3d)
+            Console.WriteLine("I am about to attempt to delete {0}", launch3DDirectory)
 
             ' Delete this dir and all subdirs.
-            System.IO.Directory.Delete(tdr3d, True)
+            System.IO.Directory.Delete(launch3DDirectory, True)
 
             Console.WriteLine("The Delete operation was successful.")
         Catch e As Exception
