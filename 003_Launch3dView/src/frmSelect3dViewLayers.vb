@@ -76,7 +76,7 @@ Public Class frmSelect3dViewLayers
         Me.Dispose()
     End Sub
 
-    Private Sub frmTOCDataLayerSelector_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSelect3dViewLayers_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         DisableButtons()
         GetArcMapPointers()
         ' GetArcMapPointers must run first because it sets pMxDoc; with no ArcMap found the list
