@@ -117,7 +117,7 @@ Public Class btnSxSet3DProps
     Public Shared Sub DeleteTemp3DFiles()
 
         Dim root As String = "c:\temp"
-        Dim tdr3d As String = "C:\temp\Launch3DView"
+        Dim launch3DDirectory As String = "C:\temp\Launch3DView"
 
         Try
             ' Creating the folders first means Delete never fails on a missing folder. Afterwards
@@ -127,14 +127,14 @@ Public Class btnSxSet3DProps
                 System.IO.Directory.CreateDirectory(root)
             End If
 
-            If System.IO.Directory.Exists(tdr3d) = False Then
-                System.IO.Directory.CreateDirectory(tdr3d)
+            If System.IO.Directory.Exists(launch3DDirectory) = False Then
+                System.IO.Directory.CreateDirectory(launch3DDirectory)
             End If
 
-            Console.WriteLine("I am about to attempt to delete {0}", tdr3d)
+            Console.WriteLine("I am about to attempt to delete {0}", launch3DDirectory)
 
             ' Delete this dir and all subdirs.
-            System.IO.Directory.Delete(tdr3d, True)
+            System.IO.Directory.Delete(launch3DDirectory, True)
 
             Console.WriteLine("The Delete operation was successful.")
         Catch e As Exception
@@ -379,15 +379,15 @@ Public Class btnSxSet3DProps
         End If
 
         Dim maxZ, minZ As Double
-        Dim bZFound, bFound As Boolean
+        Dim bInMap, bInScene As Boolean
         Dim p3DScene As IScene
         Dim pLayerEnv As IEnvelope
         Dim pLayer As ILayer
         Dim SxEnvelope As IEnvelope
         pLayerEnv = New Envelope
         SxEnvelope = New Envelope
-        bFound = InScene()
-        bZFound = InMap()
+        bInScene = InScene()
+        bInMap = InMap()
         ' The first selected layer seeds the bounds and the loop starts at 1. For example, X
         ' ranges 0..10 and 5..20 give 0..20.
         pLayer = pArrayLayers.Element(0)
@@ -400,7 +400,7 @@ Public Class btnSxSet3DProps
         Dim y1 As Double = ext.YMin
         Dim y2 As Double = ext.YMax
         ' Only the scene supplies a Z range; in a map minZ and maxZ stay 0.
-        If bFound Then
+        If bInScene Then
             p3DScene = GetScene()
             ' AreaOfInterest gives only X and Y, so the Z range comes from the layer's extent in
             ' the scene graph.
@@ -428,7 +428,7 @@ Public Class btnSxSet3DProps
             If Layerext.YMin < y1 Then
                 y1 = Layerext.YMin
             End If
-            If bFound Then
+            If bInScene Then
                 pLayerEnv = p3DScene.SceneGraph.OwnerExtent(pLayer, False)
                 If pLayerEnv.ZMax > maxZ Then
                     maxZ = pLayerEnv.ZMax
@@ -452,12 +452,12 @@ Public Class btnSxSet3DProps
             .ZMin = minZ
             .ZMax = maxZ
         End With
-        If bFound Then
+        If bInScene Then
             Dim pSxDoc As ISxDocument
             pSxDoc = m_pApp.Document
             ' Resets the camera to view the whole box.
             pSxDoc.Scene.SceneGraph.ActiveViewer.Camera.SetDefaultsMBB(SxEnvelope)
-        ElseIf bZFound Then
+        ElseIf bInMap Then
             Dim pMxDoc As IMxDocument
             Dim pDis As IDisplayTransformation
             pMxDoc = m_pApp.Document

@@ -76,7 +76,7 @@ Public Class frmSelect3dViewLayers
         Me.Dispose()
     End Sub
 
-    Private Sub frmTOCDataLayerSelector_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSelect3dViewLayers_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         DisableButtons()
         GetArcMapPointers()
         ' GetArcMapPointers must run first because it sets pMxDoc; with no ArcMap found the list
@@ -97,16 +97,16 @@ Public Class frmSelect3dViewLayers
     ''' </summary>
     Private Sub GetArcMapPointers()
         pAppROT = New AppROTClass
-        pApplication = CType(pAppROT.Item(0), IApplication)
+        pApplication = pAppROT.Item(0)
         Dim ArcMapAvailable As Boolean = False
 
         ' The running-object table is read once: this form is opened from ArcMap, so an ArcMap
         ' that is not listed now is not waited for.
         Do While (ArcMapAvailable <> True)
             For J As Integer = 0 To pAppROT.Count - 1
-                pApplication = CType(pAppROT.Item(J), IApplication)
+                pApplication = pAppROT.Item(J)
                 If (pApplication.Name.Trim = "ArcMap") Then
-                    gl_pMxApp = CType(pApplication, IApplication)
+                    gl_pMxApp = pApplication
                     ArcMapAvailable = True
                 End If
             Next J
@@ -209,14 +209,14 @@ Public Class frmSelect3dViewLayers
         Dim l As Integer = 0
         Dim pDataset As IDataset
         Dim pGeoFeatureLayer As IGeoFeatureLayer
-        Dim pStr As String = ""
-        Dim gStr As String
-        Dim fStr As String
+        Dim strPathAndType As String = ""
+        Dim strPath As String
+        Dim strType As String
         Dim bExported As Boolean
         Dim pObjectCopy As IObjectCopy
         pObjectCopy = New ObjectCopy
         ' Every top-level layer and group child is checked, so when names repeat the last
-        ' match sets the result and renderer. Each matching top-level feature layer is also
+        ' match sets the result and renderer. Each matching feature layer is also
         ' exported again.
         For i As Integer = 0 To pMxDoc.FocusMap.LayerCount - 1
             Dim pRasterLayer As IRasterLayer
@@ -234,9 +234,9 @@ Public Class frmSelect3dViewLayers
                     If (imslayerName = strLayerName) Then
                         If (TypeOf pCompositeLayer.Layer(j) Is IRasterLayer) Then
                             imsRasterLayer = CType(pCompositeLayer.Layer(j), IRasterLayer)
-                            gStr = imsRasterLayer.FilePath
-                            fStr = "Raster"
-                            pStr = gStr & "," & fStr
+                            strPath = imsRasterLayer.FilePath
+                            strType = "Raster"
+                            strPathAndType = strPath & "," & strType
                         Else
                             pFeatureLayer = CType(pCompositeLayer.Layer(j), IFeatureLayer)
                             pGeoFeatureLayer = CType(pFeatureLayer, IGeoFeatureLayer)
@@ -248,12 +248,12 @@ Public Class frmSelect3dViewLayers
                             ' exported into C:\temp\Launch3DView, where AddShape opens them.
                             bExported = CopyFeatureLayer(pFeatureLayer)
                             pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
-                            gStr = pDataset.Workspace.PathName
+                            strPath = pDataset.Workspace.PathName
                             layerName = pDataset.Name
-                            fStr = If(bExported, "Feature", "")
+                            strType = If(bExported, "Feature", "")
                             ' The path is workspace plus dataset name with no extension.
                             ' AddShape appends ".shp" when it opens the exported copy.
-                            pStr = gStr & "\" & layerName & "," & fStr
+                            strPathAndType = strPath & "\" & layerName & "," & strType
                         End If
                     End If
                 Next
@@ -262,10 +262,10 @@ Public Class frmSelect3dViewLayers
                 If (layerName = strLayerName) Then
                     If (TypeOf pMxDoc.FocusMap.Layer(i) Is IRasterLayer) Then
                         pRasterLayer = CType(pMxDoc.FocusMap.Layer(i), IRasterLayer)
-                        gStr = pRasterLayer.FilePath
-                        Dim rasterFile As String = System.IO.Path.GetDirectoryName(gStr)
-                        fStr = "Raster"
-                        pStr = gStr & "," & fStr
+                        strPath = pRasterLayer.FilePath
+                        Dim rasterFile As String = System.IO.Path.GetDirectoryName(strPath)
+                        strType = "Raster"
+                        strPathAndType = strPath & "," & strType
                     Else
                         pFeatureLayer = CType(pMxDoc.FocusMap.Layer(i), IFeatureLayer)
                         pGeoFeatureLayer = CType(pFeatureLayer, IGeoFeatureLayer)
@@ -274,15 +274,15 @@ Public Class frmSelect3dViewLayers
                         ' C:\temp\Launch3DView; a layer inside a group is exported above.
                         bExported = CopyFeatureLayer(pFeatureLayer)
                         pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
-                        gStr = pDataset.Workspace.PathName
+                        strPath = pDataset.Workspace.PathName
                         layerName = pDataset.Name
-                        fStr = If(bExported, "Feature", "")
-                        pStr = gStr & "\" & layerName & "," & fStr
+                        strType = If(bExported, "Feature", "")
+                        strPathAndType = strPath & "\" & layerName & "," & strType
                     End If
                 End If
             End If
         Next
-        Return pStr
+        Return strPathAndType
     End Function
 
     ''' <summary>
@@ -294,11 +294,11 @@ Public Class frmSelect3dViewLayers
     End Sub
 
     Public Sub DeleteTemp3DFiles()
-        Dim launch3dZDirectory As String = "C:\temp\Launch3DView"
+        Dim launch3DDirectory As String = "C:\temp\Launch3DView"
         Try
             ' The delete is recursive. Errors such as a missing folder or a locked file are
             ' swallowed.
-            System.IO.Directory.Delete(launch3dZDirectory, True)
+            System.IO.Directory.Delete(launch3DDirectory, True)
         Catch ex As Exception
 
         End Try
@@ -306,10 +306,10 @@ Public Class frmSelect3dViewLayers
 
     Private Function DetermineIfDirectoryExists() As Integer
         Try
-            Dim launch3DDirectory As String = "C:/temp"
-            Dim launch3DZDirectory As String = "C:/temp/Launch3DView"
-            Dim newTempDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(launch3DDirectory)
-            Dim newLaunch3DDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(launch3DZDirectory)
+            Dim tempDirectory As String = "C:/temp"
+            Dim launch3DDirectory As String = "C:/temp/Launch3DView"
+            Dim newTempDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(tempDirectory)
+            Dim newLaunch3DDirectory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(launch3DDirectory)
 
             If Not newTempDirectory.Exists Then
                 newTempDirectory.Create()
@@ -352,9 +352,9 @@ Public Class frmSelect3dViewLayers
                 pApp = pDoc.Parent
                 pApp.Visible = True
             Else
-                DirectCast(pDoc.Parent, IApplication).NewDocument(False)
+                pDoc.Parent.NewDocument(False)
 
-                DirectCast(pDoc.Parent, IApplication).RefreshWindow()
+                pDoc.Parent.RefreshWindow()
                 pApp = pDoc.Parent
             End If
 
@@ -362,7 +362,7 @@ Public Class frmSelect3dViewLayers
 
             m_pSxApp = pDoc.Parent
 
-            Dim MapSR As ISpatialReference = (pMxDoc).FocusMap.SpatialReference
+            Dim MapSR As ISpatialReference = pMxDoc.FocusMap.SpatialReference
 
 
             pSxViewExtent = New EnvelopeClass
@@ -393,7 +393,7 @@ Public Class frmSelect3dViewLayers
                 ' The type follows the last comma, so a path may contain commas. A name with no
                 ' match returns an empty string, which has no comma, and the catch below reports
                 ' the failure.
-                strArray = pathLayerType.ToString.Split(","c)
+                strArray = pathLayerType.Split(","c)
                 pathName(i) = pathLayerType.Substring(0, pathLayerType.LastIndexOf(","c))
                 layerType(i) = strArray(strArray.Length - 1)
                 dirName(i) = System.IO.Path.GetDirectoryName(pathName(i))
@@ -462,7 +462,7 @@ Public Class frmSelect3dViewLayers
                   IWorkspaceFactory)
 
             Dim pRasterWSp As IRasterWorkspace
-            pRasterWSp = CType(pWSFactory.OpenFromFile(strRasterDirectory, CInt(0)), _
+            pRasterWSp = CType(pWSFactory.OpenFromFile(strRasterDirectory, 0), _
                      IRasterWorkspace)
 
             'Create a raster layer. 
@@ -494,7 +494,7 @@ Public Class frmSelect3dViewLayers
             If Not (rasterFormat = "Invalid") Then
                 Dim pRasterTempDirectory As String = "C:\temp\Launch3DView"
                 Dim pRasterTempWSp As IRasterWorkspace
-                pRasterTempWSp = CType(pWSFactory.OpenFromFile(pRasterTempDirectory, CInt(0)), _
+                pRasterTempWSp = CType(pWSFactory.OpenFromFile(pRasterTempDirectory, 0), _
                                             IRasterWorkspace)
                 ' For MrSID, the temp copy comes from the ArcPad export, and it is opened with
                 ' ".sid" appended to the name. The other formats keep the source file name
@@ -510,11 +510,11 @@ Public Class frmSelect3dViewLayers
 
 
                 tempLayer.CreateFromFilePath(strTempRasterFullName)
-                pAnScene.AddLayer(CType(tempLayer, ILayer), False)
+                pAnScene.AddLayer(tempLayer, False)
                 Dim lyrCount As Integer = pAnScene.LayerCount
                 ' After the move the temp layer is at index lyrCount - 1, so the GRID check
                 ' below hides that same layer.
-                pAnScene.MoveLayer(CType(tempLayer, ILayer), lyrCount - 1)
+                pAnScene.MoveLayer(tempLayer, lyrCount - 1)
                 ' GRID copies are added to the scene but left hidden.
                 If (rasterFormat = "GRID") Then
                     pAnScene.Layer(lyrCount - 1).Visible = False
@@ -570,10 +570,10 @@ Public Class frmSelect3dViewLayers
         ' the map.
         slayer.Name = slayer.FeatureClass.AliasName
         slayer.Renderer = fLayerRenderer
-        slayer2 = CType(slayer, IFeatureLayer)
+        slayer2 = slayer
         shpiTable = CType(slayer, ITable)
-        pAnScene.AddLayer(CType(slayer, ILayer), False)
-        pAnScene.MoveLayer(CType(slayer, ILayer), 0)
+        pAnScene.AddLayer(slayer, False)
+        pAnScene.MoveLayer(slayer, 0)
 
     End Sub
 
@@ -953,9 +953,7 @@ Public Class frmSelect3dViewLayers
             End With
             ' bUseZ is always True here, so the camera is always reset to the combined box.
             If bUseZ Then
-                Dim pViewing As ISxDocument
-                pViewing = m_pSxDoc
-                pViewing.Scene.SceneGraph.ActiveViewer.Camera.SetDefaultsMBB(pSxEnvelope)
+                m_pSxDoc.Scene.SceneGraph.ActiveViewer.Camera.SetDefaultsMBB(pSxEnvelope)
             Else
 
 
@@ -1039,7 +1037,7 @@ Public Class frmSelect3dViewLayers
                     pRasterDS = pInWSp.OpenRasterDataset(strRasterFileName)
                     If pRasterDS.CanCopy() = True Then 'dyn cast
                         pWSFact = New RasterWorkspaceFactory
-                        pOutWSp = CType(pWSFact.OpenFromFile(strRasterOutDirectory, CType(0, Integer)), _
+                        pOutWSp = CType(pWSFact.OpenFromFile(strRasterOutDirectory, 0), _
                         IRasterWorkspace)
                         'Get extent from MapExtent if raster is of format SID
                         Dim pFeatLayer As IFeatureLayer
@@ -1092,9 +1090,8 @@ Public Class frmSelect3dViewLayers
                                         ' and the SaveAs below writes that clipped raster
                                         ' under the source file name and format.
                                         pRasterGeoProc.Clip(pClipEnv, pRaster)
-                                        Dim strOutRasterName As String = strRasterFileName
                                         pSaveAs = CType(pRaster, ISaveAs)
-                                        pSaveAs.SaveAs(strOutRasterName, pOutWSp, strRasterFormat)
+                                        pSaveAs.SaveAs(strRasterFileName, pOutWSp, strRasterFormat)
                                         Exit Do
                                     End If
 
