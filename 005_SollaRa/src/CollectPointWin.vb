@@ -453,37 +453,37 @@ Public Class CollectPointWin
 
     End Sub
     Public Sub StoreFeatureAttributes(ByVal pFeat As IFeature)
-        Dim fLen As Integer
+        Dim iField As Integer
 
         ' FindField returns -1 for an absent field, and those fields are skipped.
-        fLen = pFeat.Fields.FindField("date_coll")
-        If fLen > -1 Then
+        iField = pFeat.Fields.FindField("date_coll")
+        If iField > -1 Then
             Try
                 ' Stores the first 10 characters of today's date in the current culture's short
                 ' format.
-                pFeat.Value(fLen) = Mid(System.DateTime.Today, 1, 10)
+                pFeat.Value(iField) = Mid(System.DateTime.Today, 1, 10)
             Catch ex As Exception
                 MsgBox("Date field is too long.")
             End Try
         End If
-        fLen = pFeat.Fields.FindField("obs_id")
-        If fLen > -1 Then
-            pFeat.Value(fLen) = tbSiteID.Text
+        iField = pFeat.Fields.FindField("obs_id")
+        If iField > -1 Then
+            pFeat.Value(iField) = tbSiteID.Text
         End If
-        fLen = pFeat.Fields.FindField("coll_by")
-        If fLen > -1 Then
-            pFeat.Value(fLen) = tbCollBy.Text
+        iField = pFeat.Fields.FindField("coll_by")
+        If iField > -1 Then
+            pFeat.Value(iField) = tbCollBy.Text
         End If
-        fLen = pFeat.Fields.FindField("notes")
-        If fLen > -1 Then
-            pFeat.Value(fLen) = tbNotes.Text
+        iField = pFeat.Fields.FindField("notes")
+        If iField > -1 Then
+            pFeat.Value(iField) = tbNotes.Text
         End If
-        fLen = pFeat.Fields.FindField("obs_kind")
+        iField = pFeat.Fields.FindField("obs_kind")
         Try
-            If fLen > -1 And cbObsKind.Items.Count > 0 Then
+            If iField > -1 And cbObsKind.Items.Count > 0 Then
                 ' A SelectedIndex of -1 from typed text that is not in the list also ends in this
                 ' Catch.
-                pFeat.Value(fLen) = sObsKind(cbObsKind.SelectedIndex)
+                pFeat.Value(iField) = sObsKind(cbObsKind.SelectedIndex)
             End If
         Catch ex As Exception
             MsgBox("Observation kind " & cbObsKind.Text & " is too long to store in attribute table")
