@@ -433,13 +433,10 @@ Public Class CollectPointWin
     Public Sub AddDocPoint(ByVal pFClass As IFeatureClass, ByVal pPnt As IPoint, ByVal pL As IFeatureLayer)
 
         Dim pFeat As IFeature
-        Dim pGeom As IGeometry
-
-        pGeom = pPnt
 
         Try
             pFeat = pFClass.CreateFeature
-            pFeat.Shape = pGeom
+            pFeat.Shape = pPnt
 
             ' Attributes are set before Store so they are written together with the shape. The
             ' object ID is read only after Store, and iPointFID changes only when the whole
