@@ -49,7 +49,7 @@ Public Class NavigationDisplay
 
     Private pActiveViewGraphicContainer As IGraphicsContainer
     Private pMapControlGraphicContainer As IGraphicsContainer
-    Private pMapControlGraphicContainer1 As IGraphicsContainer
+    Private pRosetteGraphicContainer As IGraphicsContainer
     Private pMapControlMap As IMap
     Private pFullExtent As IEnvelope
     Private pPrevExtent(99) As IEnvelope
@@ -134,7 +134,7 @@ Public Class NavigationDisplay
             m_pSRg = m_pPCS.GeographicCoordinateSystem
             sProj = "Proj" 'the data frame is projected
         End If
-        pMapControlGraphicContainer1 = AxMapControl2.Map.BasicGraphicsLayer
+        pRosetteGraphicContainer = AxMapControl2.Map.BasicGraphicsLayer
 
         'define the location of the compass rosette
         pArrowLocation = New Point
@@ -405,7 +405,7 @@ Public Class NavigationDisplay
         'see if an arrow exists already and if so update it - otherwise create it
         If Not pCompassArrow Is Nothing Then
             'delete and redraw
-            pMapControlGraphicContainer1.DeleteElement(pCompassArrowElement) 'rosette
+            pRosetteGraphicContainer.DeleteElement(pCompassArrowElement) 'rosette
             pBearingArrowElement.Geometry = pLineT 'update the geometry for the arrow element on map control
             pMapControlGraphicContainer.UpdateElement(pBearingArrowElement)
             pMarkerElement = Nothing
@@ -434,7 +434,7 @@ Public Class NavigationDisplay
         pElement = pMarkerElement
         pCompassArrowElement = pElement
         pElement.Geometry = pArrowLocation 'set the location of the point
-        pMapControlGraphicContainer1.AddElement(pElement, 0)
+        pRosetteGraphicContainer.AddElement(pElement, 0)
 
         AxMapControl1.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
         ' Only the graphics phase is redrawn on both controls; the map layers are not redrawn.
@@ -768,7 +768,7 @@ Public Class NavigationDisplay
     Private Sub DrawRosette(ByVal inPt As IPoint, ByVal inRadius As Double)
         'create the graphics and store them in the graphics container of the rosette map control
         Dim pMelements As IGraphicsContainer
-        pMelements = pMapControlGraphicContainer1
+        pMelements = pRosetteGraphicContainer
 
         Dim ipX, ipY As Double
         ipX = inPt.X
