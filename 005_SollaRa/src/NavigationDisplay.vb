@@ -279,8 +279,7 @@ Public Class NavigationDisplay
 
         Dim pPoint As IPoint
         Dim pColor As IColor
-        ' This local pLine is a line symbol and hides the pLine field.
-        Dim pLine As ISimpleLineSymbol
+        Dim pLineSymbol As ISimpleLineSymbol
         Dim pFillSymbol As ISimpleFillSymbol
         Dim pCallout As ILineCallout
         Dim pTextElement As ITextElement
@@ -303,13 +302,13 @@ Public Class NavigationDisplay
         pColor = New RgbColor
         pColor.RGB = RGB(0, 0, 0)
 
-        pLine = New SimpleLineSymbol
-        pLine.Width = 2
-        pLine.Color = pColor
-        pLine.Style = esriSimpleLineStyle.esriSLSSolid
+        pLineSymbol = New SimpleLineSymbol
+        pLineSymbol.Width = 2
+        pLineSymbol.Color = pColor
+        pLineSymbol.Style = esriSimpleLineStyle.esriSLSSolid
 
         pFillSymbol = New SimpleFillSymbol
-        pFillSymbol.Outline = pLine
+        pFillSymbol.Outline = pLineSymbol
         pFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
         pFillSymbol.Color = pColor
 
