@@ -786,9 +786,9 @@ Public Class NavigationDisplay
         Dim pConPT As IConstructPoint
         pConPT = pTo
 
-        Dim fRadForDegLines, fRadForThreeDegLines, fRadForFiveDegLines, fRadForOneDegLines As Double
-        fRadForDegLines = 0.9
-        fRadForThreeDegLines = 0.95
+        Dim fRadForNinetyDegLines, fRadForThirtyDegLines, fRadForFiveDegLines, fRadForOneDegLines As Double
+        fRadForNinetyDegLines = 0.9
+        fRadForThirtyDegLines = 0.95
         fRadForFiveDegLines = 0.97
         fRadForOneDegLines = 0.985
 
@@ -816,7 +816,7 @@ Public Class NavigationDisplay
             If CInt(i / 90) = i / 90 Then
                 ' Make the lines longer on the quadrant radii every 90 degrees
                 pConPF.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, inRadius)
-                pConPT.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, (inRadius * fRadForDegLines))
+                pConPT.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, (inRadius * fRadForNinetyDegLines))
 
 
                 ' Convert the Points to a graphical line
@@ -867,7 +867,7 @@ Public Class NavigationDisplay
             ElseIf CInt(i / 30) = i / 30 Then
                 ' Make the lines the next longer
                 pConPF.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, inRadius)
-                pConPT.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, inRadius * fRadForThreeDegLines)
+                pConPT.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, inRadius * fRadForThirtyDegLines)
 
                 pRosetteLine.FromPoint = pConPF
                 pRosetteLine.ToPoint = pConPT
