@@ -769,14 +769,10 @@ Public Class NavigationDisplay
         Dim pMelements As IGraphicsContainer
         pMelements = pRosetteGraphicContainer
 
-        Dim ipX, ipY As Double
-        ipX = inPt.X
-        ipY = inPt.Y
-
         Dim tmpPt As IPoint
         tmpPt = New Point 'the base point off of which everything else works
-        tmpPt.X = ipX
-        tmpPt.Y = ipY
+        tmpPt.X = inPt.X
+        tmpPt.Y = inPt.Y
 
         Dim Pfrom As IPoint, pTo As IPoint
         Pfrom = New Point
