@@ -590,7 +590,7 @@ Public Class NavigationDisplay
         dDeltaX = pMark.X - pPoint1.X
         dDeltaY = pMark.Y - pPoint1.Y
 
-        ' first find range, dRange, from solving the triangle inverse to find the range
+        ' first find range, fRange, from solving the triangle inverse to find the range
         fRange = Math.Sqrt(dDeltaX ^ 2 + dDeltaY ^ 2)
 
         'find the quadrant first - all four must be found
@@ -601,7 +601,7 @@ Public Class NavigationDisplay
                 'quadrant 1, 0 to pi/2 radians, 0 to 90 degrees
                 dSine = dDeltaY / fRange
 
-                'angle based upon the sine rule for the dDeltaX, dDeltaY, and dRange triangle
+                'angle based upon the sine rule for the dDeltaX, dDeltaY, and fRange triangle
 
                 dBearing = Math.Asin(dSine) / 0.01745329
             ElseIf dDeltaY < 0 Then
