@@ -774,10 +774,10 @@ Public Class NavigationDisplay
         tmpPt.X = inPt.X
         tmpPt.Y = inPt.Y
 
-        Dim Pfrom As IPoint, pTo As IPoint
-        Pfrom = New Point
+        Dim pFrom As IPoint, pTo As IPoint
+        pFrom = New Point
         Dim pConPF As IConstructPoint
-        pConPF = Pfrom
+        pConPF = pFrom
         pTo = New Point
         Dim pConPT As IConstructPoint
         pConPT = pTo
