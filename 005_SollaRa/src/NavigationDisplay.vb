@@ -49,7 +49,7 @@ Public Class NavigationDisplay
 
     Private pActiveViewGraphicContainer As IGraphicsContainer
     Private pMapControlGraphicContainer As IGraphicsContainer
-    Private pMapControlGraphicContainer1 As IGraphicsContainer
+    Private pRosetteGraphicContainer As IGraphicsContainer
     Private pMapControlMap As IMap
     Private pFullExtent As IEnvelope
     Private pPrevExtent(99) As IEnvelope
@@ -134,7 +134,7 @@ Public Class NavigationDisplay
             m_pSRg = m_pPCS.GeographicCoordinateSystem
             sProj = "Proj" 'the data frame is projected
         End If
-        pMapControlGraphicContainer1 = AxMapControl2.Map.BasicGraphicsLayer
+        pRosetteGraphicContainer = AxMapControl2.Map.BasicGraphicsLayer
 
         'define the location of the compass rosette
         pArrowLocation = New Point
@@ -279,8 +279,7 @@ Public Class NavigationDisplay
 
         Dim pPoint As IPoint
         Dim pColor As IColor
-        ' This local pLine is a line symbol and hides the pLine field.
-        Dim pLine As ISimpleLineSymbol
+        Dim pLineSymbol As ISimpleLineSymbol
         Dim pFillSymbol As ISimpleFillSymbol
         Dim pCallout As ILineCallout
         Dim pTextElement As ITextElement
@@ -303,13 +302,13 @@ Public Class NavigationDisplay
         pColor = New RgbColor
         pColor.RGB = RGB(0, 0, 0)
 
-        pLine = New SimpleLineSymbol
-        pLine.Width = 2
-        pLine.Color = pColor
-        pLine.Style = esriSimpleLineStyle.esriSLSSolid
+        pLineSymbol = New SimpleLineSymbol
+        pLineSymbol.Width = 2
+        pLineSymbol.Color = pColor
+        pLineSymbol.Style = esriSimpleLineStyle.esriSLSSolid
 
         pFillSymbol = New SimpleFillSymbol
-        pFillSymbol.Outline = pLine
+        pFillSymbol.Outline = pLineSymbol
         pFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
         pFillSymbol.Color = pColor
 
@@ -405,7 +404,7 @@ Public Class NavigationDisplay
         'see if an arrow exists already and if so update it - otherwise create it
         If Not pCompassArrow Is Nothing Then
             'delete and redraw
-            pMapControlGraphicContainer1.DeleteElement(pCompassArrowElement) 'rosette
+            pRosetteGraphicContainer.DeleteElement(pCompassArrowElement) 'rosette
             pBearingArrowElement.Geometry = pLineT 'update the geometry for the arrow element on map control
             pMapControlGraphicContainer.UpdateElement(pBearingArrowElement)
             pMarkerElement = Nothing
@@ -434,7 +433,7 @@ Public Class NavigationDisplay
         pElement = pMarkerElement
         pCompassArrowElement = pElement
         pElement.Geometry = pArrowLocation 'set the location of the point
-        pMapControlGraphicContainer1.AddElement(pElement, 0)
+        pRosetteGraphicContainer.AddElement(pElement, 0)
 
         AxMapControl1.ActiveView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
         ' Only the graphics phase is redrawn on both controls; the map layers are not redrawn.
@@ -591,7 +590,7 @@ Public Class NavigationDisplay
         dDeltaX = pMark.X - pPoint1.X
         dDeltaY = pMark.Y - pPoint1.Y
 
-        ' first find range, dRange, from solving the triangle inverse to find the range
+        ' first find range, fRange, from solving the triangle inverse to find the range
         fRange = Math.Sqrt(dDeltaX ^ 2 + dDeltaY ^ 2)
 
         'find the quadrant first - all four must be found
@@ -602,7 +601,7 @@ Public Class NavigationDisplay
                 'quadrant 1, 0 to pi/2 radians, 0 to 90 degrees
                 dSine = dDeltaY / fRange
 
-                'angle based upon the sine rule for the dDeltaX, dDeltaY, and dRange triangle
+                'angle based upon the sine rule for the dDeltaX, dDeltaY, and fRange triangle
 
                 dBearing = Math.Asin(dSine) / 0.01745329
             ElseIf dDeltaY < 0 Then
@@ -768,28 +767,24 @@ Public Class NavigationDisplay
     Private Sub DrawRosette(ByVal inPt As IPoint, ByVal inRadius As Double)
         'create the graphics and store them in the graphics container of the rosette map control
         Dim pMelements As IGraphicsContainer
-        pMelements = pMapControlGraphicContainer1
-
-        Dim ipX, ipY As Double
-        ipX = inPt.X
-        ipY = inPt.Y
+        pMelements = pRosetteGraphicContainer
 
         Dim tmpPt As IPoint
         tmpPt = New Point 'the base point off of which everything else works
-        tmpPt.X = ipX
-        tmpPt.Y = ipY
+        tmpPt.X = inPt.X
+        tmpPt.Y = inPt.Y
 
-        Dim Pfrom As IPoint, pTo As IPoint
-        Pfrom = New Point
+        Dim pFrom As IPoint, pTo As IPoint
+        pFrom = New Point
         Dim pConPF As IConstructPoint
-        pConPF = Pfrom
+        pConPF = pFrom
         pTo = New Point
         Dim pConPT As IConstructPoint
         pConPT = pTo
 
-        Dim fRadForDegLines, fRadForThreeDegLines, fRadForFiveDegLines, fRadForOneDegLines As Double
-        fRadForDegLines = 0.9
-        fRadForThreeDegLines = 0.95
+        Dim fRadForNinetyDegLines, fRadForThirtyDegLines, fRadForFiveDegLines, fRadForOneDegLines As Double
+        fRadForNinetyDegLines = 0.9
+        fRadForThirtyDegLines = 0.95
         fRadForFiveDegLines = 0.97
         fRadForOneDegLines = 0.985
 
@@ -817,7 +812,7 @@ Public Class NavigationDisplay
             If CInt(i / 90) = i / 90 Then
                 ' Make the lines longer on the quadrant radii every 90 degrees
                 pConPF.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, inRadius)
-                pConPT.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, (inRadius * fRadForDegLines))
+                pConPT.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, (inRadius * fRadForNinetyDegLines))
 
 
                 ' Convert the Points to a graphical line
@@ -868,7 +863,7 @@ Public Class NavigationDisplay
             ElseIf CInt(i / 30) = i / 30 Then
                 ' Make the lines the next longer
                 pConPF.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, inRadius)
-                pConPT.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, inRadius * fRadForThreeDegLines)
+                pConPT.ConstructAngleDistance(tmpPt, (450 - i) * 3.14159 / 180, inRadius * fRadForThirtyDegLines)
 
                 pRosetteLine.FromPoint = pConPF
                 pRosetteLine.ToPoint = pConPT
