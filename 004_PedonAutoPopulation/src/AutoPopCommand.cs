@@ -208,7 +208,7 @@ namespace PedonAutoPopulation
                         newPoint.PutCoords(feed.CurrentPosition.longitude, feed.CurrentPosition.latitude);
                         newPoint.Project(specRefFact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_WGS1984));
                         
-                        ptcol.AddPoint((IPoint)newPoint, ref Missing, ref Missing);
+                        ptcol.AddPoint(newPoint, ref Missing, ref Missing);
 
                         //get dp layer if it exists
                         UID uidFeatureLayers = new UID();

@@ -103,7 +103,7 @@ namespace PedonAutoPopulation
 				}
 
 				autopop.SetAppRef(m_app);
-				autopop.AutoPop((IGeometry)points, siteLst, pedonLst, mxDoc, false, false, false);
+				autopop.AutoPop(points, siteLst, pedonLst, mxDoc, false, false, false);
 			}
 			catch (Exception err)
 			{

@@ -85,7 +85,7 @@ namespace PedonAutoPopulation
 						siteLst.Add(dlg.usiteid);
 						pedonLst.Add(dlg.upedonid);
 						autopop.SetAppRef(m_app);
-						autopop.AutoPop((IGeometry)points, siteLst, pedonLst, mxDoc, dlg.updatemode, dlg.overwrite, dlg.coordsonly);
+						autopop.AutoPop(points, siteLst, pedonLst, mxDoc, dlg.updatemode, dlg.overwrite, dlg.coordsonly);
 					}
 				}
 				dlg.Dispose();

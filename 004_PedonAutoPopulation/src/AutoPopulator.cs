@@ -85,8 +85,8 @@ namespace PedonAutoPopulation
                 param.Add("horizdatnm", 25);
 
                 //set decimal degree lat and longs to the ones ArcMap defines
-                param.Add("latstddecimaldegrees", (double)temppoint.Y);
-                param.Add("longstddecimaldegrees", (double)temppoint.X);
+                param.Add("latstddecimaldegrees", temppoint.Y);
+                param.Add("longstddecimaldegrees", temppoint.X);
 
                 // break out latitude components.
                 param.Add("latdegrees", (int)Math.Abs(temppoint.Y - temppoint.Y % 1));
@@ -95,13 +95,13 @@ namespace PedonAutoPopulation
                 // 30.75, so 30 minutes and 45 seconds, with latdir 2.
                 tmp = Math.Abs(temppoint.Y % 1 * 60);
                 param.Add("latminutes", (int)(tmp - (tmp % 1)));
-                param.Add("latseconds", (double)(tmp % 1 * 60));
+                param.Add("latseconds", tmp % 1 * 60);
                 // A latitude of exactly zero is coded as direction 2, the same as the southern
                 // hemisphere.
                 if (temppoint.Y > 0)
-                    param.Add("latdir", (int)1);
+                    param.Add("latdir", 1);
                 else
-                    param.Add("latdir", (int)2);
+                    param.Add("latdir", 2);
 
                 // break out longitude components
                 param.Add("longdegrees", (int)Math.Abs(temppoint.X - temppoint.X % 1));
@@ -109,14 +109,14 @@ namespace PedonAutoPopulation
                 // 15 minutes and 0 seconds, with longdir 2.
                 tmp = Math.Abs(temppoint.X % 1 * 60);
                 param.Add("longminutes", (int)(tmp - (tmp % 1)));
-                param.Add("longseconds", (double)(tmp % 1 * 60));
+                param.Add("longseconds", tmp % 1 * 60);
 
                 // A longitude of exactly zero is coded as direction 2, the same as the western
                 // hemisphere.
                 if (temppoint.X > 0)
-                    param.Add("longdir", (int)1);
+                    param.Add("longdir", 1);
                 else
-                    param.Add("longdir", (int)2);
+                    param.Add("longdir", 2);
 
                 // find the UTM zone, project into it, and grab northing and easting
                 utmzone = (int)Math.Ceiling((temppoint.X + 180) / 6);
@@ -126,8 +126,8 @@ namespace PedonAutoPopulation
                 // changes temppoint in place.
                 ISpatialReference geo = f.CreateProjectedCoordinateSystem(32600 + utmzone);
                 temppoint.Project(geo);
-                param.Add("utmnorthing", (double)temppoint.Y);
-                param.Add("utmeasting", (double)temppoint.X);
+                param.Add("utmnorthing", temppoint.Y);
+                param.Add("utmeasting", temppoint.X);
 
             }
             catch (Exception exc)
@@ -157,7 +157,7 @@ namespace PedonAutoPopulation
                 ISpatialFilter filt = new SpatialFilterClass();
                 filt.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects;
                 filt.GeometryField = "SHAPE";
-                filt.Geometry = (IGeometry)temppoint;
+                filt.Geometry = temppoint;
 
                 // there are probably faster ways to do all of this, but for a few points it seems to work fine.
                 IFeatureCursor f;
@@ -166,7 +166,7 @@ namespace PedonAutoPopulation
                 {
                     // Only the first intersecting feature is read; any other overlapping polygons
                     // are ignored.
-                    f = MUSLayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = MUSLayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();
@@ -179,7 +179,7 @@ namespace PedonAutoPopulation
                 }
                 if (MLRALayer != null)
                 {
-                    f = MLRALayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = MLRALayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();
@@ -201,7 +201,7 @@ namespace PedonAutoPopulation
                 }
                 if (CntyLayer != null)
                 {
-                    f = CntyLayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = CntyLayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();
@@ -223,7 +223,7 @@ namespace PedonAutoPopulation
                 if (CntyLayer != null)
                 {
                     // The county layer is searched a second time, for the county code.
-                    f = CntyLayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = CntyLayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();
@@ -254,7 +254,7 @@ namespace PedonAutoPopulation
 
                 if (QuadLayer != null)
                 {
-                    f = QuadLayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = QuadLayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();

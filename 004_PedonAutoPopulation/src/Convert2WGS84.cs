@@ -349,7 +349,7 @@ namespace PedonAutoPopulation
                                                 // are read as WGS84 northern-hemisphere UTM, so only
                                                 // the projection to geographic coordinates is
                                                 // needed, with no datum shift.
-                                                myPoint.SpatialReference = (ISpatialReference)prj4326Fact.CreateProjectedCoordinateSystem(32600 + utm); //32600=WGS84
+                                                myPoint.SpatialReference = prj4326Fact.CreateProjectedCoordinateSystem(32600 + utm); //32600=WGS84
                                                 myPoint.Y = utmNorthingVal;
                                                 myPoint.X = utmEastingVal;
                                                 myPoint.Project(WGS84);
