@@ -448,8 +448,7 @@ namespace PedonAutoPopulation
                                     {
                                         for (int j = 0; j < 13; j++)
                                         {
-                                            string mytest = reportdata[i, j];
-                                            tw.WriteLine(mytest);
+                                            tw.WriteLine(reportdata[i, j]);
                                         }
                                         NumIncompleteRows += 1;
                                         tw.WriteLine("----------------------------------------");

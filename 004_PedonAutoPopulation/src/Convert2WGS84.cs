@@ -446,8 +446,7 @@ namespace PedonAutoPopulation
                                     {
                                         for (int column = 0; column < 13; column++)
                                         {
-                                            string temp2 = allValues[row, column];
-                                            tw.WriteLine(temp2);
+                                            tw.WriteLine(allValues[row, column]);
                                         }
                                         incompleteCount++;
                                         tw.WriteLine("----------------------------------------");
