@@ -166,10 +166,10 @@ namespace PedonAutoPopulation
 
                             //Spatial Reference stuff
                             ISpatialReferenceFactory2 prj4326Fact = new SpatialReferenceEnvironmentClass();
-                            ISpatialReference NAD1927 = prj4326Fact.CreateGeographicCoordinateSystem(4267);
-                            ISpatialReference NAD1983 = prj4326Fact.CreateGeographicCoordinateSystem(4269);
-                            ISpatialReference WGS84 = prj4326Fact.CreateGeographicCoordinateSystem(4326);
-                            ISpatialReference NAD1983drv = prj4326Fact.CreateGeographicCoordinateSystem(4135);
+                            ISpatialReference NAD1927 = prj4326Fact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_NorthAmerican1927);
+                            ISpatialReference NAD1983 = prj4326Fact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_NorthAmerican1983);
+                            ISpatialReference WGS84 = prj4326Fact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_WGS1984);
+                            ISpatialReference NAD1983drv = prj4326Fact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_OldHawaiian);
                             //end spatial reference stuff
 
                             if (siteiid != "") //is not ""
