@@ -86,7 +86,7 @@ namespace PedonAutoPopulation
 
                 bool processIncompletes = false;
                 string[,] allValues;
-                string writeExceptionLog = "";
+                string seenSiteIds = "";
                 if (good == true)
                 {
                     //first get the number of records
@@ -94,10 +94,10 @@ namespace PedonAutoPopulation
                     // ExecuteScalar returns the single count value. It is turned into text and
                     // back to an int to size the arrays and the progress bar.
                     string numRows = countCommand.ExecuteScalar().ToString();
-                    int numRows2 = Convert.ToInt32(numRows);
+                    int rowCount = Convert.ToInt32(numRows);
                     // There are 13 columns per report entry, matching the 13 label lines written
                     // for each incomplete site.
-                    allValues = new string[numRows2, 13];
+                    allValues = new string[rowCount, 13];
 
                     string query = "SELECT site.horizdatnm, site.latdegrees, site.latminutes, site.latseconds, ";
                     query += "site.longdegrees, site.longminutes, site.longseconds, site.siteiid, site.longdir, ";
@@ -117,7 +117,7 @@ namespace PedonAutoPopulation
                         progressor.Position = 0;
                         // The progress range is the joined row count, with one step per row read.
                         // That includes duplicate rows that are skipped.
-                        xStatusBar.ShowProgressBar("Processing...", 0, numRows2, 1, true);
+                        xStatusBar.ShowProgressBar("Processing...", 0, rowCount, 1, true);
                         int x = 0;
 
                         while (reader.Read())
@@ -143,10 +143,10 @@ namespace PedonAutoPopulation
                             double longFinal = 0;
                             double latDegreesInt = 0;
                             double latMinutesInt = 0;
-                            double latSecondsInt = 0;
+                            double latSecondsVal = 0;
                             double longDegreesInt = 0;
                             double longMinutesInt = 0;
-                            double longSecondsInt = 0;
+                            double longSecondsVal = 0;
 
                             double utmNorthingVal = 0;
                             double utmEastingVal = 0;
@@ -165,25 +165,25 @@ namespace PedonAutoPopulation
                             int utm = 0;
 
                             //Spatial Reference stuff
-                            ISpatialReferenceFactory2 prj4326Fact = new SpatialReferenceEnvironmentClass();
-                            ISpatialReference NAD1927 = prj4326Fact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_NorthAmerican1927);
-                            ISpatialReference NAD1983 = prj4326Fact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_NorthAmerican1983);
-                            ISpatialReference WGS84 = prj4326Fact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_WGS1984);
-                            ISpatialReference NAD1983drv = prj4326Fact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_OldHawaiian);
+                            ISpatialReferenceFactory2 specRefFact = new SpatialReferenceEnvironmentClass();
+                            ISpatialReference NAD1927 = specRefFact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_NorthAmerican1927);
+                            ISpatialReference NAD1983 = specRefFact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_NorthAmerican1983);
+                            ISpatialReference WGS84 = specRefFact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_WGS1984);
+                            ISpatialReference OldHawaiian = specRefFact.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_OldHawaiian);
                             //end spatial reference stuff
 
                             if (siteiid != "") //is not ""
                             {
                                 // The LEFT JOIN returns one row per observation, so a site with
                                 // several observations appears more than once. The space-separated
-                                // id list in writeExceptionLog records which sites have been seen,
+                                // id list in seenSiteIds records which sites have been seen,
                                 // so each site is converted or reported only once, on its first
                                 // row. Because of ORDER BY siteiid, that first row is the one with
                                 // the lowest-sorting observation.
-                                bool alreadyDone = writeExceptionLog.Contains(siteiid);
+                                bool alreadyDone = seenSiteIds.Contains(siteiid);
                                 if (alreadyDone == false)
                                 {
-                                    writeExceptionLog = writeExceptionLog + siteiid + " ";
+                                    seenSiteIds = seenSiteIds + siteiid + " ";
                                     if (latdegrees != "" && latminutes != "" && latseconds != "" && longdegrees != "" && longminutes != "" && longseconds != "") //for Lat/Lon ddmmss
                                     {
                                         newDatum = 0;
@@ -193,10 +193,10 @@ namespace PedonAutoPopulation
                                         // already stored in place.
                                         latDegreesInt = Convert.ToInt32(latdegrees);
                                         latMinutesInt = Convert.ToInt32(latminutes);
-                                        latSecondsInt = Convert.ToDouble(latseconds);
+                                        latSecondsVal = Convert.ToDouble(latseconds);
                                         longDegreesInt = Convert.ToInt32(longdegrees);
                                         longMinutesInt = Convert.ToInt32(longminutes);
-                                        longSecondsInt = Convert.ToDouble(longseconds);
+                                        longSecondsVal = Convert.ToDouble(longseconds);
                                         int site_id = Convert.ToInt32(siteiid);
 
                                         LatDirInt = latdir == "" ? 1 : Convert.ToInt32(latdir); //positive when empty
@@ -208,22 +208,22 @@ namespace PedonAutoPopulation
                                             // degrees. For example, 45° 30' 36" gives 36/60 = 0.6,
                                             // plus 30 is 30.6, divided by 60 is 0.51, plus 45 is
                                             // 45.51.
-                                            latFinal = (((((latSecondsInt / 60) + latMinutesInt) / 60)) + latDegreesInt);
+                                            latFinal = (((((latSecondsVal / 60) + latMinutesInt) / 60)) + latDegreesInt);
 
                                         }
                                         else
                                         {
-                                            latFinal = (((((latSecondsInt / 60) + latMinutesInt) / 60)) + latDegreesInt) * (-1);
+                                            latFinal = (((((latSecondsVal / 60) + latMinutesInt) / 60)) + latDegreesInt) * (-1);
                                         }
 
                                         if (LongDirInt == 1)
                                         {
-                                            longFinal = (((((longSecondsInt / 60) + longMinutesInt) / 60)) + longDegreesInt);
+                                            longFinal = (((((longSecondsVal / 60) + longMinutesInt) / 60)) + longDegreesInt);
 
                                         }
                                         else
                                         {
-                                            longFinal = (((((longSecondsInt / 60) + longMinutesInt) / 60)) + longDegreesInt) * (-1);
+                                            longFinal = (((((longSecondsVal / 60) + longMinutesInt) / 60)) + longDegreesInt) * (-1);
                                         }
 
                                         // With no datum recorded, the observation year picks one:
@@ -268,18 +268,18 @@ namespace PedonAutoPopulation
                                             if (horizdatnm == "1")
                                             {
                                                 transPoint.SpatialReference = NAD1927;
-                                                geoTrans = (ESRI.ArcGIS.Geometry.IGeoTransformation)prj4326Fact.CreateGeoTransformation(1173); //NAD 27 to WGS84 (2) 
+                                                geoTrans = (ESRI.ArcGIS.Geometry.IGeoTransformation)specRefFact.CreateGeoTransformation(1173); //NAD 27 to WGS84 (2) 
                                             }
                                             else if (horizdatnm == "2")
                                             {
                                                 transPoint.SpatialReference = NAD1983;
-                                                geoTrans = (ESRI.ArcGIS.Geometry.IGeoTransformation)prj4326Fact.CreateGeoTransformation(1188); //US extended NAD 83 to WGS84(3)
+                                                geoTrans = (ESRI.ArcGIS.Geometry.IGeoTransformation)specRefFact.CreateGeoTransformation(1188); //US extended NAD 83 to WGS84(3)
 
                                             }
                                             else if (horizdatnm == "3")
                                             {
-                                                transPoint.SpatialReference = NAD1983drv;
-                                                geoTrans = (ESRI.ArcGIS.Geometry.IGeoTransformation)prj4326Fact.CreateGeoTransformation(15824); //NAD 83 driv to WGS84 (1)
+                                                transPoint.SpatialReference = OldHawaiian;
+                                                geoTrans = (ESRI.ArcGIS.Geometry.IGeoTransformation)specRefFact.CreateGeoTransformation(15824); //NAD 83 driv to WGS84 (1)
 
                                             }
                                             // Y is latitude and X is longitude. Swapping them
@@ -349,7 +349,7 @@ namespace PedonAutoPopulation
                                                 // are read as WGS84 northern-hemisphere UTM, so only
                                                 // the projection to geographic coordinates is
                                                 // needed, with no datum shift.
-                                                myPoint.SpatialReference = prj4326Fact.CreateProjectedCoordinateSystem(32600 + utm); //32600=WGS84
+                                                myPoint.SpatialReference = specRefFact.CreateProjectedCoordinateSystem(32600 + utm); //32600=WGS84
                                                 myPoint.Y = utmNorthingVal;
                                                 myPoint.X = utmEastingVal;
                                                 myPoint.Project(WGS84);
@@ -436,13 +436,13 @@ namespace PedonAutoPopulation
                                 tw.WriteLine("========================================================");
 
                                 int incompleteCount = 0;
-                                // This scans all numRows2 slots and writes only those that have a
+                                // This scans all rowCount slots and writes only those that have a
                                 // Site ID line. Null slots mark rows that were converted or
                                 // skipped.
-                                for (int row = 0; row < numRows2; row++)
+                                for (int row = 0; row < rowCount; row++)
                                 {
-                                    string temp = allValues[row, 0];
-                                    if (temp != null && temp != "")
+                                    string siteLine = allValues[row, 0];
+                                    if (siteLine != null && siteLine != "")
                                     {
                                         for (int column = 0; column < 13; column++)
                                         {
@@ -455,7 +455,7 @@ namespace PedonAutoPopulation
                                 // The converted count is the site rows actually updated, so
                                 // duplicate rows for the same site and skipped rows are not in it.
                                 tw.WriteLine("");
-                                tw.WriteLine("Total records to convert : " + numRows2);
+                                tw.WriteLine("Total records to convert : " + rowCount);
                                 tw.WriteLine("Records successfully converted to WGS84: " + convertedCount);
                                 tw.WriteLine("Records unsuccessful due to incomplete information: " + incompleteCount);
                                 tw.WriteLine("========================================================");
@@ -491,7 +491,7 @@ namespace PedonAutoPopulation
         /// so the parameters must be added in the order lat, long, sid; their names are ignored.
         /// iDesc is not written.
         /// </summary>
-        private void Store2DB(OleDbConnection conn, Int32 iSid, Double iLat, Double iLong, Int32 iDesc)
+        private void Store2DB(OleDbConnection conn, Int32 iSid, Double dLat, Double dLong, Int32 iDesc)
         {
             //UpdatePoint Geom
             string Query = String.Empty;
@@ -501,8 +501,8 @@ namespace PedonAutoPopulation
                 Query = "UPDATE site SET latstddecimaldegrees = ?, longstddecimaldegrees = ?";
                 Query += " WHERE siteiid = ?";
                 OleDbCommand command = new OleDbCommand(Query, conn);
-                command.Parameters.AddWithValue("@lat", iLat);
-                command.Parameters.AddWithValue("@long", iLong);
+                command.Parameters.AddWithValue("@lat", dLat);
+                command.Parameters.AddWithValue("@long", dLong);
                 command.Parameters.AddWithValue("@sid", iSid);
                 convertedCount += command.ExecuteNonQuery();
             }
