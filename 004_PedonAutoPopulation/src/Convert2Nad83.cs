@@ -148,8 +148,8 @@ namespace PedonAutoPopulation
                         string strSite, strLongDir, strLatDir, strUtmN, strUtmE, strUtmZone, strObsDate;
                         double dLat = 0;
                         double dLong = 0;
-                        double dLatM = 0;
-                        double dLongM = 0;
+                        double dLatS = 0;
+                        double dLongS = 0;
                         double dUtmN = 0;
                         double dUtmE = 0;
                         int iLatDeg = 0;
@@ -189,8 +189,8 @@ namespace PedonAutoPopulation
                             // over; the directions go back to 1 and 2.
                             dLat = 0;
                             dLong = 0;
-                            dLatM = 0;
-                            dLongM = 0;
+                            dLatS = 0;
+                            dLongS = 0;
                             dUtmN = 0;
                             dUtmE = 0;
                             iLatDeg = 0;
@@ -225,10 +225,10 @@ namespace PedonAutoPopulation
                                         // outer catch; rows stored before that stay in SiteNad83.
                                         iLatDeg = Convert.ToInt32(strLatDeg);
                                         iLatMin = Convert.ToInt32(strLatMin);
-                                        dLatM = Convert.ToDouble(strLatSec);
+                                        dLatS = Convert.ToDouble(strLatSec);
                                         iLongDeg = Convert.ToInt32(strLongDeg);
                                         iLongMin = Convert.ToInt32(strLongMin);
-                                        dLongM = Convert.ToDouble(strLongSec);
+                                        dLongS = Convert.ToDouble(strLongSec);
                                         iSid = Convert.ToInt32(strSite);
 
                                         iLatDir = strLatDir == "" ? 1 : Convert.ToInt32(strLatDir);
@@ -237,14 +237,14 @@ namespace PedonAutoPopulation
                                         // 45 = 45.51. The south and west branches negate the
                                         // result.
                                         if (iLatDir == 1) // North
-                                            dLat = (dLatM / 60.0 + iLatMin) / 60.0 + iLatDeg;
+                                            dLat = (dLatS / 60.0 + iLatMin) / 60.0 + iLatDeg;
                                         else // South
-                                            dLat = ((dLatM / 60.0 + iLatMin) / 60.0 + iLatDeg) * (-1.0);
+                                            dLat = ((dLatS / 60.0 + iLatMin) / 60.0 + iLatDeg) * (-1.0);
 
                                         if (iLongDir == 1) // East
-                                            dLong = (dLongM / 60.0 + iLongMin) / 60.0 + iLongDeg;
+                                            dLong = (dLongS / 60.0 + iLongMin) / 60.0 + iLongDeg;
                                         else // West
-                                            dLong = ((dLongM / 60.0 + iLongMin) / 60.0 + iLongDeg) * (-1.0);
+                                            dLong = ((dLongS / 60.0 + iLongMin) / 60.0 + iLongDeg) * (-1.0);
 
                                         // Check to see if the horiz datum were calculated using a DMS coodinate
                                         if (strHorizDatum == "" && strObsDate != "")
@@ -484,7 +484,7 @@ namespace PedonAutoPopulation
         /// OLE DB ignores parameter names and binds the ? placeholders by position, so the
         /// AddWithValue calls must stay in column order. A null connection stores nothing.
         /// </summary>
-        private void Store2DB(OleDbConnection conn, int iSid, double iLat, double iLong, int iDesc)
+        private void Store2DB(OleDbConnection conn, int iSid, double dLat, double dLong, int iDesc)
         {
             if (conn != null)
             {
@@ -492,8 +492,8 @@ namespace PedonAutoPopulation
                 strSql2 += " VALUES (?, ?, ?, ?)";
                 OleDbCommand insertCmd = new OleDbCommand(strSql2, conn);
                 insertCmd.Parameters.AddWithValue("@siteiid", iSid);
-                insertCmd.Parameters.AddWithValue("@Latitude", iLat);
-                insertCmd.Parameters.AddWithValue("@Longitude", iLong);
+                insertCmd.Parameters.AddWithValue("@Latitude", dLat);
+                insertCmd.Parameters.AddWithValue("@Longitude", dLong);
                 insertCmd.Parameters.AddWithValue("@description", iDesc);
                 SuccessFullyCnvrtd += insertCmd.ExecuteNonQuery();
             }
