@@ -124,8 +124,8 @@ namespace PedonAutoPopulation
                 // 32600 + zone is the WGS84 UTM north code, so southern points also get north-zone
                 // northings. This step must come after the lat/long keys are read, because Project
                 // changes temppoint in place.
-                ISpatialReference geo = f.CreateProjectedCoordinateSystem(32600 + utmzone);
-                temppoint.Project(geo);
+                ISpatialReference utm = f.CreateProjectedCoordinateSystem(32600 + utmzone);
+                temppoint.Project(utm);
                 param.Add("utmnorthing", temppoint.Y);
                 param.Add("utmeasting", temppoint.X);
 
@@ -295,26 +295,26 @@ namespace PedonAutoPopulation
         private bool GetNextIDs(ref int SiteID, ref int PedonID, ref int SiteObsID)
         {
             bool succeeded = true;
-            object obj = null;
+            object maxId = null;
             try 
 	        {
                 OleDbCommand comm = new OleDbCommand("SELECT MAX(peiid) FROM pedon", conn);
 
                 // geth the next availiable pedon id
-                obj = comm.ExecuteScalar();
+                maxId = comm.ExecuteScalar();
                 // MAX over an empty table returns DBNull, not null. The cast expects the column to
                 // come back as a 32-bit int.
-                PedonID = (obj == DBNull.Value) ? 1 : (int)obj + 1;
+                PedonID = (maxId == DBNull.Value) ? 1 : (int)maxId + 1;
 
                 // get the next available siteobs id
                 comm.CommandText = "SELECT MAX(siteobsiid) FROM siteobs";
-                obj = comm.ExecuteScalar();
-                SiteObsID = (obj == DBNull.Value) ? 1 : (int)obj + 1;
+                maxId = comm.ExecuteScalar();
+                SiteObsID = (maxId == DBNull.Value) ? 1 : (int)maxId + 1;
 
                 // get the next available site id
                 comm.CommandText = "SELECT MAX(siteiid) FROM site";
-                obj = comm.ExecuteScalar();
-                SiteID = (obj == DBNull.Value) ? 1 : (int)obj + 1;
+                maxId = comm.ExecuteScalar();
+                SiteID = (maxId == DBNull.Value) ? 1 : (int)maxId + 1;
 	        }
 	        catch (Exception exc)
 	        {
@@ -370,13 +370,13 @@ namespace PedonAutoPopulation
             Hashtable mlrarow = new Hashtable();
             Hashtable quadrow = new Hashtable();
 
-            object obj = null;
+            object maxId = null;
             // Get the next available sareaoviid from Pedon_PC    
             OleDbCommand comm = new OleDbCommand("SELECT MAX(sareaoviid) FROM siteaoverlap", conn);
-            obj = comm.ExecuteScalar();
+            maxId = comm.ExecuteScalar();
             // Overlap IDs start at MAX + 1 and rise by one only for rows actually added, so the
             // IDs in the list are consecutive.
-            int aoverlapid = (obj == DBNull.Value) ? 1 : (int)obj + 1; // access sucks and screws these up sometimes
+            int aoverlapid = (maxId == DBNull.Value) ? 1 : (int)maxId + 1; // access sucks and screws these up sometimes
 
             if (areasymbol != "")
             {
@@ -453,11 +453,11 @@ namespace PedonAutoPopulation
 
             // Grab reference to active record editor preferences object so we can know where the pedon_pc exists on the system
             DigitalEditingExtension dee = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
-            DEPrefs p = dee.GetPreferencesObject();
+            DEPrefs prefs = dee.GetPreferencesObject();
             // A run that returned early left the connection open.
             if (conn.State != ConnectionState.Closed)
                 conn.Close();
-            conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source= " + p.PedonPCPath;
+            conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source= " + prefs.PedonPCPath;
             try
             {
                 conn.Open();
@@ -491,43 +491,43 @@ namespace PedonAutoPopulation
                 IEnumLayer maplayersenum = mxDoc.FocusMap.get_Layers(uid, true); // get a list of visible layers
                 // The cast assumes every enumerated layer is a feature layer; any other layer kind
                 // throws here.
-                IFeatureLayer temp = (IFeatureLayer)maplayersenum.Next();
+                IFeatureLayer layer = (IFeatureLayer)maplayersenum.Next();
                 // Next is called only in the last branch. A matched layer runs through the loop
                 // again, fails its own null check and then advances. This makes the first matching
                 // layer of each kind win.
-                while (temp != null)
+                while (layer != null)
                 {
-                    if (MUSLayer == null && temp.Name.ToLower().IndexOf("soilmu_a") != -1 && temp.FeatureClass.FindField("areasymbol") != -1)
+                    if (MUSLayer == null && layer.Name.ToLower().IndexOf("soilmu_a") != -1 && layer.FeatureClass.FindField("areasymbol") != -1)
                     {
-                        MUSLayer = temp;
+                        MUSLayer = layer;
                     }
-                    else if (CntyLayer == null && temp.Name.ToLower().IndexOf("cnty") != -1 && temp.FeatureClass.FindField("ST") != -1 && temp.FeatureClass.FindField("STFIPS") != -1)
+                    else if (CntyLayer == null && layer.Name.ToLower().IndexOf("cnty") != -1 && layer.FeatureClass.FindField("ST") != -1 && layer.FeatureClass.FindField("STFIPS") != -1)
                     {
-                        CntyLayer = temp; // TIGER data layer
+                        CntyLayer = layer; // TIGER data layer
                     }
-                    else if (CntyLayer == null && temp.Name.ToLower().IndexOf("county") != -1 && temp.FeatureClass.FindField("STATE_ABBR") != -1 && temp.FeatureClass.FindField("COUNTY_FIP") != -1)
+                    else if (CntyLayer == null && layer.Name.ToLower().IndexOf("county") != -1 && layer.FeatureClass.FindField("STATE_ABBR") != -1 && layer.FeatureClass.FindField("COUNTY_FIP") != -1)
                     {
-                        CntyLayer = temp; // Tiger data layer
+                        CntyLayer = layer; // Tiger data layer
                     }
-                    else if (QuadLayer == null && temp.Name.ToLower().IndexOf("24kgrid") != -1 && temp.FeatureClass.FindField("MRC") != -1)
+                    else if (QuadLayer == null && layer.Name.ToLower().IndexOf("24kgrid") != -1 && layer.FeatureClass.FindField("MRC") != -1)
                     {
-                        QuadLayer = temp;
+                        QuadLayer = layer;
                     }
-                    else if (QuadLayer == null && temp.Name.ToLower().IndexOf("quads24k") != -1 && temp.FeatureClass.FindField("QUADID") != -1)
+                    else if (QuadLayer == null && layer.Name.ToLower().IndexOf("quads24k") != -1 && layer.FeatureClass.FindField("QUADID") != -1)
                     {
-                        QuadLayer = temp;
+                        QuadLayer = layer;
                     }
-                    else if (MLRALayer == null && temp.Name.ToLower().IndexOf("mlra_cra") != -1 && temp.FeatureClass.FindField("MLRA_REG_S") != -1)
+                    else if (MLRALayer == null && layer.Name.ToLower().IndexOf("mlra_cra") != -1 && layer.FeatureClass.FindField("MLRA_REG_S") != -1)
                     {
-                        MLRALayer = temp;
+                        MLRALayer = layer;
                     }
-                    else if (MLRALayer == null && temp.Name.ToLower().IndexOf("mlra") != -1 && temp.FeatureClass.FindField("MLRARSYM") != -1)
+                    else if (MLRALayer == null && layer.Name.ToLower().IndexOf("mlra") != -1 && layer.FeatureClass.FindField("MLRARSYM") != -1)
                     {
-                        MLRALayer = temp;
+                        MLRALayer = layer;
                     }
                     else
                     {
-                        temp = (IFeatureLayer)maplayersenum.Next();
+                        layer = (IFeatureLayer)maplayersenum.Next();
                     }
                 }
                 string areasymbol = "";
@@ -781,10 +781,10 @@ namespace PedonAutoPopulation
                     try
                     {
                         object missing = Type.Missing;
-                        Microsoft.Office.Interop.Access.Application a = new Microsoft.Office.Interop.Access.ApplicationClass();
+                        Microsoft.Office.Interop.Access.Application access = new Microsoft.Office.Interop.Access.ApplicationClass();
                         // The Access instance is left running for the user, showing the form.
-                        a.OpenCurrentDatabase(p.PedonPCPath, false, "");
-                        a.DoCmd.OpenForm("f_site_tablet", AcFormView.acNormal, missing, missing, AcFormOpenDataMode.acFormEdit, AcWindowMode.acWindowNormal, missing);
+                        access.OpenCurrentDatabase(prefs.PedonPCPath, false, "");
+                        access.DoCmd.OpenForm("f_site_tablet", AcFormView.acNormal, missing, missing, AcFormOpenDataMode.acFormEdit, AcWindowMode.acWindowNormal, missing);
                     }
                     catch (Exception exc)
                     {
