@@ -482,13 +482,13 @@ namespace PedonAutoPopulation
                 Hashtable ped = new Hashtable();
                 ESRI.ArcGIS.esriSystem.UID uid = new ESRI.ArcGIS.esriSystem.UIDClass();
                 // This GUID picks the layer kind that get_Layers enumerates.
-                uid.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"; // enumeration for all visible layers
+                uid.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"; // enumeration for all feature layers
                 // grab the featurelayers and store internally
                 IFeatureLayer MUSLayer = null;
                 IFeatureLayer CntyLayer = null;
                 IFeatureLayer QuadLayer = null;
                 IFeatureLayer MLRALayer = null;
-                IEnumLayer maplayersenum = mxDoc.FocusMap.get_Layers(uid, true); // get a list of visible layers
+                IEnumLayer maplayersenum = mxDoc.FocusMap.get_Layers(uid, true); // get a list of feature layers
                 // The cast assumes every enumerated layer is a feature layer; any other layer kind
                 // throws here.
                 IFeatureLayer layer = (IFeatureLayer)maplayersenum.Next();

@@ -178,8 +178,7 @@ namespace PedonAutoPopulation
                                 // several observations appears more than once. The space-separated
                                 // id list in seenSiteIds records which sites have been seen,
                                 // so each site is converted or reported only once, on its first
-                                // row. Because of ORDER BY siteiid, that first row is the one with
-                                // the lowest-sorting observation.
+                                // row.
                                 bool alreadyDone = seenSiteIds.Contains(siteiid);
                                 if (alreadyDone == false)
                                 {
