@@ -102,7 +102,7 @@ namespace PedonAutoPopulation
                 int desc = 0;
                 // Space-separated list of site IDs already handled. The join returns one row per
                 // observation, so later rows for a site already seen are skipped.
-                string duplicates = "";
+                string seenSiteIds = "";
 
                 if (cont)
                 {
@@ -212,10 +212,10 @@ namespace PedonAutoPopulation
                             // Rows with no site ID are ignored and not reported.
                             if (strSite != "")
                             {
-                                exists = duplicates.Contains(strSite);
+                                exists = seenSiteIds.Contains(strSite);
                                 if (!exists)
                                 {
-                                    duplicates = duplicates + strSite + " ";
+                                    seenSiteIds = seenSiteIds + strSite + " ";
                                     // DMS is used when all six parts are present; UTM is tried
                                     // only otherwise.
                                     if (strLatDeg != "" && strLatMin != "" && strLatSec != "" && strLongDeg != "" && strLongMin != "" && strLongSec != "") // CALCULATING WITH DMS
