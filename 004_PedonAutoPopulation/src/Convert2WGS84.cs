@@ -160,7 +160,7 @@ namespace PedonAutoPopulation
                             // datum shift, 2 is UTM, and 4 means the datum was inferred from the
                             // observation date. The "!= 4" checks below keep the inferred marker
                             // from being overwritten.
-                            int newDatum = 0;
+                            int desc = 0;
 
                             int utm = 0;
 
@@ -185,7 +185,7 @@ namespace PedonAutoPopulation
                                     seenSiteIds = seenSiteIds + siteiid + " ";
                                     if (latdegrees != "" && latminutes != "" && latseconds != "" && longdegrees != "" && longminutes != "" && longseconds != "") //for Lat/Lon ddmmss
                                     {
-                                        newDatum = 0;
+                                        desc = 0;
                                         // Convert.ToInt32 throws on fractional or non-numeric
                                         // degree or minute text. The outer catch then reports the
                                         // exception and stops the whole run, leaving the rows
@@ -231,7 +231,7 @@ namespace PedonAutoPopulation
                                         // cannot parse throws to the outer catch.
                                         if (horizdatnm == "" && obsdate != "")
                                         {
-                                            newDatum = 4;
+                                            desc = 4;
 
                                             //do the date check
                                             DateTime sDate = DateTime.Parse(obsdate).Date; //month/day/year
@@ -249,14 +249,14 @@ namespace PedonAutoPopulation
                                         // decimal degrees are stored without any datum shift.
                                         if (horizdatnm == "25") //other lat/lon DD MM SS
                                         {
-                                            if (newDatum != 4)
-                                                newDatum = 0;
-                                            Store2DB(conn, site_id, latFinal, longFinal, newDatum);
+                                            if (desc != 4)
+                                                desc = 0;
+                                            Store2DB(conn, site_id, latFinal, longFinal, desc);
                                         }
                                         else if (horizdatnm == "1" || horizdatnm == "2" || horizdatnm == "3")
                                         {
-                                            if (newDatum != 4)
-                                                newDatum = 1;
+                                            if (desc != 4)
+                                                desc = 1;
                                             // Each of codes 1, 2 and 3 pairs a source geographic
                                             // system with the geotransformation that takes it to
                                             // WGS84. ProjectEx needs both to apply the datum
@@ -296,7 +296,7 @@ namespace PedonAutoPopulation
                                             {
                                                 latFinal = transPoint.Y;
                                                 longFinal = transPoint.X;
-                                                Store2DB(conn, site_id, latFinal, longFinal, newDatum);
+                                                Store2DB(conn, site_id, latFinal, longFinal, desc);
                                             }
                                             else
                                             {
@@ -342,7 +342,7 @@ namespace PedonAutoPopulation
                                             IPoint myPoint = new PointClass();
                                             try
                                             {
-                                                newDatum = 2;
+                                                desc = 2;
                                                 // The WGS84 UTM north-zone code is 32600 plus the
                                                 // zone number, so zone 15 gives 32615. These values
                                                 // are read as WGS84 northern-hemisphere UTM, so only
@@ -360,7 +360,7 @@ namespace PedonAutoPopulation
                                                     MessageBox.Show("Projection attempt failed.");
                                                 }
                                                 else
-                                                    Store2DB(conn, site_id, myPoint.Y, myPoint.X, newDatum);
+                                                    Store2DB(conn, site_id, myPoint.Y, myPoint.X, desc);
                                             }
                                             catch (Exception myException)
                                             {
