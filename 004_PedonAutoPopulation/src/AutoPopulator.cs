@@ -85,8 +85,8 @@ namespace PedonAutoPopulation
                 param.Add("horizdatnm", 25);
 
                 //set decimal degree lat and longs to the ones ArcMap defines
-                param.Add("latstddecimaldegrees", (double)temppoint.Y);
-                param.Add("longstddecimaldegrees", (double)temppoint.X);
+                param.Add("latstddecimaldegrees", temppoint.Y);
+                param.Add("longstddecimaldegrees", temppoint.X);
 
                 // break out latitude components.
                 param.Add("latdegrees", (int)Math.Abs(temppoint.Y - temppoint.Y % 1));
@@ -95,13 +95,13 @@ namespace PedonAutoPopulation
                 // 30.75, so 30 minutes and 45 seconds, with latdir 2.
                 tmp = Math.Abs(temppoint.Y % 1 * 60);
                 param.Add("latminutes", (int)(tmp - (tmp % 1)));
-                param.Add("latseconds", (double)(tmp % 1 * 60));
+                param.Add("latseconds", tmp % 1 * 60);
                 // A latitude of exactly zero is coded as direction 2, the same as the southern
                 // hemisphere.
                 if (temppoint.Y > 0)
-                    param.Add("latdir", (int)1);
+                    param.Add("latdir", 1);
                 else
-                    param.Add("latdir", (int)2);
+                    param.Add("latdir", 2);
 
                 // break out longitude components
                 param.Add("longdegrees", (int)Math.Abs(temppoint.X - temppoint.X % 1));
@@ -109,14 +109,14 @@ namespace PedonAutoPopulation
                 // 15 minutes and 0 seconds, with longdir 2.
                 tmp = Math.Abs(temppoint.X % 1 * 60);
                 param.Add("longminutes", (int)(tmp - (tmp % 1)));
-                param.Add("longseconds", (double)(tmp % 1 * 60));
+                param.Add("longseconds", tmp % 1 * 60);
 
                 // A longitude of exactly zero is coded as direction 2, the same as the western
                 // hemisphere.
                 if (temppoint.X > 0)
-                    param.Add("longdir", (int)1);
+                    param.Add("longdir", 1);
                 else
-                    param.Add("longdir", (int)2);
+                    param.Add("longdir", 2);
 
                 // find the UTM zone, project into it, and grab northing and easting
                 utmzone = (int)Math.Ceiling((temppoint.X + 180) / 6);
@@ -124,10 +124,10 @@ namespace PedonAutoPopulation
                 // 32600 + zone is the WGS84 UTM north code, so southern points also get north-zone
                 // northings. This step must come after the lat/long keys are read, because Project
                 // changes temppoint in place.
-                ISpatialReference geo = f.CreateProjectedCoordinateSystem(32600 + utmzone);
-                temppoint.Project(geo);
-                param.Add("utmnorthing", (double)temppoint.Y);
-                param.Add("utmeasting", (double)temppoint.X);
+                ISpatialReference utm = f.CreateProjectedCoordinateSystem(32600 + utmzone);
+                temppoint.Project(utm);
+                param.Add("utmnorthing", temppoint.Y);
+                param.Add("utmeasting", temppoint.X);
 
             }
             catch (Exception exc)
@@ -157,7 +157,7 @@ namespace PedonAutoPopulation
                 ISpatialFilter filt = new SpatialFilterClass();
                 filt.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects;
                 filt.GeometryField = "SHAPE";
-                filt.Geometry = (IGeometry)temppoint;
+                filt.Geometry = temppoint;
 
                 // there are probably faster ways to do all of this, but for a few points it seems to work fine.
                 IFeatureCursor f;
@@ -166,7 +166,7 @@ namespace PedonAutoPopulation
                 {
                     // Only the first intersecting feature is read; any other overlapping polygons
                     // are ignored.
-                    f = MUSLayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = MUSLayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();
@@ -179,7 +179,7 @@ namespace PedonAutoPopulation
                 }
                 if (MLRALayer != null)
                 {
-                    f = MLRALayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = MLRALayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();
@@ -201,7 +201,7 @@ namespace PedonAutoPopulation
                 }
                 if (CntyLayer != null)
                 {
-                    f = CntyLayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = CntyLayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();
@@ -223,7 +223,7 @@ namespace PedonAutoPopulation
                 if (CntyLayer != null)
                 {
                     // The county layer is searched a second time, for the county code.
-                    f = CntyLayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = CntyLayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();
@@ -254,7 +254,7 @@ namespace PedonAutoPopulation
 
                 if (QuadLayer != null)
                 {
-                    f = QuadLayer.FeatureClass.Search((IQueryFilter)filt, false);
+                    f = QuadLayer.FeatureClass.Search(filt, false);
                     if (f != null)
                     {
                         feat = f.NextFeature();
@@ -295,26 +295,26 @@ namespace PedonAutoPopulation
         private bool GetNextIDs(ref int SiteID, ref int PedonID, ref int SiteObsID)
         {
             bool succeeded = true;
-            object obj = null;
+            object maxId = null;
             try 
 	        {
                 OleDbCommand comm = new OleDbCommand("SELECT MAX(peiid) FROM pedon", conn);
 
                 // geth the next availiable pedon id
-                obj = comm.ExecuteScalar();
+                maxId = comm.ExecuteScalar();
                 // MAX over an empty table returns DBNull, not null. The cast expects the column to
                 // come back as a 32-bit int.
-                PedonID = (obj == DBNull.Value) ? 1 : (int)obj + 1;
+                PedonID = (maxId == DBNull.Value) ? 1 : (int)maxId + 1;
 
                 // get the next available siteobs id
                 comm.CommandText = "SELECT MAX(siteobsiid) FROM siteobs";
-                obj = comm.ExecuteScalar();
-                SiteObsID = (obj == DBNull.Value) ? 1 : (int)obj + 1;
+                maxId = comm.ExecuteScalar();
+                SiteObsID = (maxId == DBNull.Value) ? 1 : (int)maxId + 1;
 
                 // get the next available site id
                 comm.CommandText = "SELECT MAX(siteiid) FROM site";
-                obj = comm.ExecuteScalar();
-                SiteID = (obj == DBNull.Value) ? 1 : (int)obj + 1;
+                maxId = comm.ExecuteScalar();
+                SiteID = (maxId == DBNull.Value) ? 1 : (int)maxId + 1;
 	        }
 	        catch (Exception exc)
 	        {
@@ -370,13 +370,13 @@ namespace PedonAutoPopulation
             Hashtable mlrarow = new Hashtable();
             Hashtable quadrow = new Hashtable();
 
-            object obj = null;
+            object maxId = null;
             // Get the next available sareaoviid from Pedon_PC    
             OleDbCommand comm = new OleDbCommand("SELECT MAX(sareaoviid) FROM siteaoverlap", conn);
-            obj = comm.ExecuteScalar();
+            maxId = comm.ExecuteScalar();
             // Overlap IDs start at MAX + 1 and rise by one only for rows actually added, so the
             // IDs in the list are consecutive.
-            int aoverlapid = (obj == DBNull.Value) ? 1 : (int)obj + 1; // access sucks and screws these up sometimes
+            int aoverlapid = (maxId == DBNull.Value) ? 1 : (int)maxId + 1; // access sucks and screws these up sometimes
 
             if (areasymbol != "")
             {
@@ -453,11 +453,11 @@ namespace PedonAutoPopulation
 
             // Grab reference to active record editor preferences object so we can know where the pedon_pc exists on the system
             DigitalEditingExtension dee = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
-            DEPrefs p = dee.GetPreferencesObject();
+            DEPrefs prefs = dee.GetPreferencesObject();
             // A run that returned early left the connection open.
             if (conn.State != ConnectionState.Closed)
                 conn.Close();
-            conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source= " + p.PedonPCPath;
+            conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source= " + prefs.PedonPCPath;
             try
             {
                 conn.Open();
@@ -482,52 +482,52 @@ namespace PedonAutoPopulation
                 Hashtable ped = new Hashtable();
                 ESRI.ArcGIS.esriSystem.UID uid = new ESRI.ArcGIS.esriSystem.UIDClass();
                 // This GUID picks the layer kind that get_Layers enumerates.
-                uid.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"; // enumeration for all visible layers
+                uid.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"; // enumeration for all feature layers
                 // grab the featurelayers and store internally
                 IFeatureLayer MUSLayer = null;
                 IFeatureLayer CntyLayer = null;
                 IFeatureLayer QuadLayer = null;
                 IFeatureLayer MLRALayer = null;
-                IEnumLayer maplayersenum = mxDoc.FocusMap.get_Layers(uid, true); // get a list of visible layers
+                IEnumLayer maplayersenum = mxDoc.FocusMap.get_Layers(uid, true); // get a list of feature layers
                 // The cast assumes every enumerated layer is a feature layer; any other layer kind
                 // throws here.
-                IFeatureLayer temp = (IFeatureLayer)maplayersenum.Next();
+                IFeatureLayer layer = (IFeatureLayer)maplayersenum.Next();
                 // Next is called only in the last branch. A matched layer runs through the loop
                 // again, fails its own null check and then advances. This makes the first matching
                 // layer of each kind win.
-                while (temp != null)
+                while (layer != null)
                 {
-                    if (MUSLayer == null && temp.Name.ToLower().IndexOf("soilmu_a") != -1 && temp.FeatureClass.FindField("areasymbol") != -1)
+                    if (MUSLayer == null && layer.Name.ToLower().IndexOf("soilmu_a") != -1 && layer.FeatureClass.FindField("areasymbol") != -1)
                     {
-                        MUSLayer = temp;
+                        MUSLayer = layer;
                     }
-                    else if (CntyLayer == null && temp.Name.ToLower().IndexOf("cnty") != -1 && temp.FeatureClass.FindField("ST") != -1 && temp.FeatureClass.FindField("STFIPS") != -1)
+                    else if (CntyLayer == null && layer.Name.ToLower().IndexOf("cnty") != -1 && layer.FeatureClass.FindField("ST") != -1 && layer.FeatureClass.FindField("STFIPS") != -1)
                     {
-                        CntyLayer = temp; // TIGER data layer
+                        CntyLayer = layer; // TIGER data layer
                     }
-                    else if (CntyLayer == null && temp.Name.ToLower().IndexOf("county") != -1 && temp.FeatureClass.FindField("STATE_ABBR") != -1 && temp.FeatureClass.FindField("COUNTY_FIP") != -1)
+                    else if (CntyLayer == null && layer.Name.ToLower().IndexOf("county") != -1 && layer.FeatureClass.FindField("STATE_ABBR") != -1 && layer.FeatureClass.FindField("COUNTY_FIP") != -1)
                     {
-                        CntyLayer = temp; // Tiger data layer
+                        CntyLayer = layer; // Tiger data layer
                     }
-                    else if (QuadLayer == null && temp.Name.ToLower().IndexOf("24kgrid") != -1 && temp.FeatureClass.FindField("MRC") != -1)
+                    else if (QuadLayer == null && layer.Name.ToLower().IndexOf("24kgrid") != -1 && layer.FeatureClass.FindField("MRC") != -1)
                     {
-                        QuadLayer = temp;
+                        QuadLayer = layer;
                     }
-                    else if (QuadLayer == null && temp.Name.ToLower().IndexOf("quads24k") != -1 && temp.FeatureClass.FindField("QUADID") != -1)
+                    else if (QuadLayer == null && layer.Name.ToLower().IndexOf("quads24k") != -1 && layer.FeatureClass.FindField("QUADID") != -1)
                     {
-                        QuadLayer = temp;
+                        QuadLayer = layer;
                     }
-                    else if (MLRALayer == null && temp.Name.ToLower().IndexOf("mlra_cra") != -1 && temp.FeatureClass.FindField("MLRA_REG_S") != -1)
+                    else if (MLRALayer == null && layer.Name.ToLower().IndexOf("mlra_cra") != -1 && layer.FeatureClass.FindField("MLRA_REG_S") != -1)
                     {
-                        MLRALayer = temp;
+                        MLRALayer = layer;
                     }
-                    else if (MLRALayer == null && temp.Name.ToLower().IndexOf("mlra") != -1 && temp.FeatureClass.FindField("MLRARSYM") != -1)
+                    else if (MLRALayer == null && layer.Name.ToLower().IndexOf("mlra") != -1 && layer.FeatureClass.FindField("MLRARSYM") != -1)
                     {
-                        MLRALayer = temp;
+                        MLRALayer = layer;
                     }
                     else
                     {
-                        temp = (IFeatureLayer)maplayersenum.Next();
+                        layer = (IFeatureLayer)maplayersenum.Next();
                     }
                 }
                 string areasymbol = "";
@@ -781,10 +781,10 @@ namespace PedonAutoPopulation
                     try
                     {
                         object missing = Type.Missing;
-                        Microsoft.Office.Interop.Access.Application a = new Microsoft.Office.Interop.Access.ApplicationClass();
+                        Microsoft.Office.Interop.Access.Application access = new Microsoft.Office.Interop.Access.ApplicationClass();
                         // The Access instance is left running for the user, showing the form.
-                        a.OpenCurrentDatabase(p.PedonPCPath, false, "");
-                        a.DoCmd.OpenForm("f_site_tablet", AcFormView.acNormal, missing, missing, AcFormOpenDataMode.acFormEdit, AcWindowMode.acWindowNormal, missing);
+                        access.OpenCurrentDatabase(prefs.PedonPCPath, false, "");
+                        access.DoCmd.OpenForm("f_site_tablet", AcFormView.acNormal, missing, missing, AcFormOpenDataMode.acFormEdit, AcWindowMode.acWindowNormal, missing);
                     }
                     catch (Exception exc)
                     {
