@@ -176,12 +176,12 @@ namespace PedonAutoPopulation
                     // map between clicks is picked up.
                     m_feedMgr.Map = mxDoc.FocusMap;
 
-                    IGpsRealTimeFeed feed = m_feedMgr.RealTimeFeed;
+                    IRealTimeFeed feed = m_feedMgr.RealTimeFeed;
                     feed.CurrentPosition.ToString();
 
                     // Any status other than a known position shows the GPS message and skips the
                     // dialog and all database writes.
-                    if (feed.Status == esriGpsConnectionStatus.esriGpsStatusPositionKnown)
+                    if (feed.Status == esriGpsConnectionStatus.esriGpsConnectionStatusReceiving)
                     {
                         IPoint newPoint = new PointClass();
                         newPoint.SpatialReference = m_feedMgr.RealTimeFeed.SpatialReference;

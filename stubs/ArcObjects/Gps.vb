@@ -18,8 +18,8 @@ End Namespace
 Namespace ESRI.ArcGIS.Carto
 
     Public Enum esriGpsConnectionStatus
-        esriGpsStatusNoPosition = 0
-        esriGpsStatusPositionKnown = 1
+        esriGpsConnectionStatusNoSignal = 2
+        esriGpsConnectionStatusReceiving = 4
     End Enum
 
     ' altitudeValid is 0 while the fix has no altitude.
@@ -30,7 +30,7 @@ Namespace ESRI.ArcGIS.Carto
         Public altitudeValid As Integer
     End Structure
 
-    Public Interface IGpsRealTimeFeed
+    Public Interface IRealTimeFeed
         ReadOnly Property CurrentPosition As esriGpsPositionInfo
         ReadOnly Property Status As esriGpsConnectionStatus
         ReadOnly Property SpatialReference As ISpatialReference
@@ -41,12 +41,12 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IRealTimeFeedManager
         Property Map As IMap
-        ReadOnly Property RealTimeFeed As IGpsRealTimeFeed
+        ReadOnly Property RealTimeFeed As IRealTimeFeed
     End Interface
 
     ' The receiver's feed; Fix is what the host's `gps` command set last.
     Public Class GpsFeed
-        Implements IGpsRealTimeFeed, IRealTimeFeedManager
+        Implements IRealTimeFeed, IRealTimeFeedManager
         Public Shared Fix As esriGpsPositionInfo
         Public Shared HasFix As Boolean
 
@@ -56,23 +56,23 @@ Namespace ESRI.ArcGIS.Carto
             HasFix = latitude <> 0 OrElse longitude <> 0
         End Sub
 
-        Public ReadOnly Property CurrentPosition As esriGpsPositionInfo Implements IGpsRealTimeFeed.CurrentPosition
+        Public ReadOnly Property CurrentPosition As esriGpsPositionInfo Implements IRealTimeFeed.CurrentPosition
             Get
                 Return Fix
             End Get
         End Property
-        Public ReadOnly Property Status As esriGpsConnectionStatus Implements IGpsRealTimeFeed.Status
+        Public ReadOnly Property Status As esriGpsConnectionStatus Implements IRealTimeFeed.Status
             Get
-                Return If(HasFix, esriGpsConnectionStatus.esriGpsStatusPositionKnown, esriGpsConnectionStatus.esriGpsStatusNoPosition)
+                Return If(HasFix, esriGpsConnectionStatus.esriGpsConnectionStatusReceiving, esriGpsConnectionStatus.esriGpsConnectionStatusNoSignal)
             End Get
         End Property
-        Public ReadOnly Property SpatialReference As ISpatialReference Implements IGpsRealTimeFeed.SpatialReference
+        Public ReadOnly Property SpatialReference As ISpatialReference Implements IRealTimeFeed.SpatialReference
             Get
                 Return New SpatialReferenceEnvironmentClass().CreateGeographicCoordinateSystem(esriSRGeoCSType.esriSRGeoCS_WGS1984)
             End Get
         End Property
         Public Property Map As IMap Implements IRealTimeFeedManager.Map
-        Public ReadOnly Property RealTimeFeed As IGpsRealTimeFeed Implements IRealTimeFeedManager.RealTimeFeed
+        Public ReadOnly Property RealTimeFeed As IRealTimeFeed Implements IRealTimeFeedManager.RealTimeFeed
             Get
                 Return Me
             End Get
