@@ -71,30 +71,30 @@ namespace EditToolbar
 				// the first feature layer in the focus map.
 				if (editor.EditState != esriEditState.esriStateEditing)
 				{
-					UID bogusId = new UIDClass();
-					bogusId.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"; //IFeatureLayer GUID
+					UID featureLayerId = new UIDClass();
+					featureLayerId.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"; //IFeatureLayer GUID
 
-					IEnumLayer bogusLayers = null;
+					IEnumLayer featureLayers = null;
 
-					bool haveBogusLayers = true;
+					bool haveFeatureLayers = true;
 
 					try
 					{
 						// A failure while listing feature layers is shown and ends the click without
 						// starting editing or changing the tool.
-						bogusLayers = mxDoc.FocusMap.get_Layers(bogusId, true);
+						featureLayers = mxDoc.FocusMap.get_Layers(featureLayerId, true);
 					}
 					catch (Exception ex)
 					{
 						System.Windows.Forms.MessageBox.Show(ex.Message);
-						haveBogusLayers = false;
+						haveFeatureLayers = false;
 					}
 
-					if (haveBogusLayers)
+					if (haveFeatureLayers)
 					{
 						// Next returns null when the map has no feature layers, and the cast then
 						// throws; the outer catch shows that error in a message box.
-						IDataset dataSet = ((IFeatureLayer)bogusLayers.Next()).FeatureClass as IDataset;
+						IDataset dataSet = ((IFeatureLayer)featureLayers.Next()).FeatureClass as IDataset;
 						IWorkspace workspace = dataSet.Workspace;
 						editor.StartEditing(workspace);
 					}
