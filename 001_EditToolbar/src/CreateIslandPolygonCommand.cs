@@ -131,7 +131,7 @@ namespace EditToolbar
                 // Cleared before anything else, so later calls do nothing until
                 // EditSelectionChanged sets it again.
                 OpListening = false;
-                bool NoExteriorRing = false;
+                bool hasMultipart = false;
                 // One UID is reused for every command lookup, with Value reset before each Find.
                 UID editCmdID = new UIDClass();
 
@@ -149,13 +149,13 @@ namespace EditToolbar
                         // Exploding it turns each part into its own feature.
                         if (polygon.ExteriorRingCount > 1)
                         {
-                            NoExteriorRing = true;
+                            hasMultipart = true;
                         }
                     }
                     editFeature = editSelection.Next();
                 }
 
-                if (NoExteriorRing)
+                if (hasMultipart)
                 {
                     editCmdID.Value = "esriEditor.ExplodeCommand";
                     ICommandItem explodeCmd = (ICommandItem)m_app.Document.CommandBars.Find(editCmdID, false, false);
@@ -187,9 +187,9 @@ namespace EditToolbar
                         }
 
                         // Refreshes the snapping window so it stops listing the removed agent.
-                        UID sketchGUID = new UIDClass();
-                        sketchGUID.Value = "esriEditor.SnappingWindow";
-                        ISnappingWindow snapWindow = (ISnappingWindow)editor.FindExtension(sketchGUID);
+                        UID snapWindowID = new UIDClass();
+                        snapWindowID.Value = "esriEditor.SnappingWindow";
+                        ISnappingWindow snapWindow = (ISnappingWindow)editor.FindExtension(snapWindowID);
                         snapWindow.RefreshContents();
                     }
 
