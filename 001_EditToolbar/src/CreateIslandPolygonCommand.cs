@@ -158,14 +158,14 @@ namespace EditToolbar
                 if (hasMultipart)
                 {
                     editCmdID.Value = "esriEditor.ExplodeCommand";
-                    ICommandItem explodeCmd = (ICommandItem)m_app.Document.CommandBars.Find(editCmdID, false, false);
+                    ICommandItem explodeCmd = m_app.Document.CommandBars.Find(editCmdID, false, false);
                     explodeCmd.Execute();
                 }
 
                 if (AttributeAfterCut)
                 {
                     editCmdID.Value = "esriEditor.AttributionCommand";
-                    ICommandItem attributeCmd = (ICommandItem)m_app.Document.CommandBars.Find(editCmdID, false, false);
+                    ICommandItem attributeCmd = m_app.Document.CommandBars.Find(editCmdID, false, false);
                     attributeCmd.Execute();
                 }
 
@@ -197,7 +197,7 @@ namespace EditToolbar
                     if (!AttributeAfterCut)
                     {
                         editCmdID.Value = "esriArcMapUI.ClearSelectionCommand";
-                        ICommandItem clearSelectCmd = (ICommandItem)m_app.Document.CommandBars.Find(editCmdID, false, false);
+                        ICommandItem clearSelectCmd = m_app.Document.CommandBars.Find(editCmdID, false, false);
                         clearSelectCmd.Execute();
                     }
 

@@ -136,8 +136,8 @@ namespace EditToolbar
             pEnv.SetEmpty();
             while ((pFeature = pEnumFeature.Next()) != null)
             {
-                IGeometry ipGeom = (IGeometry)pFeature.Shape;
-                IEnvelope piEnv = (IEnvelope) (ipGeom.Envelope);
+                IGeometry ipGeom = pFeature.Shape;
+                IEnvelope piEnv = ipGeom.Envelope;
                 pEnv.Union(piEnv);
             }
 
