@@ -27,7 +27,7 @@ namespace EditToolbar
 		}
         #endregion
 	  
-        QCErrorInspector otherForm;
+        QCErrorInspector inspectorForm;
 		int HWND ; 
         QCItemList items;
 
@@ -48,15 +48,15 @@ namespace EditToolbar
 
 		public void OnCreate(object hook)
 		{			
-			otherForm = new QCErrorInspector(items); 
+			inspectorForm = new QCErrorInspector(items); 
 			// Reading Handle forces the form's native window to exist before ChildHWND is asked
 			// for it.
-			HWND = otherForm.Handle.ToInt32() ;
+			HWND = inspectorForm.Handle.ToInt32() ;
 		}
 
 		public void OnDestroy()
 		{
-            otherForm.Dispose();
+            inspectorForm.Dispose();
 		}
 
 		public string Caption

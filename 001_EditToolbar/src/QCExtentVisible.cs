@@ -89,14 +89,14 @@ namespace EditToolbar
 			else
 				base.m_enabled = false;
 
-			UID m_id = new UIDClass();
-            m_id.Value = "EditToolbar.QCErrorInspectorWindow";
+			UID uid = new UIDClass();
+            uid.Value = "EditToolbar.QCErrorInspectorWindow";
 
             // The QC item list comes from the error inspector window's UserData. That window must
             // be registered under this ProgID before OnCreate, and changes made here go to the
             // object it hands out.
             IDockableWindowManager pManager = (IDockableWindowManager)m_application;
-            IDockableWindow pErrorInspector = pManager.GetDockableWindow(m_id);
+            IDockableWindow pErrorInspector = pManager.GetDockableWindow(uid);
 
 			items = (QCItemList)pErrorInspector.UserData;
 		}

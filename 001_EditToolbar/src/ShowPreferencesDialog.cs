@@ -99,8 +99,8 @@ namespace EditToolbar
                         UID newUID = new UIDClass();
                         newUID.Value = "esriArcMapUI.MxFileMenuItem";
                         newUID.SubType = 4;
-                        ICommandItem myBar = m_app.Document.CommandBars.Find(newUID, false, false);
-                        myBar.Command.OnClick();
+                        ICommandItem fileMenuItem = m_app.Document.CommandBars.Find(newUID, false, false);
+                        fileMenuItem.Command.OnClick();
                         currTemplate = m_app.Templates[m_app.Templates.Count - 1];
                         // Opening a new document from the base template first forces the saved
                         // document to load again from scratch.
