@@ -108,8 +108,8 @@ namespace EditToolbar
 				// and the user only sees a message.
 				UID UIDTopologyExtension = new UIDClass();
 				UIDTopologyExtension.Value = "esriEditorExt.TopologyExtension";
-				ITopologyExtension ite1 = (ITopologyExtension) m_app.FindExtensionByCLSID(UIDTopologyExtension);
-				if (ite1.CurrentTopology == null)
+				ITopologyExtension topoExt = (ITopologyExtension) m_app.FindExtensionByCLSID(UIDTopologyExtension);
+				if (topoExt.CurrentTopology == null)
 				{
 					System.Windows.Forms.MessageBox.Show("You do not have an active topology.");
 					return;

@@ -318,7 +318,7 @@ namespace EditToolbar {
 					double minSizeSqMeters = minPolyDlg.minSizeSqMeters;
 					string Description = "Smaller than " + minPolyDlg.textualDescription;
 
-					ISpatialReferenceFactory2 emptySRFactory = new SpatialReferenceEnvironmentClass() as ISpatialReferenceFactory2;  
+					ISpatialReferenceFactory2 srFactory = new SpatialReferenceEnvironmentClass() as ISpatialReferenceFactory2;  
 		
 					EnumFeatMinPolys.Reset();
 					IFeature polyOfInterest = EnumFeatMinPolys.Next();
@@ -334,12 +334,12 @@ namespace EditToolbar {
 								// For True Area we need to project to a common projection.
 								// Here we use the NAD83 UTM zone that contains the polygon's centroid
 								IGeometry geom = polyOfInterest.ShapeCopy;
-								geom.Project(emptySRFactory.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_NAD83));                      
+								geom.Project(srFactory.CreateGeographicCoordinateSystem((int)esriSRGeoCSType.esriSRGeoCS_NAD83));                      
 								// Zones are 6 degrees wide from -180; for example, a centroid
 								// longitude of -75 gives ceil(105 / 6) = 18.
 								int utmZone = (int)Math.Ceiling((((IArea)geom).Centroid.X + 180)/6);
 								// NAD83 / UTM zone N has the factory code 26900 + N
-								geom.Project(emptySRFactory.CreateProjectedCoordinateSystem(26900 + utmZone));   
+								geom.Project(srFactory.CreateProjectedCoordinateSystem(26900 + utmZone));   
 								polyArea = (IArea)geom;
 							}
 							else

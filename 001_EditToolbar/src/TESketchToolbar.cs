@@ -37,8 +37,8 @@ namespace EditToolbar
 			// reuse that same list, so later loadout changes are not seen by this instance.
 			if (currentTools == null) //if not post loadout, then need to do this once
 			{
-				ToolbarConfigurator confer = ToolbarConfigurator.GetToolbarConfigurator();
-				DigitalEditingExtension ext = confer.DEext;
+				ToolbarConfigurator tc = ToolbarConfigurator.GetToolbarConfigurator();
+				DigitalEditingExtension ext = tc.DEext;
 				currentTools = ext.GetCurrentLoadout("SRITB - Sketch Toolbar");
 			}
 			// pos must be below ItemCount, or the ArrayList throws ArgumentOutOfRangeException.
@@ -63,8 +63,8 @@ namespace EditToolbar
 				// count first.
 				if (currentTools == null) //if not post loadout, then need to do this once
 				{
-					ToolbarConfigurator confer = ToolbarConfigurator.GetToolbarConfigurator();
-					DigitalEditingExtension ext = confer.DEext;
+					ToolbarConfigurator tc = ToolbarConfigurator.GetToolbarConfigurator();
+					DigitalEditingExtension ext = tc.DEext;
 					currentTools = ext.GetCurrentLoadout("SRITB - Sketch Toolbar");
 				}
 				return currentTools.Count;
