@@ -161,7 +161,7 @@ namespace EditToolbar
                     IPointCollection digitPts = (IPointCollection) rubberLine.TrackNew(sd,(ISymbol)simpleLn);
                     // The flat length is in map units, measured from the tracked rubber line
                     // before any heights are added.
-                    double line = ((IPolyline)digitPts).Length;
+                    double length2d = ((IPolyline)digitPts).Length;
                     object beforeObject = System.Type.Missing, afterObject = System.Type.Missing;
 
                     IArray arr;
@@ -198,9 +198,9 @@ namespace EditToolbar
                     }
                     // With fewer than two valid vertices the 3D polyline has no segments and its
                     // length is zero.
-                    double line3d = ((ICurve3D)pPoly).Length3D;
+                    double length3d = ((ICurve3D)pPoly).Length3D;
 
-                    MessageBox.Show(line + " 2d - 3d " + line3d);
+                    MessageBox.Show(length2d + " 2d - 3d " + length3d);
                 }
                 catch (Exception ex)
                 {
