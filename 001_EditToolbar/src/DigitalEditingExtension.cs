@@ -932,8 +932,7 @@ namespace EditToolbar
 							removeItem.Delete();
 						}
 
-						Object opt = 0;
-						opt = 6;	//Combo box style
+						Object opt = 6;	//Combo box style
 
 						myToolbar.Add(taskControlUID,ref opt);
 					}

@@ -80,8 +80,7 @@ namespace EditToolbar
         {
             try
             {
-                Point curPoint = new Point();
-                curPoint = System.Windows.Forms.Cursor.Position;
+                Point curPoint = System.Windows.Forms.Cursor.Position;
 
                 IMxDocument doc = (IMxDocument)(m_app.Document);
                 UID uid = new UIDClass();

@@ -69,8 +69,7 @@ namespace EditToolbar
 				this.prefswindow = new ExtensionPreferences();
             try
             {
-                Point loc = new Point();
-                loc = System.Windows.Forms.Cursor.Position;
+                Point loc = System.Windows.Forms.Cursor.Position;
 
                 DigitalEditingExtension extension = (DigitalEditingExtension)m_app.FindExtensionByName("FENNERIO Digital Edting Toolkit");
                 preferences = extension.GetPreferencesObject();

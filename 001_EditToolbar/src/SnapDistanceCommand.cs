@@ -83,10 +83,9 @@ namespace EditToolbar
             try
             {
                 
-                Point curPoint = new Point();
                 // The cursor position is in screen coordinates, which SetDialogLocation compares with the
                 // primary screen bounds.
-                curPoint = System.Windows.Forms.Cursor.Position;
+                Point curPoint = System.Windows.Forms.Cursor.Position;
 
                 //try and find our editor
                 ESRI.ArcGIS.Editor.IEditor editor = (ESRI.ArcGIS.Editor.IEditor)m_app.FindExtensionByName("ESRI Object Editor");

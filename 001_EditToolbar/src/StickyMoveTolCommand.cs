@@ -76,10 +76,9 @@ namespace EditToolbar
 		{
 			try
 			{
-				System.Drawing.Point MouseLoc = new Point();
 				// The cursor position is read before the dialog is placed so that it opens under
 				// the pointer.
-				MouseLoc = System.Windows.Forms.Cursor.Position;
+				System.Drawing.Point MouseLoc = System.Windows.Forms.Cursor.Position;
 				// The editor extension is found by its registered name and cast to
 				// IEditProperties2 so the dialog can read and write the tolerance.
 				IEditor pEd = (IEditor)m_app.FindExtensionByName("ESRI Object Editor");

@@ -90,8 +90,7 @@ namespace EditToolbar
 		{
 			try
 			{
-                Point cursPos = new Point();
-                cursPos = System.Windows.Forms.Cursor.Position;
+                Point cursPos = System.Windows.Forms.Cursor.Position;
                 // The editor extension is looked up by name on every click, so the dialog always
                 // gets the current edit properties; a missing editor gives a null EditProps.
                 IEditor edit = (IEditor) m_app.FindExtensionByName("ESRI Object Editor");

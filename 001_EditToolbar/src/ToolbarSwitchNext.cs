@@ -67,9 +67,7 @@ namespace EditToolbar
                 // The cursor position and the command bar found here are not used by the switch;
                 // only the extension call below changes toolbars.
                 UID myUID = new UIDClass();
-                Point loc;
-                loc = new Point();
-                loc = System.Windows.Forms.Cursor.Position;
+                Point loc = System.Windows.Forms.Cursor.Position;
                 myUID.Value = "esriArcMapUI.GpsToolsMenu";
                 ICommandBar CB = (ICommandBar)m_app.Document.CommandBars.Find(myUID,false,false);
 
