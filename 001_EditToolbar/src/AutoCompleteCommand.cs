@@ -15,7 +15,7 @@ using ESRI.ArcGIS.EditorExt;
 namespace EditToolbar
 {
 	/// <summary>
-	/// Summary description for AutoComplete.
+	/// Summary description for AutoCompleteCommand.
 	/// </summary>
 	public class AutoCompleteCommand : ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 	{

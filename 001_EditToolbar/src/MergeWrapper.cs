@@ -13,7 +13,7 @@ using System.Windows.Forms;
 namespace EditToolbar
 {
 	/// <summary>
-	/// Summary description for MergePlus.
+	/// Summary description for MergeWrapper.
 	/// </summary>
 	public class MergeWrapper : ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 	{

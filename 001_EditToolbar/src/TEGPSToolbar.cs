@@ -205,8 +205,8 @@ namespace EditToolbar {
 	public class QCFindMinimumSizePolygons : BaseCommand
 	{
 		/// <summary>
-		/// Stays null unless OnCreate received an IMxApplication hook, in which case OnClick fails
-		/// on its first use.
+		/// Stays null unless OnCreate received an IMxApplication hook; while it is null, OnClick
+		/// fails on its first use.
 		/// </summary>
 		private IApplication m_app;
 		#region COM Registration Function(s)

@@ -8,7 +8,7 @@ using ESRI.ArcGIS.ArcMapUI;
 namespace EditToolbar
 {
 	/// <summary>
-	/// Summary description for ToolbarSwitch.
+	/// Summary description for ToolbarSwitchPrevious.
 	/// </summary>
 	[Guid("6299abe5-e900-473f-8a52-077d921139e3")]
 	[ClassInterface(ClassInterfaceType.None)]
