@@ -938,21 +938,21 @@ namespace EditToolbar
 					}
 
 					//Add Reshape Feature to the Tool menu
-					UID escReshapeUID = new UIDClass();
+					UID stretchToggleUID = new UIDClass();
 					UID toolMenuUID = new UIDClass();
 					UID reshapeFeatureUID = new UIDClass();
 
 					reshapeFeatureUID.Value = "EditToolbar.ReshapeFeatureCommand";
 					toolMenuUID.Value = "esriEditor.EditToolMenu";
-					escReshapeUID.Value = "EditToolbar.StretchGeometryToggleCommand";
+					stretchToggleUID.Value = "EditToolbar.StretchGeometryToggleCommand";
 					ESRI.ArcGIS.Framework.ICommandBar toolMenu = (ESRI.ArcGIS.Framework.ICommandBar)m_app.Document.CommandBars.Find(toolMenuUID,false,false);
 					Object option = null;
 
 					// Each Find-before-Add keeps the menus free of duplicates when the fix runs
 					// again on the next document open.
-					if(toolMenu.Find(escReshapeUID,false) == null)
+					if(toolMenu.Find(stretchToggleUID,false) == null)
 					{
-						toolMenu.Add(escReshapeUID,ref option);
+						toolMenu.Add(stretchToggleUID,ref option);
 					}
 
 					if(toolMenu.Find(reshapeFeatureUID,false) == null)

@@ -76,8 +76,8 @@ namespace EditToolbar
 				// are written there, not returned.
 				QCItemList qcitems = (QCItemList) pQCDockWin.UserData;
 
-				//default Item List Errors to ArrayList
-				ArrayList ItemList = new ArrayList(); 
+				//OIDs already reported as the other feature of a pair
+				ArrayList doneOIDs = new ArrayList(); 
 				object missing = Type.Missing;
 
 				//Clear the selection in the ArcMap
@@ -174,10 +174,10 @@ namespace EditToolbar
 
 					// Features already recorded as the other half of a pair are skipped, so a
 					// touching pair appears once and not once from each side.
-					if(ItemList.IndexOf(currentFeature.OID) == -1 && currentFeature.Shape.GeometryType == esriGeometryType.esriGeometryPolygon && currentFeature.Fields.FindField(attrFieldName) != -1)
+					if(doneOIDs.IndexOf(currentFeature.OID) == -1 && currentFeature.Shape.GeometryType == esriGeometryType.esriGeometryPolygon && currentFeature.Fields.FindField(attrFieldName) != -1)
 					{
 						//Check the feature
-						CheckFeature(currentFeature, qcitems, ItemList, attrFieldName, reasonText);
+						CheckFeature(currentFeature, qcitems, doneOIDs, attrFieldName, reasonText);
 					}
                 
 					currentFeature = selectFeats.Next();
