@@ -1141,7 +1141,7 @@ namespace EditToolbar
 		public ArrayList GetCurrentLoadout(string toolbarName)
 		{
 			int tbIndex;
-			// loadouts and toolbarNames are parallel lists: the index of a name in toolbarNames is
+			// toolbarNames and toolbars are parallel lists: the index of a name in toolbarNames is
 			// the index of its item list in toolbars. A name that is not present gives IndexOf -1,
 			// which the indexer rejects with an exception.
 			ToolbarLoadout tempLoadout = (ToolbarLoadout)preferences.loadouts[preferences.currentToolbarLoadout];
