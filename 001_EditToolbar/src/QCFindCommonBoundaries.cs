@@ -157,9 +157,9 @@ namespace EditToolbar
 				// list pairs twice.
 				qcitems.RemoveAllItemsFromTask("Common Soil Boundaries");
 				string reasonText = "Polygons both have MUSYM: ";
-                UID qcuid = new UIDClass();
-			    qcuid.Value = "esriEditor.ExplodeCommand";
-                ICommandItem ci = m_app.Document.CommandBars.Find(qcuid,false ,false);
+                UID explodeUID = new UIDClass();
+			    explodeUID.Value = "esriEditor.ExplodeCommand";
+                ICommandItem ci = m_app.Document.CommandBars.Find(explodeUID,false ,false);
                 // Runs the editor's Explode command on the current selection before it is
                 // enumerated; this needs an active edit session and a command found by that UID.
                 ci.Execute();
