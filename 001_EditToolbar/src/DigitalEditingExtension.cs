@@ -932,28 +932,27 @@ namespace EditToolbar
 							removeItem.Delete();
 						}
 
-						Object opt = 0;
-						opt = 6;	//Combo box style
+						Object opt = 6;	//Combo box style
 
 						myToolbar.Add(taskControlUID,ref opt);
 					}
 
 					//Add Reshape Feature to the Tool menu
-					UID escReshapeUID = new UIDClass();
+					UID stretchToggleUID = new UIDClass();
 					UID toolMenuUID = new UIDClass();
 					UID reshapeFeatureUID = new UIDClass();
 
 					reshapeFeatureUID.Value = "EditToolbar.ReshapeFeatureCommand";
 					toolMenuUID.Value = "esriEditor.EditToolMenu";
-					escReshapeUID.Value = "EditToolbar.StretchGeometryToggleCommand";
+					stretchToggleUID.Value = "EditToolbar.StretchGeometryToggleCommand";
 					ESRI.ArcGIS.Framework.ICommandBar toolMenu = (ESRI.ArcGIS.Framework.ICommandBar)m_app.Document.CommandBars.Find(toolMenuUID,false,false);
 					Object option = null;
 
 					// Each Find-before-Add keeps the menus free of duplicates when the fix runs
 					// again on the next document open.
-					if(toolMenu.Find(escReshapeUID,false) == null)
+					if(toolMenu.Find(stretchToggleUID,false) == null)
 					{
-						toolMenu.Add(escReshapeUID,ref option);
+						toolMenu.Add(stretchToggleUID,ref option);
 					}
 
 					if(toolMenu.Find(reshapeFeatureUID,false) == null)
@@ -1142,7 +1141,7 @@ namespace EditToolbar
 		public ArrayList GetCurrentLoadout(string toolbarName)
 		{
 			int tbIndex;
-			// loadouts and toolbarNames are parallel lists: the index of a name in toolbarNames is
+			// toolbarNames and toolbars are parallel lists: the index of a name in toolbarNames is
 			// the index of its item list in toolbars. A name that is not present gives IndexOf -1,
 			// which the indexer rejects with an exception.
 			ToolbarLoadout tempLoadout = (ToolbarLoadout)preferences.loadouts[preferences.currentToolbarLoadout];
