@@ -528,12 +528,12 @@ namespace EditToolbar {
                 }
 
                 switch (ExportOption) {
-                    case esriExportTableOptions.esriExportVisibleFeatures:
+                    case esriExportTableOptions.esriExportAllRecords:
                         // A null selection set exports every feature of the input class.
                         pSelectionSet = null;
                         pExportOp.ExportFeatureClass(pInDSName, null, pSelectionSet, null, (IFeatureClassName)pOutDSName, 0);
                         break;
-                    case esriExportTableOptions.esriExportVisibleAndSelectableFeatures: //2
+                    case esriExportTableOptions.esriExportFeaturesWithinExtent: //2
                         ISpatialFilter pSpatialFilter;
                         pSpatialFilter = new SpatialFilterClass();
                         pSpatialFilter.Geometry = mxDoc.ActiveView.Extent;
@@ -544,7 +544,7 @@ namespace EditToolbar {
 
                         pExportOp.ExportFeatureClass(pInDSName, (IQueryFilter)pSpatialFilter, null, null, (IFeatureClassName)pOutDSName, 0);
                         break;
-                    case esriExportTableOptions.esriExportSelectedFeatures: //1
+                    case esriExportTableOptions.esriExportSelectedRecords: //1
                         pExportOp.ExportFeatureClass(pInDSName, null, pSelectionSet, null, (IFeatureClassName)pOutDSName, 0);
                         break;
                 }

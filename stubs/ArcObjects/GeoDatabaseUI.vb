@@ -5,11 +5,11 @@ Imports ESRI.ArcGIS.Geodatabase
 
 Namespace ESRI.ArcGIS.GeoDatabaseUI
 
-    ' The choices of the host's export dialog, named as this project names them.
+    ' The choices of the host's export dialog.
     Public Enum esriExportTableOptions
-        esriExportVisibleFeatures = 0
-        esriExportSelectedFeatures = 1
-        esriExportVisibleAndSelectableFeatures = 2
+        esriExportAllRecords = 0
+        esriExportSelectedRecords = 1
+        esriExportFeaturesWithinExtent = 2
     End Enum
 
     Public Interface IExportOperation
@@ -31,7 +31,7 @@ Namespace ESRI.ArcGIS.GeoDatabaseUI
             outName.Name = "Export"
             outName.WorkspaceName = ws
             cancel = False
-            exportOption = esriExportTableOptions.esriExportSelectedFeatures
+            exportOption = esriExportTableOptions.esriExportSelectedRecords
             ArcMapStandIn.HostLog.Add("export dialog: " & layerName & " to " & IO.Path.Combine(folder, "Export.shp"))
             Return outName
         End Function
